@@ -1,0 +1,60 @@
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents WelcomeBackground As System.Windows.Forms.Label
+    Friend WithEvents lblProgramName As System.Windows.Forms.Label
+    Friend WithEvents TaskListBackground As System.Windows.Forms.Label
+    Friend WithEvents ToolImages As System.Windows.Forms.ImageList
+    Friend WithEvents ToolTips As System.Windows.Forms.ToolTip
+    Friend WithEvents StatusImages As System.Windows.Forms.ImageList
+    Friend WithEvents pnlConfigureHost As System.Windows.Forms.Panel
+    Friend WithEvents pnlCollSchedule As System.Windows.Forms.Panel
+    Friend WithEvents rdoTimeFormat24 As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoTimeFormat12 As System.Windows.Forms.RadioButton
+    Friend WithEvents lblTimeFormat As System.Windows.Forms.Label
+    Friend WithEvents lblConfigure As System.Windows.Forms.Label
+    Friend WithEvents pnlStartup As System.Windows.Forms.Panel
+    Friend WithEvents pnlWelcomeMessage As System.Windows.Forms.Panel
+    Friend WithEvents btnWelcomeOK As System.Windows.Forms.Button
+    Friend WithEvents txtWelcomeMessage As System.Windows.Forms.TextBox
+    Friend WithEvents lblWelcomeMessage As System.Windows.Forms.Label
+    Friend WithEvents rdoEuropeanFormat As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoUSFormat As System.Windows.Forms.RadioButton
+    Friend WithEvents lblDateFormat As System.Windows.Forms.Label
+    Friend WithEvents rdoLunchKeyDisable As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoLunchKeyEnable As System.Windows.Forms.RadioButton
+    Friend WithEvents lblLunchKey As System.Windows.Forms.Label
+    Friend WithEvents lblTransfers As System.Windows.Forms.Label
+    Friend WithEvents pnlTransferType As System.Windows.Forms.Panel
+    Friend WithEvents rdoTransferBoth As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoTransferJob As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoTransferDepartment As System.Windows.Forms.RadioButton
+    Friend WithEvents pnlGPTransfers As System.Windows.Forms.Panel
+    Friend WithEvents rdoTransfersDisabled As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoTransfersEnabled As System.Windows.Forms.RadioButton
+    Friend WithEvents pnlTandGR As System.Windows.Forms.Panel
+    Friend WithEvents lblTandGR As System.Windows.Forms.Label
+    Friend WithEvents pnlCurrencyType As System.Windows.Forms.Panel
+    Friend WithEvents pnlTipsandGRSel As System.Windows.Forms.Panel
+    Friend WithEvents rdoTandGRDisable As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoTandGREnable As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoTandGRUSD As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoTandGRAUD As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoTandGREuro As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoTandGRPound As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoTipsandGR As System.Windows.Forms.RadioButton
+    Friend WithEvents rdoTips As System.Windows.Forms.RadioButton
+    Friend WithEvents pnlTimeclockStatus As System.Windows.Forms.Panel
+    Friend WithEvents lblPRIRORIOConfigNamespace As System.Windows.Forms.Label
+    Friend WithEvents lblAESDirConScripts As System.Windows.Forms.Label
+    Friend WithEvents lblAESDownloads As System.Windows.Forms.Label
+    Friend WithEvents lblAEEDataPath As System.Windows.Forms.Label
+    Friend WithEvents lblAEEEventPath As System.Windows.Forms.Label
+    Friend WithEvents lblAEEDownloadPath As System.Windows.Forms.Label
+    Friend WithEvents lblAuthWebService As System.Windows.Forms.Label
+    Friend WithEvents lblCookieDomain As System.Windows.Forms.Label
+    Friend WithEvents txtAESPunchData As System.Windows.Forms.TextBox
+    Friend WithEvents txtAESEvents As System.Windows.Forms.TextBox
+    Friend WithEvents txtAESDirConScripts As System.Windows.Forms.TextBox
+
+End Class

@@ -1,0 +1,7 @@
+Module Utilities
+
+    Public Sub AEERegistry()
+
+    End Sub
+
+End Module

@@ -1,0 +1,39 @@
+Public Class frmSelectClocks
+
+    Public Sub comCheckBox_click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+
+    End Sub
+  
+  
+    Private Sub btnSelectClocksOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSelectClocksOK.Click
+        Dim comCheck As CheckBox
+
+        If General.selectedClocks Is Nothing Then
+            General.selectedClocks = New List(Of String)
+        End If
+
+        General.selectedClocks.Clear()
+        ' Every panel control must be a CheckBox or this cast fails.
+        For Each comCheck In pnlClockList.Controls
+            If comCheck.Checked Then
+                General.selectedClocks.Add(comCheck.Name)
+            End If
+        Next
+
+        ' An empty selection becomes Nothing, meaning all clocks are sent.
+        If General.selectedClocks.Count = 0 Then
+            General.selectedClocks = Nothing
+        End If
+
+        Me.Close()
+        ' Only OK continues the send; Cancel just closes.
+        MainForm.finishADPSend()
+
+    End Sub
+
+    Private Sub btnSelectClocksCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSelectClocksCancel.Click
+        Me.Close()
+
+    End Sub
+
+End Class
