@@ -159,7 +159,7 @@ namespace GALVEFEN.AEClocks
             // Format the time string
             StringBuilder sb = new StringBuilder(20);
             sb.AppendFormat("TS00{0:D2}{1:D2}{2:D2}{3:D2}{4:D2}{5:D2}\x1E",
-                    destZonedDate.YearOfCentury,
+                    destZonedDate.Year % 100,
                     destZonedDate.Month,
                     destZonedDate.Day,
                     destZonedDate.Hour,
@@ -282,7 +282,7 @@ namespace GALVEFEN.AEClocks
                     Duration timeOffset = dataZonedDate.ToInstant() - destZonedDate.ToInstant();
 
                      // Convert to seconds for easy comparison
-                    long offsetSeconds = timeOffset.Ticks / NodaConstants.TicksPerSecond;
+                    long offsetSeconds = timeOffset.BclCompatibleTicks / NodaConstants.TicksPerSecond;
 
                     // Get the difference in time and time sync if greater than threshold
                     if (Math.Abs(offsetSeconds) > 5)

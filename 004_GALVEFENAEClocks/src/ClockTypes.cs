@@ -32,12 +32,15 @@ namespace GALVEFEN.AEClocks
         TASK_CTRL_RUNNING   = 2,
         TASK_CTRL_PAUSED    = 3,
         TASK_CTRL_STOPPING  = 4,
+        TASK_CTRL_NONE      = TASK_CTRL_STOPPED,    // idle: no sequence running
+        COMPLETED           = TASK_CTRL_STOPPING,   // the report that closes a finished sequence
     }
     public enum ClockStatusEventType
     {
         STATUSUPDATE            = 0,
         TASKUPDATE              = 1, 
         INFORMATION             = 2,
+        SEQUENCE_STATUS         = TASKUPDATE,   // task updates carry the active sequence's status
     }
 
     /// <summary>
@@ -50,6 +53,8 @@ namespace GALVEFEN.AEClocks
         TASK_SEQUENCE_CANCELED  = 2,
         TASK_SEQUENCE_RUNNING   = 3,
         TASK_SEQUENCE_NOTRUN    = 4,
+        COMPLETED               = TASK_SEQUENCE_SUCCESS,
+        STOPPED                 = TASK_SEQUENCE_CANCELED,
     }
   
     public enum ClockTaskSequeceType
@@ -58,6 +63,10 @@ namespace GALVEFEN.AEClocks
         SCRIPTFILE              = 1,
         USER                    = 2,
         ENGINE                  = 3,
+        SCRIPT                  = SCRIPTFILE,
+        DIRECTCMD               = USER,
+        INFO                    = ENGINE,
+        IDLE                    = ENGINE,
     }
  
     public enum ClockTaskStatus

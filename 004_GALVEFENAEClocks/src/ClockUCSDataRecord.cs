@@ -22,8 +22,28 @@ namespace GALVEFEN.AEClocks
             None,
             Data,
             EOT,
-            Error
+            Error,
+            RS = KeepAlive,         // the identifying record a clock sends unasked
+            NACK = Nak,             // ends the clock's answer to a TWA
+            DATA = Data,
+            INCOMING_DATA = Data
         };
+
+        /// <summary>The single-code records; each value is the encode flag that builds it.</summary>
+        public enum MessageCodes
+        {
+            NOP = 0,
+            ACK = AckOnly,
+            SELECT = SelOnly,
+            POLL = PolOnly,
+            EOT = EOTOnly
+        }
+
+        public enum EncodeMasks
+        {
+            ENCODE_NO_EXTENDED = AckOnly,   // the bare code, nothing after it
+            ENCODE_APPEND_EOT = AppendEOT
+        }
 
         public static byte nSOH = 0x01;
         public static byte nSTX = 0x02;

@@ -13,6 +13,9 @@ namespace GALVEFEN.AEComm
       Ethernet = 1,
       RS232 = 2,
       Modem = 3,
-      File = 4
+      File = 4,
+      CT_INVALID = Undefined,
+      CT_NETWORK = Ethernet,
+      MODEM = Modem
    }
 }

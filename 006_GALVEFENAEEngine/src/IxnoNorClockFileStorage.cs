@@ -167,7 +167,7 @@ namespace GALVEFEN.AEEngine {
 		/// Must be called after settings are loaded. It creates the data directory if it is missing
 		/// and only then marks the storage ready.
 		/// </summary>
-		public bool Initialize(String initStr) {
+		public bool Initialize(String initStr = null) {
 			m_bReady = false;
 			try {
 				if(!System.IO.Directory.Exists(DataDirectory)) {
@@ -186,7 +186,7 @@ namespace GALVEFEN.AEEngine {
 		/// missing. For example, with a missing AppendDate, 1 is stored and dates are appended.
 		/// Open files are released first, so the next write reopens them under the new names.
 		/// </summary>
-		public int ReadSettings(String url) {
+		public int ReadSettings(String url = null) {
 			lock(GetSyncObject()) {
 				String key;
 				Int32 val;
@@ -269,7 +269,7 @@ namespace GALVEFEN.AEEngine {
 				}
 			}
 		}
-		public int WriteSettings(String url) {
+		public int WriteSettings(String url = null) {
 			lock(GetSyncObject()) {
 				String key;
 				try {

@@ -126,7 +126,7 @@ namespace GALVEFEN.AEUCSSqlWriter
         if (uf.SetFieldData != null)
         {
           // No data record is passed, so delegates must not rely on iDataRec here.
-          setFieldValue = uf.SetFieldData(this, uf, iClock, null);
+          setFieldValue = (string)uf.SetFieldData(this, uf, iClock, null);
         }
 
         // setFieldValue is not reset per field, so a field without a delegate sees the previous
