@@ -60,6 +60,21 @@ Public Class BackupUtility
         AddHandler btnSelectFiles.Click, AddressOf btnSelectFiles_Click
     End Sub
 
+    'Select the archive files to be moved from the directory chosen with the radio buttons
+    Private Sub btnSelectFiles_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim dialogresult As Integer
+        Try
+            ofdSelectFiles.Multiselect = True   'More than one file can be backed up at a time
+            dialogresult = ofdSelectFiles.ShowDialog()
+            'A result of 1 (user clicked OK), keep the selected files
+            If dialogresult = 1 Then
+                filesToMove = ofdSelectFiles.FileNames
+            End If
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
+        End Try
+    End Sub
+
     'Select the destination directory for the selected files
     Private Sub btnSelectDest_Click(ByVal sender As System.Object, _
                     ByVal e As System.EventArgs) Handles btnSelectDest.Click
