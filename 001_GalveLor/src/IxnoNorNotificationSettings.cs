@@ -114,7 +114,7 @@ namespace GalveLor
             {
                 IxnoNorNotificationSettings settings = new IxnoNorNotificationSettings();
                 Configuration config = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None);
-                NetSectionGroup netSection = NetSectionGroup.GetSectionGroup(config);
+                NetSectionGroup netSection = (NetSectionGroup)config.GetSectionGroup("system.net");
                 SmtpSection smtpSection = netSection.MailSettings.Smtp;
                 settings.EmailServer = smtpSection.Network.Host;
 
@@ -125,7 +125,7 @@ namespace GalveLor
                     settings.Password = DecryptStringFromBytes_Aes(bytes, Key, Seed);
                 }
                 settings.UserName = smtpSection.Network.UserName;
-                settings.DomainName = smtpSection.Network.ClientDomain;
+                settings.DomainName = config.AppSettings.Settings["ClientDomain"]?.Value;
 
                 AppSettingsSection appSection = config.AppSettings;
                 KeyValueConfigurationElement element = appSection.Settings["Notifications"];
@@ -172,7 +172,7 @@ namespace GalveLor
             try
             {
                 Configuration config = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None);
-                NetSectionGroup netSection = NetSectionGroup.GetSectionGroup(config);
+                NetSectionGroup netSection = (NetSectionGroup)config.GetSectionGroup("system.net");
 
                 SmtpSection smtpSection = netSection.MailSettings.Smtp;
                 smtpSection.Network.Host = settings.EmailServer;
@@ -188,7 +188,9 @@ namespace GalveLor
                     smtpSection.Network.Password = null;
                 }
 
-                smtpSection.Network.ClientDomain = settings.DomainName;
+                // Mono's smtp network element has no clientDomain, so the domain is kept in appSettings.
+                config.AppSettings.Settings.Remove("ClientDomain");
+                config.AppSettings.Settings.Add("ClientDomain", settings.DomainName);
                 
                 if (string.IsNullOrEmpty(settings.UserName) ||
                     string.IsNullOrEmpty(settings.Password) ||

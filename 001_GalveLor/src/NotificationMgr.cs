@@ -491,7 +491,8 @@ namespace GalveLor
                     string.IsNullOrEmpty(m_notifySettings.Password) ||
                     string.IsNullOrEmpty(m_notifySettings.DomainName))
                 {
-                    smtp.UseDefaultCredentials = true;
+                    // What UseDefaultCredentials = true sets; Mono's setter throws NotImplementedException.
+                    smtp.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials;
                 }
                 else
                 {

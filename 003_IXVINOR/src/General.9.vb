@@ -536,6 +536,4 @@ Partial Public Module General
         Return String.Empty
     End Function
 
-    Public Property LastErrorMessage As String
-
 End Module

@@ -69,7 +69,11 @@ namespace GALVEFEN.AEEngine
         /// <summary>
         /// Some other error
         /// </summary>
-        Error
+        Error,
+        /// <summary>
+        /// A clock's status changed (the ClockUpdate event that carries ClockStatusInfo)
+        /// </summary>
+        AddClockStatus = ClockUpdate
     }
 
     /// <summary>
@@ -115,6 +119,16 @@ namespace GALVEFEN.AEEngine
         /// <summary>
         /// Looper is paused
         /// </summary>
-        PAUSED
+        PAUSED,
+        /// <summary>
+        /// Other names of the states: Stopped and Running as STOPPED and RUNNING; Tuning and
+        /// STATE_OFF name the stopped (off) state an enabled engine is restarted from on resume
+        /// </summary>
+        Stopped = STOPPED,
+        Running = RUNNING,
+        Tuning = STOPPED,
+        STATE_OFF = STOPPED
     }
 }
+
+namespace GALVEFEN.AEEngine.CommDevice { internal static class NamespaceDecl { } }
