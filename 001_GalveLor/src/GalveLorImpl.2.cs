@@ -42,10 +42,12 @@ namespace GalveLor
         /// </summary>
         [OperationContract]
         [ServiceKnownType(typeof(IxnoNorClockFileStorage))]
+        [DeclareKnownType]
         int SetEngineStorageConfiguration(string engineID, IAEClockDataStorage iStg);
 
         [OperationContract]
         [ServiceKnownType(typeof(IxnoNorClockFileStorage))]
+        [DeclareKnownType]
         IAEClockDataStorage GetEngineStorageConfiguration(string engineID);
 
         [OperationContract]

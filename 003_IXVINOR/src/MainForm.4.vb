@@ -24,7 +24,7 @@ Partial Public Class MainForm
             Dim noPunches As Boolean = False
             Me.Cursor = Cursors.WaitCursor
 
-            retValSend = SendPRIRORIO(noPunches)
+            retValSend = SendADP(noPunches)
 
             Me.Cursor = Cursors.Arrow
             If retValSend = 0 Then

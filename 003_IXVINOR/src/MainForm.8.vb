@@ -577,12 +577,12 @@ Partial Public Class MainForm
                 tmpVal = 0
             End If
             If tmpVal < 0 Then
-                MessageBox.Show("Repunch Interval may not be less than " & RepunchIntervalMin.ToString & ".")
+                MessageBox.Show("Repunch Interval may not be less than " & lowRepunchInterval.ToString & ".")
                 nudRepunchInterval.Focus()
                 Exit Sub
             End If
             If tmpVal > 99 Then
-                MessageBox.Show("Repunch Interval may not be greater than " & RepunchIntervalMax.ToString & ".")
+                MessageBox.Show("Repunch Interval may not be greater than " & hiRepunchInterval.ToString & ".")
                 nudRepunchInterval.Focus()
                 Exit Sub
             End If

@@ -295,7 +295,7 @@ Partial Public Class MainForm
         Dim firmwareFileName As String = Nothing
         Dim clockIDX As Integer = 0
 
-        Dim fwNeeded As UpdateNeededType = UpdateNeededType.Unknown
+        Dim fwNeeded As UpdateNeededType = UpdateNeededType.DontKnow
         msg = MethodInfo.GetCurrentMethod.ToString
         debugWTL(1, msg)
         Try

@@ -1028,7 +1028,8 @@ Partial Class MainForm
         DataGridViewCellStyle2.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle2.NullValue = False
         Me.colAllowPIN.DefaultCellStyle = DataGridViewCellStyle2
-        Me.colAllowPIN.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        ' Flat, not Popup: Mono's DataGridViewCheckBoxCell refuses Popup.
+        Me.colAllowPIN.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.colAllowPIN.HeaderText = "Allow Entry of Badge ID"
         Me.colAllowPIN.Name = "colAllowPIN"
         Me.colAllowPIN.Resizable = System.Windows.Forms.DataGridViewTriState.[False]

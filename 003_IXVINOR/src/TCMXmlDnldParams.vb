@@ -154,7 +154,7 @@ Public Class TCMXmlDnldParams
                 ' Convert the string for use as key material
                 Dim keyMaterial As Byte() = Encoding.ASCII.GetBytes(strToEncode)
                 ' set the initialization vector
-                Dim InitVector As Byte() = Aes.Create.IV
+                Dim InitVector As Byte() = System.Security.Cryptography.Aes.Create.IV
                 Dim res As Byte() = TCMXmlDnldParams.EncryptStringToBytes(Me.Password.Value, keyMaterial, InitVector)
 
                 If Not res Is Nothing And res.Length > 0 Then
@@ -256,7 +256,7 @@ Public Class TCMXmlDnldParams
         Dim encrypted() As Byte
         ' Create an Aes object
         ' with the specified key and IV.
-        Using AesCrypt As Aes = Aes.Create
+        Using AesCrypt As Aes = System.Security.Cryptography.Aes.Create
             AesCrypt.Mode = CipherMode.ECB
             AesCrypt.Key = Key
             AesCrypt.IV = IV
@@ -304,7 +304,7 @@ Public Class TCMXmlDnldParams
         ' Declare the string used to hold  the decrypted text.
         Dim plaintext As String = Nothing
         ' Create an Aes object with the specified key and IV.
-        Using aesCrypt As Aes = Aes.Create()
+        Using aesCrypt As Aes = System.Security.Cryptography.Aes.Create()
             aesCrypt.Mode = CipherMode.ECB
             aesCrypt.Key = Key
             aesCrypt.IV = IV

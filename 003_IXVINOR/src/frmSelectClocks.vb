@@ -27,7 +27,7 @@ Public Class frmSelectClocks
 
         Me.Close()
         ' Only OK continues the send; Cancel just closes.
-        MainForm.finishADPSend()
+        MainForm.finishPRIRORIOSend()
 
     End Sub
 

@@ -2310,9 +2310,10 @@ namespace GALVEFEN.AEEngine
 
                 using (FileStream fs = File.Open(fileName, (writeLoc == 0) ? FileMode.Create : FileMode.OpenOrCreate, FileAccess.Write))
                 {
-                    // writeLoc is an offset into data, not into the file. Each chunk is written at
-                    // the start of the file stream.
-                    fs.Write(data, writeLoc, nBytes);
+                    // writeLoc is the chunk's offset in the file, so chunks sent with growing
+                    // offsets build the file up.
+                    fs.Seek(writeLoc, SeekOrigin.Begin);
+                    fs.Write(data, 0, nBytes);
                 }
 
                 return nBytes;

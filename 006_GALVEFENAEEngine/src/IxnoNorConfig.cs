@@ -16,6 +16,8 @@ namespace GALVEFEN.AEEngine
     /// read or write clears it.
     /// </summary>
     [DataContract]
+    [KnownType(typeof(IxnoNorEnetConfig))]
+    [KnownType(typeof(IxnoNorSerialConfig))]
     public class IxnoNorConfig : IAEEngineConfig
     {
         ///////////////////////////////

@@ -927,6 +927,9 @@ namespace GALVEFEN.AEEngine
 						}
 					}
 					
+					// The identified clock goes into the clock database (the delayed update above)
+					AESQLiteClockDB.UpdateClock(this.Configuration.ApplicationDBFile, clock);
+
 					// Process the unprocessed data
 					if (ProcessConnectData ( clock,tempDataFile) < 0)
 					{

@@ -523,6 +523,7 @@ namespace GALVEFEN.AEEngine
 						}
 
 						//save the new clock to the database
+						AESQLiteClockDB.UpdateClock(Configuration.ApplicationDBFile, clk);
 						if (ProcessConnectData(clk, termDataFile) < 0)
 						{
 							WriteLog(AELogLevel.WARNING, string.Format("An error occurred processing connection data for terminal " + clk.ClockName + "."));

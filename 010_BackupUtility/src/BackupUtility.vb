@@ -11,13 +11,13 @@ Public Class BackupUtility
     Dim sfdDestination As New System.Windows.Forms.SaveFileDialog 'Save dialog for destination directory
     ''' <summary>
     ''' StartupPath has no trailing backslash, so the relative paths below begin with one: "C:\App"
-    ''' &amp; "\files\Archive\DB\" gives "C:\App\files\Archive\DB\".
+    ''' &amp; "\Files\archive\DB\" gives "C:\App\Files\archive\DB\".
     ''' </summary>
     Public AppPath As String = Application.StartupPath  'Get installation dir.
     Public filePath As String = ""  'Initialize file path
-    Public dbPath As String = "\files\Archive\DB\"  'Database files are stored in this directory, below the application directory
-    Public punchPath As String = "\files\Archive\RawPunch\" 'Punch files are stored in this directroy, off of the app dir
-    Public adpPath As String = "\files\Archive\ToADP\"  'ADP files are stored in this dir cwhich is off the app dir.
+    Public dbPath As String = "\Files\archive\DB\"  'Database files are stored in this directory, below the application directory
+    Public punchPath As String = "\Files\archive\RawPunch\" 'Punch files are stored in this directroy, off of the app dir
+    Public adpPath As String = "\Files\archive\ToPRIRORIO\"  'ADP files are stored in this dir cwhich is off the app dir.
 
     Public dbFilter As String = "Database Files(*.db3)|*.db3|All Files(*.*)|*.*"    'Filter to display database file types in file dialogs
     Public punchFilter As String = "Punch Files(*.dat)|*.dat|All Files(*.*)|*.*"    'Filter to display Punch Files in file dialogs

@@ -14,8 +14,8 @@ Public Class BackupUtilityTests
 
     Public Sub New()
         form.AppPath = Path.Combine(root, "app")
-        For Each folder In {"DB", "RawPunch", "ToADP"}
-            Directory.CreateDirectory(Path.Combine(form.AppPath, "files", "Archive", folder))
+        For Each folder In {form.dbPath, form.punchPath, form.adpPath}
+            Directory.CreateDirectory(form.AppPath & folder)
         Next
         form.Show()
     End Sub
@@ -26,8 +26,9 @@ Public Class BackupUtilityTests
         Directory.Delete(root, True)
     End Sub
 
-    Private Function Archive(name As String, file As String, Optional written As Date = Nothing) As String
-        Dim p = Path.Combine(form.AppPath, "files", "Archive", name, file)
+    ' Puts a file in one of the form's archive folders (paths with backslashes, as the form builds them).
+    Private Function Archive(folder As String, file As String, Optional written As Date = Nothing) As String
+        Dim p = form.AppPath & folder & file
         IO.File.WriteAllText(p, file)
         If written <> Nothing Then IO.File.SetLastWriteTime(p, written)
         Return p
@@ -68,7 +69,7 @@ Public Class BackupUtilityTests
 
     <Fact>
     Public Sub Backup_MovesChosenArchiveFilesToChosenFolder()
-        Dim a = Archive("DB", "a.db3"), b = Archive("DB", "b.db3"), c = Archive("DB", "c.db3")
+        Dim a = Archive(form.dbPath, "a.db3"), b = Archive(form.dbPath, "b.db3"), c = Archive(form.dbPath, "c.db3")
         Dim dest = Directory.CreateDirectory(Path.Combine(root, "dest")).FullName
 
         Ctl(Of RadioButton)("rdoDataBaseFiles").Checked = True
@@ -85,7 +86,7 @@ Public Class BackupUtilityTests
 
     <Fact>
     Public Sub Backup_NothingChosen_ChangesNothing()
-        Dim a = Archive("RawPunch", "a.dat")
+        Dim a = Archive(form.punchPath, "a.dat")
         Ctl(Of RadioButton)("rdoPunchFiles").Checked = True
         Click("btnSelectFiles", Sub(d) Press(d, "Cancel"))
         Assert.Null(form.filesToMove)
@@ -100,9 +101,9 @@ Public Class BackupUtilityTests
     <Fact>
     Public Sub Purge_Yes_DeletesOlderFilesOfCheckedArchivesOnly()
         Dim cutoff = Date.Now.AddDays(-10)
-        Dim oldDb = Archive("DB", "old.db3", cutoff.AddDays(-5)), newDb = Archive("DB", "new.db3", cutoff.AddDays(5))
-        Dim oldPunch = Archive("RawPunch", "old.dat", cutoff.AddDays(-5))
-        Dim oldAdp = Archive("ToADP", "old.adp", cutoff.AddDays(-5))
+        Dim oldDb = Archive(form.dbPath, "old.db3", cutoff.AddDays(-5)), newDb = Archive(form.dbPath, "new.db3", cutoff.AddDays(5))
+        Dim oldPunch = Archive(form.punchPath, "old.dat", cutoff.AddDays(-5))
+        Dim oldAdp = Archive(form.adpPath, "old.adp", cutoff.AddDays(-5))
 
         Ctl(Of CheckBox)("ckbDataBase").Checked = True
         Ctl(Of CheckBox)("ckbPunch").Checked = True
@@ -116,7 +117,7 @@ Public Class BackupUtilityTests
 
     <Fact>
     Public Sub Purge_NothingCheckedOrNo_DeletesNothing()
-        Dim oldAdp = Archive("ToADP", "old.adp", Date.Now.AddDays(-20))
+        Dim oldAdp = Archive(form.adpPath, "old.adp", Date.Now.AddDays(-20))
         Ctl(Of DateTimePicker)("dtpPurgeFiles").Value = Date.Now.AddDays(-10)
         Click("btnPurgeOK", Sub(d) Press(d, "OK"))
         Ctl(Of CheckBox)("ckbADP").Checked = True

@@ -34,7 +34,7 @@ Public Class TCMMonitorSchedTask
         ' one tick and On for three, a 2-second cycle.
         Static num As Integer = 0
         Dim numOfBlinks As Integer = 3
-        Dim path As String = Application.StartupPath & "\files"
+        Dim path As String = Application.StartupPath & "\Files"
 
         If num = 0 Then
             SchedCommErrNotifyIcon.Icon = New Icon(path & "\CommProblemOff.ico")
@@ -52,7 +52,8 @@ Public Class TCMMonitorSchedTask
         ' Static keeps the Notepad started here so a later click can bring its window forward.
         Static notePadProc As Process = Nothing
         If IsLogFileOpen(IXVINOR.General.schedLogFile) = False Then
-            notePadProc = System.Diagnostics.Process.Start("notepad.exe", IXVINOR.General.schedLogFile)
+            ' Quoted, so the path reaches Notepad whole (spaces, and backslashes under Mono).
+            notePadProc = System.Diagnostics.Process.Start("notepad.exe", """" & IXVINOR.General.schedLogFile & """")
         Else
             If notePadProc IsNot Nothing Then
                 AppActivate(notePadProc.MainWindowTitle)
@@ -83,14 +84,14 @@ Public Class TCMMonitorSchedTask
             curPid = tWorkingProcess.Id
 
             ' ProcessName carries no ".exe" extension.
-            If curPName = "ADP Time Collection Manager" Then
+            If curPName = IXVINOR.General.procNameTCM Then
                 isProcessRunning = 1
                 Exit For
             End If
         Next
 
         If isProcessRunning = 0 Then
-            System.Diagnostics.Process.Start("ADP Time Collection Manager.exe")
+            System.Diagnostics.Process.Start(IXVINOR.General.TCM_Executable)
         End If
 
     End Sub

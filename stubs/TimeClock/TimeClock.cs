@@ -2,13 +2,15 @@
 // the protocol the engine (006 IxnoNorEnet / IxnoNorSerial) speaks, framing every message itself:
 //   enet   - connects to the engine's listen port (the clock dials in), sends its identifying
 //            record, answers TWA/SR11/SR1K/SR00/SR1A/DISPCFG/TZR00/TR00, acknowledges time sets
-//            and download lines, and sends punches ('/' app addr GS data RS).
+//            and download lines, and sends punches (start app addr GS data RS; the
+//            start byte is 0x5C, the value the engine's ClockUCSDataRecord.nSLASH holds).
 //   serial - answers the poll/select line protocol on stdin/stdout (run it under socat with a pty
-//            linked to a /dev/ttyS* name): SOH ctrl addr STX '/' app addr GS data RS ETX lrc lrc EOT.
+//            linked to a /dev/ttyS* name): SOH ctrl addr STX 0x5C app addr GS data RS ETX lrc lrc EOT.
 // Usage: TimeClock.exe enet|serial key=value ... [@file with key=value lines]
 //   host port name serial os product aux mac tz app addr ctrl time(yyMMddHHmmss)
 //   punch=TEXT (repeatable, '|' stands for RS): sent on TWA (enet) or on polls (serial)
-//   live=TEXT (repeatable, enet): sent once identified, one at a time, each awaiting its ACK
+//   live=TEXT (repeatable, enet): sent delay=MS (default 500) after it is identified, one at a
+//            time, each awaiting its ACK
 //   punches=FILE (one punch a line), keepalive=SECONDS (enet), stay=SECONDS (enet; 0 = until closed)
 // Everything received and done is logged to stderr, one line each.
 using System;
@@ -22,7 +24,7 @@ namespace TimeClock
 {
     class Program
     {
-        const byte SOH = 1, STX = 2, ETX = 3, EOT = 4, ENQ = 5, ACK = 6, NAK = 0x15, GS = 0x1D, RS = 0x1E;
+        const byte SLASH = 0x5C, SOH = 1, STX = 2, ETX = 3, EOT = 4, ENQ = 5, ACK = 6, NAK = 0x15, GS = 0x1D, RS = 0x1E;
         static readonly Dictionary<string, string> Opt = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
         static readonly List<string> Punches = new List<string>(), Live = new List<string>();
         static TimeSpan clockOffset = TimeSpan.Zero;   // clock time = host time + offset
@@ -90,10 +92,10 @@ namespace TimeClock
         static byte App { get { return (byte)O("app", "A")[0]; } }
         static byte Addr { get { return (byte)int.Parse(O("addr", "33")); } }
 
-        // '/' app addr GS data RS
+        // 0x5C app addr GS data RS
         static void SendEnet(string data)
         {
-            var b = new List<byte> { (byte)'/', App, Addr, GS };
+            var b = new List<byte> { SLASH, App, Addr, GS };
             b.AddRange(A(data));
             if (b[b.Count - 1] != RS) b.Add(RS);
             byte[] f = b.ToArray();
@@ -120,14 +122,8 @@ namespace TimeClock
             reader.Start();
             if (Live.Count > 0 && identified.WaitOne(120000))
             {
-                Thread.Sleep(500);
-                foreach (string p in Live)
-                {
-                    int before = acks;
-                    SendEnet(p);
-                    for (int i = 0; i < 300 && acks == before && reader.IsAlive; i++) Thread.Sleep(100);
-                    Log(acks > before ? "punch acknowledged" : "punch not acknowledged");
-                }
+                Thread.Sleep(int.Parse(O("delay", "500")));
+                foreach (string p in Live) SendPunch(p, 30000);
             }
             DateTime end = DateTime.Now.AddSeconds(stay);
             while (reader.IsAlive && (stay == 0 || DateTime.Now < end))
@@ -150,12 +146,12 @@ namespace TimeClock
                 while ((n = net.Read(rd, 0, rd.Length)) > 0)
                 {
                     for (int i = 0; i < n; i++) buf.Add(rd[i]);
-                    // frames run from '/' to RS (EOT may follow); a new frame starts at a '/' after RS/EOT
+                    // frames run from the start byte to RS (EOT may follow); a new frame starts at a start byte after RS/EOT
                     while (true)
                     {
                         int end = -1;
                         for (int i = 1; i < buf.Count; i++)
-                            if (buf[i] == '/' && (buf[i - 1] == RS || buf[i - 1] == EOT)) { end = i; break; }
+                            if (buf[i] == SLASH && (buf[i - 1] == RS || buf[i - 1] == EOT)) { end = i; break; }
                         if (end < 0 && buf.Count > 0 && (buf[buf.Count - 1] == RS || buf[buf.Count - 1] == EOT)) end = buf.Count;
                         if (end < 0) break;
                         byte[] f = buf.GetRange(0, end).ToArray();
@@ -169,23 +165,28 @@ namespace TimeClock
             Log("connection closed by engine");
         }
 
+        // Sends a punch and waits for the engine's ACK.
+        static bool SendPunch(string p, int timeout)
+        {
+            int before = acks;
+            SendEnet(p);
+            for (int i = 0; i < timeout / 50 && acks == before; i++) Thread.Sleep(50);
+            Log((acks > before ? "punch acknowledged: " : "punch not acknowledged: ") + p.Replace((char)RS, '|'));
+            return acks > before;
+        }
+
         // TWA: hand over the stored punches, each acknowledged, then NAK ends the answer
         static void SendStored()
         {
             foreach (string p in Punches.ToArray())
-            {
-                int before = acks;
-                SendEnet(p);
-                for (int i = 0; i < 100 && acks == before; i++) Thread.Sleep(50);
-                if (acks > before) Punches.Remove(p);
-            }
+                if (SendPunch(p, 5000)) Punches.Remove(p);
             SendEnet(" GALVEFEN NAK");
         }
 
         static void OnEnetFrame(byte[] f, ManualResetEvent identified)
         {
             Log("received " + Show(f, f.Length));
-            if (f.Length < 5 || f[0] != '/' || f[3] != GS) return;
+            if (f.Length < 5 || f[0] != SLASH || f[3] != GS) return;
             int len = Array.IndexOf(f, RS, 4);
             string data = Encoding.ASCII.GetString(f, 4, (len < 0 ? f.Length : len) - 4);
             if (data.StartsWith(" "))
@@ -215,10 +216,10 @@ namespace TimeClock
             Log("sent " + Show(f, f.Length));
         }
 
-        // SOH ctrl addr STX '/' app addr GS data RS ETX lrc1 lrc2 EOT; LRC = XOR of SOH..ETX, nibbles | 0x30
+        // SOH ctrl addr STX 0x5C app addr GS data RS ETX lrc1 lrc2 EOT; LRC = XOR of SOH..ETX, nibbles | 0x30
         static byte[] SerialFrame(string data)
         {
-            var b = new List<byte> { SOH, Ctrl, Addr, STX, (byte)'/', App, Addr, GS };
+            var b = new List<byte> { SOH, Ctrl, Addr, STX, SLASH, App, Addr, GS };
             b.AddRange(A(data));
             if (b[b.Count - 1] != RS) b.Add(RS);
             b.Add(ETX);

@@ -24,15 +24,18 @@ Namespace GalveLor
         <OperationContract(), ServiceKnownType(GetType(IxnoNorEnetConfig)), ServiceKnownType(GetType(IxnoNorSerialConfig))>
         Function SetEngineConfiguration(ByVal engineID As String, ByVal cfg As IxnoNorConfig) As Integer
 
-        ' The service declares the interface IAEClockDataStorage; its one concrete type is known.
-        <OperationContract(), ServiceKnownType(GetType(IxnoNorClockFileStorage))>
-        Function GetEngineStorageConfiguration(ByVal engineID As String) As Object
+        ' The service declares the interface IAEClockDataStorage and sends its one concrete type.
+        <OperationContract()>
+        Function GetEngineStorageConfiguration(ByVal engineID As String) As IxnoNorClockFileStorage
 
         <OperationContract()>
         Function GetEngineClocksInfo(ByVal engineID As String, ByVal clockIDs As String()) As ClockInfo()
 
         <OperationContract()>
         Function GetEngineClockDetails(ByVal engineID As String, ByVal clockIDs As String()) As ClockDetails()
+
+        <OperationContract()>
+        Function AddEngineClock(ByVal engineID As String, ByVal details As ClockDetails) As Boolean
 
         <OperationContract()>
         Function SetEngineClockDetails(ByVal engineID As String, ByVal details As ClockDetails) As Boolean
@@ -62,7 +65,7 @@ Namespace GalveLor
             Return Channel.SetEngineConfiguration(engineID, cfg)
         End Function
 
-        Public Function GetEngineStorageConfiguration(ByVal engineID As String) As Object Implements IIxnoNor.GetEngineStorageConfiguration
+        Public Function GetEngineStorageConfiguration(ByVal engineID As String) As IxnoNorClockFileStorage Implements IIxnoNor.GetEngineStorageConfiguration
             Return Channel.GetEngineStorageConfiguration(engineID)
         End Function
 
@@ -72,6 +75,10 @@ Namespace GalveLor
 
         Public Function GetEngineClockDetails(ByVal engineID As String, ByVal clockIDs As String()) As ClockDetails() Implements IIxnoNor.GetEngineClockDetails
             Return Channel.GetEngineClockDetails(engineID, clockIDs)
+        End Function
+
+        Public Function AddEngineClock(ByVal engineID As String, ByVal details As ClockDetails) As Boolean Implements IIxnoNor.AddEngineClock
+            Return Channel.AddEngineClock(engineID, details)
         End Function
 
         Public Function SetEngineClockDetails(ByVal engineID As String, ByVal details As ClockDetails) As Boolean Implements IIxnoNor.SetEngineClockDetails
