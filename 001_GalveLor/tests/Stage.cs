@@ -24,15 +24,20 @@ namespace GalveLor.Tests
         readonly StringBuilder output = new StringBuilder();
 
         // Ports: port, port+1, port+2 for the three endpoints, port+4 for SMTP.
-        public Stage(string name, int port, bool notifications, params string[] engines)
+        public Stage(string name, int port)
         {
             basePort = port;
             Dir = Path.Combine(Path.GetTempPath(), "galvelor-test-" + name);
             if (Directory.Exists(Dir)) Directory.Delete(Dir, true);
             Directory.CreateDirectory(Dir);
+            ConfigFile = Path.Combine(Dir, "GalveLor.exe.config");
+            MailDir = Path.Combine(Dir, "mail");
+        }
+
+        public Stage(string name, int port, bool notifications, params string[] engines) : this(name, port)
+        {
             foreach (string f in Directory.GetFiles(Bin).Where(f => f.EndsWith(".dll") || f.EndsWith(".dll.config") || Path.GetFileName(f).StartsWith("GalveLor")))
                 File.Copy(f, Path.Combine(Dir, Path.GetFileName(f)));
-            ConfigFile = Path.Combine(Dir, "GalveLor.exe.config");
             XDocument cfg = XDocument.Load(ConfigFile);
             int n = 0;
             foreach (XElement ep in cfg.Descendants("endpoint"))
@@ -47,10 +52,13 @@ namespace GalveLor.Tests
                 if (key == "Recipients") add.SetAttributeValue("value", "ops@example.com");
             }
             cfg.Save(ConfigFile);
-            File.WriteAllText(Path.Combine(Dir, "GalveLor.xml"),
-                "<?xml version=\"1.0\" encoding=\"utf-8\"?>\n<GalveLorConfig FormatVersion=\"1\">\n<EngineConfigurations>\n" +
+            WriteEngines(Path.Combine(Dir, "GalveLor.xml"), engines);
+        }
+
+        public void WriteEngines(string file, params string[] engines)
+        {
+            File.WriteAllText(file, "<?xml version=\"1.0\" encoding=\"utf-8\"?>\n<GalveLorConfig FormatVersion=\"1\">\n<EngineConfigurations>\n" +
                 string.Concat(engines).Replace("{DIR}", Dir) + "</EngineConfigurations>\n</GalveLorConfig>\n");
-            MailDir = Path.Combine(Dir, "mail");
         }
 
         /// <summary>One engine's entry of GalveLor.xml, its folders under the run folder

@@ -1,39 +1,54 @@
 ''' <summary>
-''' The engine settings over WCF, against the GalveLor service started from the output folder
-''' (bin/, the parent of bin/tests) under mono-service, the way it runs as a service here.
+''' The GalveLor service started from the output folder (bin/, the parent of bin/tests) under
+''' mono-service, the way it runs as a service here; stopped (SIGTERM) when the tests are done.
 ''' </summary>
-<Collection("Program folder")>
-Public Class EngineSettingsTests
+Public Class GalveLorService
     Implements IDisposable
 
     Private ReadOnly lockFile As String = Path.Combine(Path.GetTempPath(), "IXVINOR.Tests.GalveLor.lock")
-    Private service As Process
+    Friend ReadOnly Process As Process
 
     Public Sub New()
         Dim binDir = Path.GetDirectoryName(AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c))
         File.Delete(lockFile)
-        service = Process.Start(New ProcessStartInfo("mono-service", "-l:" & lockFile & " --no-daemon GalveLor.exe") With {
-                                .WorkingDirectory = binDir, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        Process = Process.Start(New ProcessStartInfo("mono-service", "-l:" & lockFile & " --no-daemon GalveLor.exe") With {
+                                .WorkingDirectory = binDir, .UseShellExecute = False})
         ' The -noservice switch of the program: ServiceController cannot see services here.
         General.CheckAEServiceRunning = False
-        Dim waitUntil = DateTime.Now.AddSeconds(60)
-        While General.GetIxnoNorEngines() Is Nothing And DateTime.Now < waitUntil
+        Dim waitUntil = DateTime.Now.AddSeconds(90)
+        While Not (General.IsIxnoNorRunning(General.strEthernetEngineName) And General.IsIxnoNorRunning(General.strSerialEngineName)) _
+              And DateTime.Now < waitUntil And Not Process.HasExited
             Threading.Thread.Sleep(1000)
         End While
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        ' SIGTERM lets mono-service stop the service (OnStop); kill it if it does not go.
-        Process.Start("kill", service.Id.ToString).WaitForExit()
-        If Not service.WaitForExit(30000) Then service.Kill()
+        If Not Process.HasExited Then
+            Process.Start("kill", Process.Id.ToString).WaitForExit()
+            If Not Process.WaitForExit(30000) Then Process.Kill()
+        End If
         File.Delete(lockFile)
         DatabaseTests.Cleanup()
+    End Sub
+End Class
+
+''' <summary>
+''' The engine settings over WCF, against the real service.
+''' </summary>
+<Collection("Program folder")>
+Public Class EngineSettingsTests
+    Implements IClassFixture(Of GalveLorService)
+
+    Private ReadOnly service As GalveLorService
+
+    Public Sub New(service As GalveLorService)
+        Me.service = service
     End Sub
 
     <Fact>
     Public Sub TheEngineSettings_AreReadFromAndWrittenToTheService()
+        Assert.False(service.Process.HasExited, "GalveLor did not start")
         Assert.Equal(1, General.InitMySettings())
-        If Not General.AESInstalled Then Console.WriteLine(File.ReadAllText(General.logFile))
         Assert.True(General.AEEInstalled)
         Assert.True(General.AESInstalled)
         Assert.False(String.IsNullOrEmpty(General.etherEngineConfig.ScriptPath))

@@ -31,7 +31,10 @@ namespace GALVEFEN.AEClocks
         [EnumMember] Paused = 6, STATUS_PAUSED = Paused,
         [EnumMember] Disabled = 7, STATUS_DISABLED = Disabled,
         [EnumMember] NotOperational = 8, NOT_OPERATIONAL = NotOperational,
-        [EnumMember] Error = 9, ERROR = Error, STATUS_ERROR = Error,
+        [EnumMember] Error = 9, ERROR = Error,
+        // AEClock.IsRunning counts it as busy; the engines' ERROR (no answer, offline) must not
+        // be, or an offline clock could never take its reconnect channel.
+        STATUS_ERROR = 10,
     }
 
     /// <summary>AutoReset clears a clock's last error before each run; ManualReset keeps it.</summary>

@@ -38,7 +38,8 @@ public class EngineTests : IDisposable
     {
         foreach (IxnoNor e in m_engines)
         {
-            e.Shutdown();
+            // A serial engine's shutdown can outlast Shutdown while a port scan finishes.
+            for (int i = 0; !e.Shutdown() && i < 6 && e.EngineState != EngineStateType.STOPPED; i++) Thread.Sleep(5000);
             Registry.LocalMachine.DeleteSubKeyTree(IxnoNor.ATSAERegKey + "\\" + e.EngineName, false);
         }
         foreach (Action a in m_cleanup) a();
@@ -213,10 +214,10 @@ public class EngineTests : IDisposable
     public void ScriptsAndCommandsReachTheClock()
     {
         IxnoNorEnet e = StartEnet();
-        Clock c = EnetClock(e, "GATE", "live=" + Punch2, "delay=4000");
+        Clock c = EnetClock(e, "GATE", "live=" + Punch2, "delay=3000");
         AEClock clk = WaitForClock(e, "GATE");
         File.WriteAllText(Path.Combine(e.Configuration.DownloadPath, "setup.dld"), "PRG01 LINE ONE\r\nPRG02 LINE TWO\r\n");
-        File.WriteAllText(Path.Combine(e.Configuration.ScriptPath, "GATE-1.sld"), "-l gate_script.dat\r\n-t 1 2\r\n-d setup.dld\r\n-w 3000\r\n");
+        File.WriteAllText(Path.Combine(e.Configuration.ScriptPath, "GATE-1.sld"), "-l gate_script.dat\r\n-t 1 2\r\n-d setup.dld\r\n-w 2\r\n");
 
         WaitFor(() => c.Log.Contains("command PRG02 LINE TWO"), 20000, "script run");
         Assert.Contains("command PRG01 LINE ONE", c.Log);

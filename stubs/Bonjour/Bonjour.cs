@@ -1,6 +1,6 @@
 // Stand-in for the Bonjour SDK COM interop (namespace Bonjour, Interop.Bonjour.dll), which is
 // Windows-only. Only the members 008 ZConfigService calls. Nothing is sent onto the network:
-// a registration is recorded in this process and answered through the event manager.
+// Register answers through the event manager (ServiceRegistered with the full service name).
 namespace Bonjour
 {
     using System;
@@ -36,22 +36,22 @@ namespace Bonjour
 
     public class DNSSDService
     {
-        public string FullName { get; private set; }
-        public ushort Port { get; private set; }
-        public TXTRecord Record { get; private set; }
-        public bool Stopped { get; private set; }
+        private bool m_stopped;
 
         public DNSSDService Register(DNSSDFlags flags, uint ifIndex, string name, string regType, string domain, string host, ushort port, TXTRecord record, DNSSDEventManager eventManager)
         {
             string dom = string.IsNullOrEmpty(domain) ? "local." : domain;
-            DNSSDService reg = new DNSSDService { FullName = name + "." + regType + "." + dom, Port = port, Record = record };
-            eventManager?.RaiseServiceRegistered(reg, flags, reg.FullName, regType, dom);
+            DNSSDService reg = new DNSSDService();
+            if (eventManager != null)
+            {
+                eventManager.RaiseServiceRegistered(reg, flags, name + "." + regType + "." + dom, regType, dom);
+            }
             return reg;
         }
 
         public void Stop()
         {
-            Stopped = true;
+            m_stopped = true;
         }
     }
 }
