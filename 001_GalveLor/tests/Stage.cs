@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Net.Sockets;
 using System.ServiceModel;
+using System.ServiceModel.Channels;
 using System.Text;
 using System.Threading;
 using System.Xml.Linq;
@@ -132,16 +133,20 @@ namespace GalveLor.Tests
                 .Single(e => e.Attribute("contract").Value == "GalveLor." + contract).Attribute("address").Value;
         }
 
+        // The config's binding: binary messages over TCP.
+        static Binding Tcp()
+        {
+            return new CustomBinding(new BinaryMessageEncodingBindingElement(), new TcpTransportBindingElement()) { SendTimeout = TimeSpan.FromSeconds(30) };
+        }
+
         public T Client<T>(string contract)
         {
-            var b = new NetTcpBinding(SecurityMode.None) { SendTimeout = TimeSpan.FromSeconds(30) };
-            return new ChannelFactory<T>(b, Address(contract)).CreateChannel();
+            return new ChannelFactory<T>(Tcp(), Address(contract)).CreateChannel();
         }
 
         public T Duplex<T>(object callback, string contract)
         {
-            var b = new NetTcpBinding(SecurityMode.None) { SendTimeout = TimeSpan.FromSeconds(30) };
-            return new DuplexChannelFactory<T>(new InstanceContext(callback), b, Address(contract)).CreateChannel();
+            return new DuplexChannelFactory<T>(new InstanceContext(callback), Tcp(), Address(contract)).CreateChannel();
         }
 
         public static bool Listening(int port)

@@ -140,11 +140,10 @@ Partial Public Module General
 
     Function RegisterPRIRORIO() As Long
         Dim fileup As PRIRORIOFileUp.HttpFile
-        Dim uidFileUp As New Guid("A7801E8C-CBA8-4CB0-8F5E-F80ADDFE18FE")
 
-        ' The COM object is created outside the Try, so a failure to create it reaches the caller
+        ' The FileUp object is created outside the Try, so a failure to create it reaches the caller
         ' instead of returning -1.
-        fileup = Activator.CreateInstance(Type.GetTypeFromCLSID(uidFileUp))
+        fileup = CreateObject("PRIRORIOFileUp.HttpFile")
 
         Try
             ' The machine name is what gets registered. The raw return code is passed back to the

@@ -6,8 +6,6 @@ Imports System.ServiceProcess
 Imports System.Data.SQLite
 Partial Public Module General
 
-    Public strArchiveToADP As String
-
     ''' <summary>
     ''' Returns 0 when every step worked and -1 otherwise. Most failures are reported and collection
     ''' continues. Only a stopped service, a missing moved file or an exception return early.
@@ -728,7 +726,7 @@ Partial Public Module General
                     sentTime = DateTime.Now
                     sentFileName = String.Empty
                     sentFileName = Path.GetFileName(ToADPDir)
-                    File.Move(ToADPDir, Application.StartupPath & strArchiveToADP & "ADP" & sentTime.ToString("ddMMMyyHHmmss") & "_" & sentFileName)
+                    File.Move(ToADPDir, Application.StartupPath & strArchiveToPRIRORIO & "ADP" & sentTime.ToString("ddMMMyyHHmmss") & "_" & sentFileName)
                     sentTime = Nothing
 
                     ' The comm error flag is cleared after any successful upload, even when

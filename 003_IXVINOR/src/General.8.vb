@@ -472,10 +472,8 @@ Partial Public Module General
         Dim errStatus As Long
         Dim myFileUp As HttpFile
 
-        ' The FileUp component is created from its COM class ID rather than by type name.
-        Dim clsid As New Guid("{A7801E8C-CBA8-4CB0-8F5E-F80ADDFE18FE}")
-        Dim typ As Type = Type.GetTypeFromCLSID(clsid)
-        myFileUp = Activator.CreateInstance(typ)
+        ' The FileUp component is created by its ProgId.
+        myFileUp = CreateObject("PRIRORIOFileUp.HttpFile")
 
         errStatus = myFileUp.UnRegister(Environment.MachineName)
 
@@ -486,7 +484,7 @@ Partial Public Module General
         End If
         debugWTL(3, "FileUp UnRegistration Return Code = " & errStatus.ToString & ": " & GetFileUpStatusString(errStatus))
 
-        ' Release the CLSID object
+        ' Release the FileUp object
         myFileUp = Nothing
 
         Return errStatus

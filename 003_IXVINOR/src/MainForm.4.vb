@@ -14,7 +14,28 @@ Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' SendPRIRORIO returns 0 on success; only then are the mail-problem icon and the stored send
+    ''' Collect/Send: the clocks to send are picked in frmSelectClocks, one check box per clock
+    ''' (none picked sends every clock); its OK button goes on with finishPRIRORIOSend.
+    ''' </summary>
+    Private Sub btnCollectSend_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCollectSend.Click
+        Dim selectClocks As New frmSelectClocks
+        Dim comCheck As CheckBox
+
+        GetClockDBList()
+        For Each clockName As String In ClockDBName
+            comCheck = New CheckBox
+            comCheck.Name = clockName
+            comCheck.Text = clockName
+            comCheck.AutoSize = True
+            comCheck.Location = New Point(10, 10 + 25 * selectClocks.pnlClockList.Controls.Count)
+            AddHandler comCheck.Click, AddressOf selectClocks.comCheckBox_click
+            selectClocks.pnlClockList.Controls.Add(comCheck)
+        Next
+        selectClocks.ShowDialog(Me)
+    End Sub
+
+    ''' <summary>
+    ''' SendADP returns 0 on success; only then are the mail-problem icon and the stored send
     ''' error cleared. Any other value leaves both set and shows one generic error, with the detail
     ''' in the log.
     ''' </summary>
@@ -30,7 +51,7 @@ Partial Public Class MainForm
             If retValSend = 0 Then
                 NotifyIconCommProblem.Visible = False ' turn off email icon
                 SetCommErrorFlag(False) 'Reset last send error, if any
-                ' The flag filled by SendPRIRORIO picks between the confirmation-number message
+                ' The flag filled by SendADP picks between the confirmation-number message
                 ' and the no-punches message.
                 If noPunches Then
                     MessageBox.Show("Punch transmit successful. Confirmation number = " & myConf)

@@ -49,6 +49,7 @@ Public Class EngineSettingsTests
     Public Sub TheEngineSettings_AreReadFromAndWrittenToTheService()
         Assert.False(service.Process.HasExited, "GalveLor did not start")
         Assert.Equal(1, General.InitMySettings())
+        Console.WriteLine("LOG:" & File.ReadAllText(General.logFile) & " running=" & General.IsGalveLorRunning(False) & " check=" & General.CheckAEServiceRunning & " engines=" & (General.GetIxnoNorEngines() IsNot Nothing) & " exited=" & service.Process.HasExited)
         Assert.True(General.AEEInstalled)
         Assert.True(General.AESInstalled)
         Assert.False(String.IsNullOrEmpty(General.etherEngineConfig.ScriptPath))

@@ -191,6 +191,8 @@ public class EngineTests : IDisposable
         Clock stranger = Run("mono", "\"" + TimeClockExe + "\" enet port=" + Port(known) + " name=DESK mac=001122334466 serial=X os=1");
         WaitFor(() => stranger.Proc.HasExited, 20000, "unknown clock to be dropped");
         Assert.DoesNotContain("GALVEFEN TWY", stranger.Log);
+        // The known clock, never heard from, is marked offline first; it still takes its new connection.
+        WaitFor(() => known.FindClockByName("DESK").Status == ClockStatus.ERROR, 5000, "offline mark");
         Run("mono", "\"" + TimeClockExe + "\" enet port=" + Port(known) + " name=DESK mac=001122334455 serial=X os=1 aux=A");
         WaitFor(() => known.FindClockByName("DESK").Status == ClockStatus.IDLE, 20000, "known clock");
         Assert.Equal("X", known.GetEngineClockDetails("DESK").SerialNumber);
@@ -333,6 +335,7 @@ public class EngineTests : IDisposable
         WaitFor(() => e.FindClockByName("GALVEFEN3344AB") != null, 90000, "serial clock");
         ClockDetails d = e.GetEngineClockDetails("GALVEFEN3344AB");
         Assert.Equal("SN-S1|4.1|00:11:22:33:44:AB|" + dev, d.SerialNumber + "|" + d.OSVersion + "|" + d.MAC + "|" + d.ConnectionInfo);
+        Assert.Equal("SN-S1", Sql(AppDb, "SELECT SerialNumber FROM Clocks WHERE ClockID='" + d.ClockID + "'"));
 
         File.WriteAllText(Path.Combine(e.Configuration.ScriptPath, "GALVEFEN3344AB.sld"), "-p 1\r\n");
         WaitFor(() => DataFile(e, "GALVEFEN3344AB").Contains(Rec(Punch2)), 30000, "polled punches");

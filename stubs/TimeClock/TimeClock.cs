@@ -120,7 +120,8 @@ namespace TimeClock
             int stay = int.Parse(O("stay", "0")), keep = int.Parse(O("keepalive", "0"));
             var reader = new Thread(() => ReadEnet(identified)) { IsBackground = true };
             reader.Start();
-            if (Live.Count > 0 && identified.WaitOne(120000))
+            while (Live.Count > 0 && reader.IsAlive && !identified.WaitOne(200)) { }
+            if (Live.Count > 0 && identified.WaitOne(0))
             {
                 Thread.Sleep(int.Parse(O("delay", "500")));
                 foreach (string p in Live) SendPunch(p, 30000);
