@@ -138,6 +138,7 @@ namespace GalveLor.Tests
                 foreach (IxnoNor e in IxnoNor.Engines.Skip(before).ToArray())
                     IxnoNor.Engines.Remove(e);
                 File.Delete(svc.ConfigFilePath);
+                if (Directory.Exists(IxnoNor.ATSAEAppDir)) Directory.Delete(IxnoNor.ATSAEAppDir, true);
             }
         }
     }

@@ -49,22 +49,25 @@ Public Class EngineSettingsTests
     Public Sub TheEngineSettings_AreReadFromAndWrittenToTheService()
         Assert.False(service.Process.HasExited, "GalveLor did not start")
         Assert.Equal(1, General.InitMySettings())
-        Console.WriteLine("LOG:" & File.ReadAllText(General.logFile) & " running=" & General.IsGalveLorRunning(False) & " check=" & General.CheckAEServiceRunning & " engines=" & (General.GetIxnoNorEngines() IsNot Nothing) & " exited=" & service.Process.HasExited)
-        Assert.True(General.AEEInstalled)
-        Assert.True(General.AESInstalled)
+        Assert.True(General.AEEInstalled, "Ethernet engine")
+        Assert.True(General.AESInstalled, "Serial engine")
         Assert.False(String.IsNullOrEmpty(General.etherEngineConfig.ScriptPath))
         Assert.False(String.IsNullOrEmpty(General.etherEngineStorage.DataDirectory))
         Assert.False(String.IsNullOrEmpty(General.serialEngineConfig.ModemScriptPath))
 
         Dim cfg = General.GetIxnoNorConfiguration(1)
         Dim oldDesc = cfg.EngineDescription
+        cfg.EngineDescription = "Serial engine " & Guid.NewGuid.ToString("N")
+        ' A running engine keeps its settings; stopped, it takes them.
+        Assert.False(General.SetIxnoNorConfiguration(1, cfg))
+        Assert.True(General.StopIxnoNorEngine(General.strSerialEngineName))
         Try
-            cfg.EngineDescription = "Serial engine " & Guid.NewGuid.ToString("N")
             Assert.True(General.SetIxnoNorConfiguration(1, cfg))
             Assert.Equal(cfg.EngineDescription, General.GetIxnoNorConfiguration(1).EngineDescription)
         Finally
             cfg.EngineDescription = oldDesc
             General.SetIxnoNorConfiguration(1, cfg)
+            General.StartIxnoNorEngine(General.strSerialEngineName)
         End Try
     End Sub
 

@@ -198,7 +198,8 @@ namespace TimeClock
             }
             string full = Encoding.ASCII.GetString(f, 4, f.Length - 4).TrimEnd((char)EOT).TrimEnd((char)RS);
             string ans = Answer(full);
-            if (ans != null) SendEnet(ans);
+            // an answer is data the engine logs and acknowledges; the clock's own ACK then ends the command
+            if (ans != null) { SendEnet(ans); SendEnet(" GALVEFEN ACK"); }
             else { Log("command " + full.Replace((char)RS, '|')); SendEnet(" GALVEFEN ACK"); }
             if (full.StartsWith("TZR00")) identified.Set();
         }
