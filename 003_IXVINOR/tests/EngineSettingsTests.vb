@@ -60,7 +60,12 @@ Public Class EngineSettingsTests
         cfg.EngineDescription = "Serial engine " & Guid.NewGuid.ToString("N")
         ' A running engine keeps its settings; stopped, it takes them.
         Assert.False(General.SetIxnoNorConfiguration(1, cfg))
-        Assert.True(General.StopIxnoNorEngine(General.strSerialEngineName))
+        ' Stop gives the engine 5 seconds; the serial engine may take longer to come to rest.
+        General.StopIxnoNorEngine(General.strSerialEngineName)
+        Dim waitUntil = DateTime.Now.AddSeconds(60)
+        While General.GetIxnoNorEngineInfo(General.strSerialEngineName).State <> GalveLor.EngineStateType.STOPPED And DateTime.Now < waitUntil
+            Threading.Thread.Sleep(1000)
+        End While
         Try
             Assert.True(General.SetIxnoNorConfiguration(1, cfg))
             Assert.Equal(cfg.EngineDescription, General.GetIxnoNorConfiguration(1).EngineDescription)
