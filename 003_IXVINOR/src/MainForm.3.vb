@@ -10,7 +10,7 @@ Partial Public Class MainForm
 
 #Region "Published Events"
 
-    Protected Sub MainForm_CommProblem(ByVal Reason As String)
+    Protected Sub MainForm_CommProblem(ByVal Reason As String) Handles Me.CommProblem
     End Sub
 #End Region
 

@@ -200,7 +200,8 @@ Partial Public Class MainForm
                                 dtpCollDate.Text = (mycoll.ScheduleDate)
                             End If
                             If mycoll.ScheduleTime <> "" Then
-                                dtpCollTime.Text = (mycoll.ScheduleTime)
+                                ' Parsed as .NET's Text setter does; Mono's wants the long time pattern.
+                                dtpCollTime.Value = DateTime.Parse(mycoll.ScheduleTime)
                             End If
 
                             ' These boxes are only ever set here, never cleared, so any box

@@ -48,7 +48,7 @@ Public Class PayrollStage
             "<EngineName>Serial</EngineName><EngineConfigType>Serial</EngineConfigType><EngineEnabled>false</EngineEnabled></IxnoNorSerialConfig>" &
             "</EngineConfigurations></GalveLorConfig>" & vbLf)
 
-        service = Run("mono-service", "-l:" & Path.Combine(Dir, "svc.lock") & " -d:" & Dir & " GalveLor.exe")
+        service = Run("mono-service", "--no-daemon -l:" & Path.Combine(Dir, "svc.lock") & " -d:" & Dir & " GalveLor.exe")
         StartHost()
         Assert.True(WaitFor(Function() Listening(Port) And Listening(Port + 5), 60), "service not up:" & vbLf & Log)
         ' The -noservice switch of the program: ServiceController cannot see services here.
