@@ -94,15 +94,16 @@ Partial Public Module General
     ''' <summary>
     ''' Sends one command to the clock through its engine's script folder, waits for the engine to
     ''' take the script, then for the reply in the clock's data file, waiting up to retries seconds.
-    ''' datFileName names that file; when empty it is set here. menuItem names the job asking (one
-    ''' of the menu item constants) for the log. Returns 0 when the clock answered.
+    ''' datFileName receives that file's name (callers pass one variable for clock after clock).
+    ''' menuItem names the job asking (one of the menu item constants) for the log. Returns 0 when
+    ''' the clock answered.
     ''' </summary>
     Public Function sendCommandAndWait(ByRef clock As Clock, ByVal command As String, ByRef datFileName As String,
                                        ByVal retries As Integer, ByVal menuItem As Integer, ByVal doEvents As Boolean) As Integer
         Dim scriptFile As String
         Dim tag As String = command.Substring(0, Math.Min(4, command.Length))
         Try
-            If String.IsNullOrEmpty(datFileName) Then datFileName = ClockDataFile(clock)
+            datFileName = ClockDataFile(clock)
             If clock.CommType = "E" Then
                 If String.IsNullOrEmpty(My.Settings.AEEScriptPath) Then
                     SetError(-1, "Missing Configuration data for AEE. Script Path")

@@ -726,7 +726,7 @@ SaveBadClockRec:
         ' A stored length of 0 leaves the combo's current selection as it is.
         If selClock.JobLength <> 0 Then
 
-            cboTransferJob.SelectedItem = selClock.JobLength.ToString()
+            cboTransferJob.SelectedItem = selClock.JobLength.ToString().PadLeft(2)
         End If
 
         cboTransferDept.Enabled = False
@@ -749,7 +749,7 @@ SaveBadClockRec:
         cboTransferDept.Enabled = True
         cboTransferDept.Visible = True
         If selClock.DeptLength <> 0 Then
-            cboTransferDept.SelectedItem = selClock.DeptLength.ToString()
+            cboTransferDept.SelectedItem = selClock.DeptLength.ToString().PadLeft(2)
         End If
 
         cboTransferJob.Enabled = False
@@ -781,10 +781,10 @@ SaveBadClockRec:
         lblTransferFieldLen.Enabled = True
         lblTransferFieldLen.Visible = True
         If selClock.JobLength <> 0 Then
-            cboTransferJob.SelectedItem = selClock.JobLength.ToString()
+            cboTransferJob.SelectedItem = selClock.JobLength.ToString().PadLeft(2)
         End If
         If selClock.DeptLength <> 0 Then
-            cboTransferDept.SelectedItem = selClock.DeptLength.ToString()
+            cboTransferDept.SelectedItem = selClock.DeptLength.ToString().PadLeft(2)
         End If
 
         If General.UpdateClockDBRecord(selClock) = -1 Then

@@ -567,7 +567,7 @@ Partial Public Class MainForm
 
 #End Region
 
-    Private Sub nudRepunchInterval_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub nudRepunchInterval_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudRepunchInterval.Leave
         Try
             Dim tmpVal As Integer = 0
             If nudRepunchInterval.Value > 0 Then

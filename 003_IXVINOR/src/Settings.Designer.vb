@@ -236,7 +236,7 @@ End Sub
     
     <Global.System.Configuration.UserScopedSettingAttribute(),  _
      Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-     Global.System.Configuration.DefaultSettingValueAttribute("http://upgrades.example/clockupgrade")>  _
+     Global.System.Configuration.DefaultSettingValueAttribute("http://localhost:8741/clockupgrade")>  _
     Public Property PRIRORIOCloudUpgradeURL() As String
         Get
             Return CType(Me("PRIRORIOCloudUpgradeURL"),String)

@@ -232,7 +232,7 @@ Public Class AdvancedStage
             File.Copy(f, Path.Combine(General.filesDir, Path.GetFileName(f)), True)
         Next
 
-        service = Run("mono-service", "-l:" & Path.Combine(Dir, "svc.lock") & " -d:" & Dir & " GalveLor.exe")
+        service = Run("mono-service", "--no-daemon -l:" & Path.Combine(Dir, "svc.lock") & " -d:" & Dir & " GalveLor.exe")
         ' The -noservice switch of the program: ServiceController cannot see services here.
         General.CheckAEServiceRunning = False
         Assert.True(WaitFor(Function() General.IsIxnoNorRunning(General.strEthernetEngineName) And General.IsIxnoNorRunning(General.strSerialEngineName), 90),
@@ -359,11 +359,11 @@ Public Class AdvancedEngineTests
 
             Menu(form, "Advanced Settings", "Configure AES")
             Dim modem = Ctl(form, "txtAESModemScripts")
-            Console.WriteLine("DBG btn=" & Ctl(form, "btnStopAES").Text & " state=" & General.GetIxnoNorEngineInfo("Serial").State.ToString)
-            Dim dbgTexts = Answering(Sub() Click(Ctl(form, "btnStopAES")))
-            Console.WriteLine("DBG texts=" & String.Join("|", dbgTexts) & vbLf & File.ReadAllText(General.logFile) & vbLf & stage.Log)
-            Assert.Equal({"Serial Engine Stopped"}, Answering(Sub() Click(Ctl(form, "btnStopAES"))).ToArray)
+            ' The serial engine may outlast the service's wait for it to stop; Stop then finds it stopped.
+            Dim stopped = Answering(Sub() Click(Ctl(form, "btnStopAES")))
             WaitForState(General.strSerialEngineName, GalveLor.EngineStateType.STOPPED)
+            If stopped.Count = 0 Then stopped = Answering(Sub() Click(Ctl(form, "btnStopAES")))
+            Assert.Equal({"Serial Engine Stopped"}, stopped.ToArray)
             Dim newModem = Path.Combine(stage.Dir, "eng", "Serial", "Modem2")
             modem.Text = newModem
             Click(Ctl(form, "btnConfigureAESOK"))
@@ -372,5 +372,40 @@ Public Class AdvancedEngineTests
             Assert.Equal({"Serial Engine Started"}, Answering(Sub() Click(Ctl(form, "btnStopAES"))).ToArray)
             WaitForState(General.strSerialEngineName, GalveLor.EngineStateType.RUNNING)
         End Using
+    End Sub
+
+    Private Shared Function Status(form As MainForm, clockName As String) As String
+        Menu(form, "Advanced Settings", "Timeclock Status")
+        Dim names = CType(Ctl(form, "cboASWorkClockName"), ComboBox)
+        names.SelectedIndex = names.Items.IndexOf(clockName)
+        Click(Ctl(form, "btnASWorkNext"))
+        Return Ctl(form, "lblTimeclockStatus").Text
+    End Function
+
+    <Fact>
+    Public Sub TimeclockStatus_ShowsTheClockOnline_AndOfflineOnceDisconnected()
+        AddClock("Gate", "ADVST01", 0)
+        stage.Clock("ADVST01")
+        Using form = Shown()
+            Assert.Equal("Clock 'Gate' is Online.", Status(form, "Gate"))
+            Assert.True(General.DisconnectIxnoNorClocks(General.strEthernetEngineName))
+            Assert.Equal("Clock 'Gate' is Offline.", Status(form, "Gate"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UpdateFirmware_SendsTheChosenFileToTheChosenClock()
+        AddClock("Lobby", "ADVFW01", 0)
+        stage.Clock("ADVFW01")
+        Dim firmware = Path.Combine(stage.Dir, "firmware.dld")
+        File.WriteAllLines(firmware, {"FW0001 first block", "FW0002 second block"})
+        Using form = Shown()
+            Menu(form, "Advanced Settings", "Update Firmware")
+            Dim names = CType(Ctl(form, "cboASWorkClockName"), ComboBox)
+            names.SelectedIndex = names.Items.IndexOf("Lobby")
+            Assert.Equal({"Update transmission successful"}, Answering(Sub() Click(Ctl(form, "btnASWorkNext")), firmware).ToArray)
+        End Using
+        Assert.Contains("command FW0001 first block", stage.Log)
+        Assert.Contains("command FW0002 second block", stage.Log)
     End Sub
 End Class

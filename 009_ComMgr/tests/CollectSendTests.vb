@@ -143,23 +143,23 @@ Public Class CollectSendTests
         Dim punchesSent As Boolean, result As Integer
         Assert.Empty(Answering(Sub() result = General.SendADP(punchesSent)))
 
-        Assert.Equal(0, result)
+        Assert.True(result = 0, File.ReadAllText(General.logFile))
         Assert.True(punchesSent)
         Assert.Equal(sentBefore + 1, stage.Received.Count)
         ' Each clock's file is sorted on its own: business dates (MMDDYY) before punch times.
         Dim sent = stage.Received(General.myConf)
-        Assert.StartsWith("PUNCHTIME,DCTADDRESS,BADGE,TIMEPUNCHCODE,DEFINEDFIELD11,DEFINEDFIELD16,DEFINEDFIELD17" & vbCrLf, sent)
-        Assert.Contains(String.Join(vbCrLf, {"03/05/2024 00:00:00,DOCK2,123456789,TIPS,0001250,,",
+        Assert.StartsWith("PUNCHTIME,DCTADDRESS,BADGE,TIMEPUNCHCODE,DEFINEDFIELD11,DEFINEDFIELD16,DEFINEDFIELD17" & Environment.NewLine, sent)
+        Assert.Contains(String.Join(Environment.NewLine, {"03/05/2024 00:00:00,DOCK2,123456789,TIPS,0001250,,",
                                              "03/05/2024 00:00:00,DOCK2,123456789,GRRCPTS,000098765,,",
                                              "03/05/2024 08:30:00,DOCK2,123456789,SC,,,",
                                              "03/05/2024 12:00:00,DOCK2,000056789,LP,,,",
-                                             "03/05/2024 13:00:00,DOCK2,000056789,TR4,,0042,007"}) & vbCrLf, sent)
-        Assert.Contains(String.Join(vbCrLf, {"03/05/2024 00:00:00,GATE2,123456789,TIPS,0001250,,",
+                                             "03/05/2024 13:00:00,DOCK2,000056789,TR4,,0042,007"}) & Environment.NewLine, sent)
+        Assert.Contains(String.Join(Environment.NewLine, {"03/05/2024 00:00:00,GATE2,123456789,TIPS,0001250,,",
                                              "03/05/2024 00:00:00,GATE2,123456789,GRRCPTS,000098765,,",
                                              "03/05/2024 08:30:00,GATE2,123456789,SC,,,",
                                              "03/05/2024 12:00:00,GATE2,123456789,LP,,,",
-                                             "03/05/2024 13:00:00,GATE2,123456789,TR4,,004217,00755"}) & vbCrLf, sent)
-        Assert.Equal(11, sent.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Length)
+                                             "03/05/2024 13:00:00,GATE2,123456789,TR4,,004217,00755"}) & Environment.NewLine, sent)
+        Assert.Equal(11, sent.Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Length)
     End Sub
 
     <Fact>

@@ -46,8 +46,8 @@ Public Class ComMgrTests
         Dim conf = Text.RegularExpressions.Regex.Match(log, "Punch transmit successful. Confirmation number = (\d+)").Groups(1).Value
         Assert.True(stage.Received.ContainsKey(conf), log)
         Assert.Equal(sentBefore + 1, stage.Received.Count)
-        Assert.Equal("PUNCHTIME,DCTADDRESS,BADGE,TIMEPUNCHCODE,DEFINEDFIELD11,DEFINEDFIELD16,DEFINEDFIELD17" & vbCrLf &
-                     "03/05/2024 08:30:00,DOCK1,123456789,SC,,," & vbCrLf & "03/05/2024 17:00:00,DOCK1,123456789,SC,,," & vbCrLf, stage.Received(conf))
+        Assert.Equal("PUNCHTIME,DCTADDRESS,BADGE,TIMEPUNCHCODE,DEFINEDFIELD11,DEFINEDFIELD16,DEFINEDFIELD17" & Environment.NewLine &
+                     "03/05/2024 08:30:00,DOCK1,123456789,SC,,," & Environment.NewLine & "03/05/2024 17:00:00,DOCK1,123456789,SC,,," & Environment.NewLine, stage.Received(conf))
         ' The clock's data file went through Files\RawPunch to the archive, the sent file too.
         Assert.Empty(Directory.GetFiles(stage.DataDir, "DOCK1*"))
         Assert.Empty(Directory.GetFiles(Path.Combine(stage.Dir, "Files", "RawPunch")))

@@ -1,0 +1,181 @@
+''' <summary>
+''' Home's step pictures, the Timeclock Setup screens and Cloud Upgrade, through the real main
+''' window (FormDriver drives it); no service is needed.
+''' </summary>
+<Collection("Program folder")>
+Public Class TimeclockScreensTests
+    Implements IDisposable
+
+    Public Sub New()
+        DatabaseTests.Cleanup()
+        Directory.CreateDirectory(General.appPath & General.strArchiveDB)
+        For Each f In Directory.GetFiles(Path.Combine(AdvancedStage.Bin, "Files"))
+            File.Copy(f, Path.Combine(General.filesDir, Path.GetFileName(f)), True)
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DatabaseTests.Cleanup()
+    End Sub
+
+    Private Shared Function Shown() As MainForm
+        Dim form As New MainForm
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    Friend Shared Function AddClock(name As String, id As String, Optional change As Action(Of General.Clock) = Nothing) As General.Clock
+        Dim clk As New General.Clock
+        General.defaultClockVal(clk)
+        clk.ClockID = id
+        clk.ClockName = name
+        clk.ClockSerial = "SN-" & id
+        clk.CommType = "E"
+        If change IsNot Nothing Then change(clk)
+        General.AddNewClockDBRecord(clk, True, False)
+        Return clk
+    End Function
+
+    Friend Shared Function Stored(name As String) As General.Clock
+        Dim clk As New General.Clock
+        General.GetClockDBList()
+        Assert.Equal(1, General.GetClock(name, "Name", clk))
+        Return clk
+    End Function
+
+    Private Shared Function Checked(form As MainForm, name As String) As Boolean
+        Return CType(Ctl(form, name), RadioButton).Checked
+    End Function
+
+    <Fact>
+    Public Sub HomeStepPictures_OpenTheirScreens()
+        Using form = Shown()
+            For Each pair In {({"pbxStep1", "pnlTimeclockConnections"}), ({"pbxStep2", "pnlTimeclockSetup"}), ({"pbxStep3", "pnlCollSchedule"}), ({"pbxStep4", "pnlRegisterClock"})}
+                Menu(form, "Home")
+                Click(Ctl(form, pair(0)))
+                Assert.True(Ctl(form, pair(1)).Visible, pair(0))
+                Assert.False(Ctl(form, "pnlStartup").Visible, pair(0))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TimeclockSetup_SubScreensShowTheSelectedClock_AndStoreChanges()
+        AddClock("Plain", "TS000001")
+        AddClock("Kitchen", "TS000002", Sub(c)
+                                            c.DateFormat = 1 : c.TimeFormat = 1 : c.TimeZone = "Europe/Paris" : c.Password = "12345"
+                                            c.WelcomeMessage = Space(7) & "HELLO" & Space(15) & "WORLD" & Space(28)
+                                            c.LunchKey = 1 : c.TransfersKey = 1 : c.TransfersJob = 1 : c.JobLength = 5
+                                            c.TipsAndGR = 1 : c.TipsOnly = 1 : c.CurrencySymbol = General.curEuro
+                                            c.LastPunch = 1 : c.PinEntry = 0 : c.RepunchInterval = 7
+                                        End Sub)
+        Using form = Shown()
+            Menu(form, "Timeclock Setup")
+            Dim clocks = CType(Ctl(form, "cboTSClockName"), ComboBox)
+            clocks.SelectedIndex = clocks.Items.IndexOf("Kitchen")
+            Application.DoEvents()
+
+            ' Basic Setup opens with the clock.
+            Assert.True(Ctl(form, "pnlBasicSetup").Visible)
+            Assert.True(Checked(form, "rdoEuropeanFormat") And Checked(form, "rdoTimeFormat24"))
+            Assert.Equal("Europe/Paris", Ctl(form, "cboTimeZone").Text)
+            Assert.Equal("12345", Ctl(form, "txtNewPassword").Text)
+            Click(Ctl(form, "rdoUSFormat"))
+            Assert.Equal(0, Stored("Kitchen").DateFormat)
+
+            Menu(form, "Timeclock Setup", "Welcome Message")
+            Assert.Equal({"HELLO", "WORLD", ""}, {Ctl(form, "txtWelcomeMessage").Text, Ctl(form, "txtWelcomeMessage1").Text, Ctl(form, "txtWelcomeMessage2").Text})
+            Ctl(form, "txtWelcomeMessage2").Text = "BYE"
+            Answering(Sub() Click(Ctl(form, "btnWelcomeOK")))
+            Assert.Equal(Space(7) & "HELLO" & Space(15) & "WORLD" & Space(16) & "BYE" & Space(9), Stored("Kitchen").WelcomeMessage)
+
+            Menu(form, "Timeclock Setup", "Lunch Key")
+            Assert.True(Checked(form, "rdoLunchKeyEnable"))
+            Click(Ctl(form, "rdoLunchKeyDisable"))
+            Assert.Equal(0, Stored("Kitchen").LunchKey)
+
+            Menu(form, "Timeclock Setup", "Transfers")
+            Assert.True(Checked(form, "rdoTransfersEnabled") And Checked(form, "rdoTransferJob"))
+            Assert.Equal(" 5", Ctl(form, "cboTransferJob").Text)
+            Click(Ctl(form, "rdoTransfersDisabled"))
+            Assert.False(Ctl(form, "pnlTransferType").Visible)
+            Assert.Equal(0, Stored("Kitchen").TransfersKey)
+
+            Menu(form, "Timeclock Setup", "Tips / Receipts")
+            Assert.True(Checked(form, "rdoTandGREnable") And Checked(form, "rdoTips") And Checked(form, "rdoTandGREuro"))
+            Click(Ctl(form, "rdoTandGRDisable"))
+            Assert.False(Ctl(form, "pnlCurrencyType").Visible)
+            Assert.Equal(0, Stored("Kitchen").TipsAndGR)
+
+            Menu(form, "Timeclock Setup", "Punch Setup")
+            Assert.True(Checked(form, "rdoLastPunchEnable") And Checked(form, "rdoDisablePinEntry"))
+            Dim repunch = CType(Ctl(form, "nudRepunchInterval"), NumericUpDown)
+            Assert.Equal(7D, repunch.Value)
+            repunch.Value = 12
+            Assert.Equal(12, Stored("Kitchen").RepunchInterval)
+
+            ' Another clock shows its own values.
+            clocks.SelectedIndex = clocks.Items.IndexOf("Plain")
+            Application.DoEvents()
+            Assert.True(Checked(form, "rdoUSFormat") And Checked(form, "rdoTimeFormat12"))
+            Assert.Equal(General.defTimeZone, Ctl(form, "cboTimeZone").Text)
+            Menu(form, "Timeclock Setup", "Lunch Key")
+            Assert.True(Checked(form, "rdoLunchKeyDisable"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CloudUpgrade_ListsAndCopiesTheClocks_AndStoresTheRefusedRegistration()
+        AddClock("Dock", "CU000001")
+        AddClock("Yard", "CU000002")
+        Const port As Integer = 47941
+        Dim savedUrl = IXVINOR.Settings.Default.PRIRORIOCloudUpgradeURL
+        IXVINOR.Settings.Default.PRIRORIOCloudUpgradeURL = "http://localhost:" & port & "/clockupgrade"
+        Dim server = Process.Start(New ProcessStartInfo("python3", Path.Combine(AdvancedStage.Bin, "..", "stubs", "CloudUpgrade", "cloud_upgrade.py") & " " & port) With {
+                                   .UseShellExecute = False, .RedirectStandardOutput = True})
+        Try
+            Using form = Shown()
+                Menu(form, "Cloud Upgrade", "View Timeclocks")
+                Dim grid = CType(Ctl(form, "dgvClockList"), DataGridView)
+                Assert.Equal({"Dock", "Yard"}, grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray)
+                Click(Ctl(form, "btnClockCopyPasteButton"))
+                Assert.Contains("Dock" & vbTab & "SN-CU000001", Clipboard.GetText())
+                Click(Ctl(form, "btnRegTcNext"))
+                Assert.True(Ctl(form, "pnlRegisterClock").Visible)
+
+                Dim register = Ctl(form, "BtnRegisterClock")
+                Dim clocks = CType(Ctl(form, "cboCloudSelectedClock"), ComboBox)
+                clocks.SelectedIndex = clocks.Items.IndexOf("Yard")
+                Assert.Equal("SN-CU000002", Ctl(form, "LblClockSerialNumber").Text)
+                For Each box In {({"TxtCloudID", "ACME42"}), ({"TxtRegistrationCodeA", "1234"}), ({"TxtRegistrationCodeB", "5678"})}
+                    Assert.False(register.Enabled, box(0))
+                    Ctl(form, box(0)).Text = box(1)
+                Next
+                Assert.True(register.Enabled)
+                Ctl(form, "TxtCloudID").Text = " "
+                Assert.False(register.Enabled)
+                Ctl(form, "TxtCloudID").Text = "ACME42"
+
+                Assert.True(AdvancedStage.WaitFor(Function()
+                                                      Try
+                                                          Using c As New Net.Sockets.TcpClient("127.0.0.1", port)
+                                                              Return True
+                                                          End Using
+                                                      Catch ex As Net.Sockets.SocketException
+                                                          Return False
+                                                      End Try
+                                                  End Function, 20), "stand-in not up")
+                Click(register)
+                Dim refusal = "Registration refused: clock SN-CU000002 was not registered to cloud ID ACME42 (this registration server is a stand-in)."
+                Assert.Equal(refusal, Ctl(form, "LblCloudRegStatus").Text)
+                Dim clk = Stored("Yard")
+                Assert.Equal({"N", refusal, "ACME42", "1234-5678"}, {clk.CloudMigrated, clk.CloudResponseMessage, clk.CloudID, clk.CloudRegCode})
+            End Using
+        Finally
+            server.Kill()
+            server.WaitForExit()
+            IXVINOR.Settings.Default.PRIRORIOCloudUpgradeURL = savedUrl
+        End Try
+    End Sub
+End Class
