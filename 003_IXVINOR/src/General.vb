@@ -38,13 +38,13 @@ Partial Public Module General
     Public Const TCM As Integer = 2
     Public Const TCM_MON_SCHED As Integer = 3
     Public Const AEService As Integer = 4
-    Public Const TCM_Executable As String = "PRIRORIO Time Collection Manager.exe"
+    Public Const TCM_Executable As String = "IXVINOR.exe"
     Public TCMMonSchedExecutable As String = "TCMMonitorSchedTask.exe"
     Public CheckAEServiceRunning As Boolean = True
 
     Public Const procNameAEE As String = "IxnoNor_Ethernet"
     Public Const procNameAES As String = "IxnoNor_Serial"
-    Public Const procNameTCM As String = "PRIRORIO Time Collection Manager"
+    Public Const procNameTCM As String = "IXVINOR"
     Public Const procNameTCMMonSched As String = "TCMMonitorSchedTask"
 
 

@@ -91,7 +91,9 @@ Partial Public Class MainForm
         For Each old As LinkLabel In Controls.OfType(Of LinkLabel)().Where(Function(c) "mainmenu".Equals(c.Tag)).ToList
             If Array.IndexOf(mainMenu, old.Text) >= first And Array.IndexOf(mainMenu, old.Text) <= last Then
                 Controls.Remove(old)
-                old.Dispose()
+                ' Disposed once the click that redraws the menu is over: the clicked link still
+                ' handles its mouse-up.
+                BeginInvoke(New MethodInvoker(AddressOf old.Dispose))
             End If
         Next
         For i As Integer = first To last
@@ -135,7 +137,7 @@ Partial Public Class MainForm
         End Select
         For Each old As Button In pnlSubMenu.Controls.OfType(Of Button)().Where(Function(c) "submenu".Equals(c.Tag)).ToList
             pnlSubMenu.Controls.Remove(old)
-            old.Dispose()
+            BeginInvoke(New MethodInvoker(AddressOf old.Dispose))
         Next
         allsubMenus = items.Length
         For i As Integer = 0 To items.Length - 1

@@ -660,7 +660,7 @@ Partial Public Class MainForm
         ' make sure TCM is running
         If checkProcess(2) = 0 Then
             ' TCM is started only when checkProcess(2) returns 0.
-            Start("PRIRORIO Time Collection Manager.exe")
+            Start(TCM_Executable)
         End If
 
     End Sub

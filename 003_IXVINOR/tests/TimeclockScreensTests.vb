@@ -179,3 +179,131 @@ Public Class TimeclockScreensTests
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' AdvancedStage (the service in a program folder of these tests) with a stand-in clock on the
+''' Ethernet engine and one on a pty that socat links to a /dev/ttyS* name, where the serial engine
+''' finds it. Mono's SerialPort sets RTS with an ioctl that a pty refuses, so the service runs with
+''' a Mono config whose dllmap gives that one native call (set_signal) a harmless stand-in.
+''' </summary>
+Public Class TimeclockStage
+    Inherits AdvancedStage
+    Implements IDisposable
+
+    Public Shared ReadOnly SerialDevice As String = "/dev/ttyS" & (28460 + Process.GetCurrentProcess().Id Mod 1000)
+    Private ReadOnly serialClock As Process
+
+    Shared Sub New()
+        Dim config = Path.Combine(Path.GetTempPath(), "IXVINOR.Tests.mono.config")
+        File.WriteAllText(config, File.ReadAllText("/etc/mono/config").Replace("</configuration>",
+            "<dllmap dll=""MonoPosixHelper""><dllentry dll=""libMonoPosixHelper.so"" name=""set_signal"" target=""is_baud_rate_legal""/></dllmap></configuration>"))
+        Environment.SetEnvironmentVariable("MONO_CONFIG", config)
+    End Sub
+
+    Public Sub New()
+        Environment.SetEnvironmentVariable("MONO_CONFIG", Nothing)
+        Clock("TC1")
+        Dim opts = Path.Combine(Dir, "serialclock.txt")
+        File.WriteAllLines(opts, {"serial=SN-S1", "os=OS version V4.1", "product=6112R3", "aux=NONE", "mac=0011223344AB", "tz=UTC"})
+        serialClock = Process.Start(New ProcessStartInfo("socat", "PTY,link=" & SerialDevice & ",raw,echo=0 ""EXEC:mono " & Path.Combine(Bin, "TimeClock.exe") & " serial @" & opts & """") With {
+                                    .UseShellExecute = False, .RedirectStandardError = True})
+        serialClock.BeginErrorReadLine()
+    End Sub
+
+    Public Overloads Sub Dispose() Implements IDisposable.Dispose
+        If Not serialClock.HasExited Then serialClock.Kill()
+        serialClock.WaitForExit()
+        File.Delete(SerialDevice)
+        MyBase.Dispose()
+    End Sub
+End Class
+
+''' <summary>
+''' Timeclock Connections and Update Clock with the engines of the service and stand-in clocks.
+''' </summary>
+<Collection("Program folder")>
+Public Class TimeclockEngineTests
+    Implements IClassFixture(Of TimeclockStage)
+
+    Private ReadOnly stage As TimeclockStage
+
+    Public Sub New(stage As TimeclockStage)
+        Me.stage = stage
+        File.Delete(General.GetDBSource())
+    End Sub
+
+    Private Shared Function Shown() As MainForm
+        Dim form As New MainForm
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    ''' <summary>Add mode with a name, its connection and serial number, then OK; returns the messages.</summary>
+    Private Shared Function Add(form As MainForm, name As String, connection As String, serial As String, Optional port As String = "") As List(Of String)
+        If Not Ctl(form, "btnTCNext").Visible Then Click(Ctl(form, "btnTCAdd"))
+        Ctl(form, "cboTCClockName").Text = name
+        Click(Ctl(form, "btnTCNext"))
+        Click(Ctl(form, connection))
+        Ctl(form, If(connection = "rdoTCEthernet", "cbTCEthSerNum", "cbTCSerialSerNum")).Text = serial
+        Ctl(form, "txtTCPortNo").Text = port
+        Return Answering(Sub() Click(Ctl(form, "btnTCSave")))
+    End Function
+
+    <Fact>
+    Public Sub TimeclockConnections_AddsEthernetAndDirectClocks_ChangesAndDeletesThem_RefusingEmptyAndDuplicateNames()
+        Using form = Shown()
+            ' No clocks yet: the screen opens in add mode; Next comes with a name, then the
+            ' connection, with the serial numbers the engine sees.
+            Menu(form, "Timeclock Connections")
+            Ctl(form, "cboTCClockName").Text = "Front"
+            Assert.True(Ctl(form, "btnTCNext").Visible)
+            Click(Ctl(form, "btnTCNext"))
+            Click(Ctl(form, "rdoTCEthernet"))
+            Assert.Contains("SN-TC1", CType(Ctl(form, "cbTCEthSerNum"), ComboBox).Items.Cast(Of String))
+            Assert.Empty(Add(form, "Front", "rdoTCEthernet", "SN-TC1"))
+            Dim front = TimeclockScreensTests.Stored("Front")
+            Assert.Equal({"TC1", "E", "SN-TC1"}, {front.ClockID, front.CommType, front.ClockSerial})
+
+            Assert.Equal({"Duplicate Clock Name, Please re-enter"}, Add(form, "FRONT", "rdoTCEthernet", "SN-TC1").ToArray)
+            Assert.Equal({"Clock Name cannot be blank"}, Answering(Sub() Click(Ctl(form, "btnTCSave"))).ToArray)
+
+            Assert.Empty(Add(form, "Back", "rdoTCDirect", "SN-S1", TimeclockStage.SerialDevice))
+            Dim back = TimeclockScreensTests.Stored("Back")
+            Assert.Equal({"D", "SN-S1", TimeclockStage.SerialDevice}, {back.CommType, back.ClockSerial, back.PortNo})
+
+            ' Change: picking the clock shows its connection; OK stores the new name.
+            Click(Ctl(form, "btnTCChange"))
+            Dim names = CType(Ctl(form, "cboTCClockName"), ComboBox)
+            names.SelectedIndex = names.Items.IndexOf("Front")
+            Assert.True(CType(Ctl(form, "rdoTCEthernet"), RadioButton).Checked)
+            Assert.Equal("SN-TC1", Ctl(form, "cbTCEthSerNum").Text)
+            names.Text = "Front Desk"
+            Assert.Empty(Answering(Sub() Click(Ctl(form, "btnTCSave"))))
+            Assert.Equal("TC1", TimeclockScreensTests.Stored("Front Desk").ClockID)
+
+            ' Delete asks first.
+            Click(Ctl(form, "btnTCDelete"))
+            Assert.Equal({"Are you sure you want to delete clock Back?", "Clock Back deleted."},
+                         Answering(Sub() names.SelectedIndex = names.Items.IndexOf("Back")).ToArray)
+            General.GetClockDBList()
+            Assert.Equal({"Front Desk"}, General.ClockDBName.ToArray)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UpdateClock_SendsTheStoredSetupToTheClockThroughTheEngine()
+        TimeclockScreensTests.AddClock("Lobby", "TC1", Sub(c) c.WelcomeMessage = Space(7) & "HELLO" & Space(8))
+        Using form = Shown()
+            Menu(form, "Timeclock Setup")
+            Dim names = CType(Ctl(form, "cboTSClockName"), ComboBox)
+            names.SelectedIndex = names.Items.IndexOf("Lobby")
+            Application.DoEvents()
+            Assert.Equal({"Update successfully posted to clock Lobby" & vbCrLf & "Clock is restarting."},
+                         Answering(Sub() Click(Ctl(form, "btnUpdateClock"))).ToArray)
+        End Using
+        Console.WriteLine(stage.Log)
+        Assert.Contains("HELLO", stage.Log)
+        Assert.Equal(0, TimeclockScreensTests.Stored("Lobby").HostSearchEnabled)
+    End Sub
+End Class
