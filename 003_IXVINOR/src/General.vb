@@ -61,7 +61,7 @@ Partial Public Module General
     ''' <summary>
     ''' Begins with a backslash so it can be appended to a base directory.
     ''' </summary>
-    Public Const strTimeZoneFile As String = "\files\GlobalZoneListSorted.txt"
+    Public Const strTimeZoneFile As String = "\Files\GlobalZoneListSorted.txt"
     Public updateTime As Boolean = False
 
     Public flgInTC As Boolean = False
@@ -239,7 +239,7 @@ Partial Public Module General
     Public connString As String = Application.StartupPath & "\IXVINOR.db3"
 
     '''''''''''''''''''''''''''''''''''''''''''''Download'''''''''''''''''''
-    Public fileLoc As String = Application.StartupPath & "\files"
+    Public fileLoc As String = Application.StartupPath & "\Files"
     Public firmwareLoc As String = Application.StartupPath & "\firmware"
 
 

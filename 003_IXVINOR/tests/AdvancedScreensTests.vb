@@ -34,8 +34,14 @@ Friend Module FormDriver
                                        ElseIf dialogForm.IsInstanceOfType(f) Then
                                            Dim owner = dialogForm.GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
                                            If TypeOf owner Is FolderBrowserDialog Then DirectCast(owner, FolderBrowserDialog).SelectedPath = path
-                                           If TypeOf owner Is OpenFileDialog Then DirectCast(owner, OpenFileDialog).FileName = path
-                                           f.DialogResult = DialogResult.OK
+                                           If TypeOf owner Is FileDialog Then
+                                               ' As the user does: the name typed in, then Open.
+                                               Dim field = Function(name As String) GetType(FileDialog).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner)
+                                               CType(field("fileNameComboBox"), ComboBox).Text = path
+                                               CType(field("openSaveButton"), Button).PerformClick()
+                                           Else
+                                               f.DialogResult = DialogResult.OK
+                                           End If
                                        End If
                                    Next
                                End Sub
@@ -306,6 +312,7 @@ Public Class AdvancedEngineTests
     End Sub
 
     Private Shared Function AddClock(name As String, id As String, biometrics As Integer) As General.Clock
+        General.InitDB()
         Dim clk As New General.Clock
         General.defaultClockVal(clk)
         clk.ClockID = id

@@ -12,6 +12,7 @@ Public Class TimeclockScreensTests
         For Each f In Directory.GetFiles(Path.Combine(AdvancedStage.Bin, "Files"))
             File.Copy(f, Path.Combine(General.filesDir, Path.GetFileName(f)), True)
         Next
+        General.InitDB()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -25,15 +26,13 @@ Public Class TimeclockScreensTests
         Return form
     End Function
 
-    Friend Shared Function AddClock(name As String, id As String, Optional change As Action(Of General.Clock) = Nothing) As General.Clock
+    Friend Shared Function NewClock(name As String, id As String) As General.Clock
         Dim clk As New General.Clock
         General.defaultClockVal(clk)
         clk.ClockID = id
         clk.ClockName = name
         clk.ClockSerial = "SN-" & id
         clk.CommType = "E"
-        If change IsNot Nothing Then change(clk)
-        General.AddNewClockDBRecord(clk, True, False)
         Return clk
     End Function
 
@@ -43,6 +42,10 @@ Public Class TimeclockScreensTests
         Assert.Equal(1, General.GetClock(name, "Name", clk))
         Return clk
     End Function
+
+    Private Shared Sub SubMenu(form As MainForm, entry As String)
+        Click(Ctl(form, "pnlSubMenu").Controls.OfType(Of Button)().First(Function(b) b.Text = entry))
+    End Sub
 
     Private Shared Function Checked(form As MainForm, name As String) As Boolean
         Return CType(Ctl(form, name), RadioButton).Checked
@@ -62,14 +65,14 @@ Public Class TimeclockScreensTests
 
     <Fact>
     Public Sub TimeclockSetup_SubScreensShowTheSelectedClock_AndStoreChanges()
-        AddClock("Plain", "TS000001")
-        AddClock("Kitchen", "TS000002", Sub(c)
-                                            c.DateFormat = 1 : c.TimeFormat = 1 : c.TimeZone = "Europe/Paris" : c.Password = "12345"
-                                            c.WelcomeMessage = Space(7) & "HELLO" & Space(15) & "WORLD" & Space(28)
-                                            c.LunchKey = 1 : c.TransfersKey = 1 : c.TransfersJob = 1 : c.JobLength = 5
-                                            c.TipsAndGR = 1 : c.TipsOnly = 1 : c.CurrencySymbol = General.curEuro
-                                            c.LastPunch = 1 : c.PinEntry = 0 : c.RepunchInterval = 7
-                                        End Sub)
+        General.AddNewClockDBRecord(NewClock("Plain", "TS000001"), True, False)
+        Dim kitchen = NewClock("Kitchen", "TS000002")
+        kitchen.DateFormat = 1 : kitchen.TimeFormat = 1 : kitchen.TimeZone = "Europe/Paris" : kitchen.Password = "12345"
+        kitchen.WelcomeMessage = Space(7) & "HELLO" & Space(15) & "WORLD" & Space(28)
+        kitchen.LunchKey = 1 : kitchen.TransfersKey = 1 : kitchen.TransfersJob = 1 : kitchen.JobLength = 5
+        kitchen.TipsAndGR = 1 : kitchen.TipsOnly = 1 : kitchen.CurrencySymbol = General.curEuro
+        kitchen.LastPunch = 1 : kitchen.PinEntry = 0 : kitchen.RepunchInterval = 7
+        General.AddNewClockDBRecord(kitchen, True, False)
         Using form = Shown()
             Menu(form, "Timeclock Setup")
             Dim clocks = CType(Ctl(form, "cboTSClockName"), ComboBox)
@@ -77,38 +80,38 @@ Public Class TimeclockScreensTests
             Application.DoEvents()
 
             ' Basic Setup opens with the clock.
-            Assert.True(Ctl(form, "pnlBasicSetup").Visible)
-            Assert.True(Checked(form, "rdoEuropeanFormat") And Checked(form, "rdoTimeFormat24"))
+            Assert.True(Ctl(form, "pnlBasicSetup").Visible, "basic")
+            Assert.True(Checked(form, "rdoEuropeanFormat") And Checked(form, "rdoTimeFormat24"), "formats")
             Assert.Equal("Europe/Paris", Ctl(form, "cboTimeZone").Text)
             Assert.Equal("12345", Ctl(form, "txtNewPassword").Text)
             Click(Ctl(form, "rdoUSFormat"))
             Assert.Equal(0, Stored("Kitchen").DateFormat)
 
-            Menu(form, "Timeclock Setup", "Welcome Message")
+            SubMenu(form, "Welcome Message")
             Assert.Equal({"HELLO", "WORLD", ""}, {Ctl(form, "txtWelcomeMessage").Text, Ctl(form, "txtWelcomeMessage1").Text, Ctl(form, "txtWelcomeMessage2").Text})
             Ctl(form, "txtWelcomeMessage2").Text = "BYE"
             Answering(Sub() Click(Ctl(form, "btnWelcomeOK")))
             Assert.Equal(Space(7) & "HELLO" & Space(15) & "WORLD" & Space(16) & "BYE" & Space(9), Stored("Kitchen").WelcomeMessage)
 
-            Menu(form, "Timeclock Setup", "Lunch Key")
+            SubMenu(form, "Lunch Key")
             Assert.True(Checked(form, "rdoLunchKeyEnable"))
             Click(Ctl(form, "rdoLunchKeyDisable"))
             Assert.Equal(0, Stored("Kitchen").LunchKey)
 
-            Menu(form, "Timeclock Setup", "Transfers")
+            SubMenu(form, "Transfers")
             Assert.True(Checked(form, "rdoTransfersEnabled") And Checked(form, "rdoTransferJob"))
             Assert.Equal(" 5", Ctl(form, "cboTransferJob").Text)
             Click(Ctl(form, "rdoTransfersDisabled"))
             Assert.False(Ctl(form, "pnlTransferType").Visible)
             Assert.Equal(0, Stored("Kitchen").TransfersKey)
 
-            Menu(form, "Timeclock Setup", "Tips / Receipts")
+            SubMenu(form, "Tips / Receipts")
             Assert.True(Checked(form, "rdoTandGREnable") And Checked(form, "rdoTips") And Checked(form, "rdoTandGREuro"))
             Click(Ctl(form, "rdoTandGRDisable"))
             Assert.False(Ctl(form, "pnlCurrencyType").Visible)
             Assert.Equal(0, Stored("Kitchen").TipsAndGR)
 
-            Menu(form, "Timeclock Setup", "Punch Setup")
+            SubMenu(form, "Punch Setup")
             Assert.True(Checked(form, "rdoLastPunchEnable") And Checked(form, "rdoDisablePinEntry"))
             Dim repunch = CType(Ctl(form, "nudRepunchInterval"), NumericUpDown)
             Assert.Equal(7D, repunch.Value)
@@ -120,20 +123,20 @@ Public Class TimeclockScreensTests
             Application.DoEvents()
             Assert.True(Checked(form, "rdoUSFormat") And Checked(form, "rdoTimeFormat12"))
             Assert.Equal(General.defTimeZone, Ctl(form, "cboTimeZone").Text)
-            Menu(form, "Timeclock Setup", "Lunch Key")
+            SubMenu(form, "Lunch Key")
             Assert.True(Checked(form, "rdoLunchKeyDisable"))
         End Using
     End Sub
 
     <Fact>
     Public Sub CloudUpgrade_ListsAndCopiesTheClocks_AndStoresTheRefusedRegistration()
-        AddClock("Dock", "CU000001")
-        AddClock("Yard", "CU000002")
+        General.AddNewClockDBRecord(NewClock("Dock", "CU000001"), True, False)
+        General.AddNewClockDBRecord(NewClock("Yard", "CU000002"), True, False)
         Const port As Integer = 47941
         Dim savedUrl = IXVINOR.Settings.Default.PRIRORIOCloudUpgradeURL
         IXVINOR.Settings.Default.PRIRORIOCloudUpgradeURL = "http://localhost:" & port & "/clockupgrade"
         Dim server = Process.Start(New ProcessStartInfo("python3", Path.Combine(AdvancedStage.Bin, "..", "stubs", "CloudUpgrade", "cloud_upgrade.py") & " " & port) With {
-                                   .UseShellExecute = False, .RedirectStandardOutput = True})
+                                   .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
         Try
             Using form = Shown()
                 Menu(form, "Cloud Upgrade", "View Timeclocks")
@@ -230,6 +233,7 @@ Public Class TimeclockEngineTests
     Public Sub New(stage As TimeclockStage)
         Me.stage = stage
         File.Delete(General.GetDBSource())
+        General.InitDB()
     End Sub
 
     Private Shared Function Shown() As MainForm
@@ -293,7 +297,9 @@ Public Class TimeclockEngineTests
 
     <Fact>
     Public Sub UpdateClock_SendsTheStoredSetupToTheClockThroughTheEngine()
-        TimeclockScreensTests.AddClock("Lobby", "TC1", Sub(c) c.WelcomeMessage = Space(7) & "HELLO" & Space(8))
+        Dim lobby = TimeclockScreensTests.NewClock("Lobby", "TC1")
+        lobby.WelcomeMessage = Space(7) & "HELLO" & Space(8)
+        General.AddNewClockDBRecord(lobby, True, False)
         Using form = Shown()
             Menu(form, "Timeclock Setup")
             Dim names = CType(Ctl(form, "cboTSClockName"), ComboBox)

@@ -5,12 +5,18 @@ Imports System.Reflection
 ''' database, Files tree (made by the installer on Windows) and log.
 ''' </summary>
 Public Module ProgramFolder
-    Public Sub Reset()
+    Public Sub Clean()
         File.Delete(General.GetDBSource())
         File.Delete(ManageEnrollments.enrollmentDBPath)
         File.Delete(General.logFile)
         File.Delete(General.schedCommErrNotifyFlagFile)
-        If Directory.Exists(General.appPath & General.strFiles) Then Directory.Delete(General.appPath & General.strFiles, True)
+        For Each d In {General.appPath & General.strFiles, General.languagePath}
+            If Directory.Exists(d) Then Directory.Delete(d, True)
+        Next
+    End Sub
+
+    Public Sub Reset()
+        Clean()
         For Each d In {General.strRawPunch, "\Files\ToADP\", General.strArchiveRawPunch, General.strArchiveToPRIRORIO, General.strArchiveDB}
             Directory.CreateDirectory(General.appPath & d)
         Next
@@ -89,8 +95,7 @@ Public Class CollectSendTests
         For Each f In Directory.GetFiles(stage.DataDir)
             File.Delete(f)
         Next
-        ProgramFolder.Reset()
-        File.Delete(General.GetDBSource())
+        ProgramFolder.Clean()
         General.selectedClocks = New List(Of String)
     End Sub
 

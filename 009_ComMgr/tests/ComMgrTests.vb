@@ -20,7 +20,7 @@ Public Class ComMgrTests
             ProgramFolder.Reset()
             ProgramFolder.AddClock("DOCK1", "Dock", 4, 3, "")
             File.Copy(General.GetDBSource(), db)
-            ProgramFolder.Reset()
+            ProgramFolder.Clean()
         End If
     End Sub
 
