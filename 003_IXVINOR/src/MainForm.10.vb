@@ -266,6 +266,8 @@ Partial Public Class MainForm
             cboCloudSelectedClock.Items.Add(name)
         Next
         cboCloudSelectedClock.Text = strPleaseSelect
+        LblClockSerialNumber.Text = ""
+        LblCloudRegStatus.Text = ""
         BtnRegisterClock.Enabled = False
         ShowCloudPanel(pnlRegisterClock, 1)
     End Sub

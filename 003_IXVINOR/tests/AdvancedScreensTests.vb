@@ -415,4 +415,20 @@ Public Class AdvancedEngineTests
         Assert.Contains("command FW0001 first block", stage.Log)
         Assert.Contains("command FW0002 second block", stage.Log)
     End Sub
+    <Fact>
+    Public Sub Scratch_RestartThenClock()
+        General.StopIxnoNorEngine(General.strEthernetEngineName)
+        WaitForState(General.strEthernetEngineName, GalveLor.EngineStateType.STOPPED)
+        Dim cfg = General.GetIxnoNorConfiguration(0)
+        cfg.EventPath = Path.Combine(stage.Dir, "eng", "Ethernet", "Events2")
+        Assert.True(General.SetIxnoNorConfiguration(0, cfg))
+        Assert.True(General.StartIxnoNorEngine(General.strEthernetEngineName))
+        WaitForState(General.strEthernetEngineName, GalveLor.EngineStateType.RUNNING)
+        AddClock("Gate", "ADVST01", 0)
+        Try
+            stage.Clock("ADVST01")
+        Finally
+            Process.Start("cp", "-r " & stage.Dir & " /tmp/hb/stagecopy").WaitForExit()
+        End Try
+    End Sub
 End Class
