@@ -156,7 +156,7 @@ Partial Public Module General
             SetError(-1, "Unable to read the versions of clock " & Clk.ClockName & ".")
             Return -1
         End If
-        Clk.TerminalInfo = (If(details.ProductID, "").Trim & " " & details.OSVersion.Trim).Trim
+        Clk.TerminalInfo = (If(details.ProductID, "").Trim & "/" & details.OSVersion.Trim).TrimStart("/"c)
         Return 0
     End Function
 

@@ -363,7 +363,7 @@ Partial Public Class MainForm
         clock.ClockID = details.Name
         If Not String.IsNullOrEmpty(details.MAC) Then clock.MacAddr = details.MAC
         If Not String.IsNullOrWhiteSpace(details.OSVersion) Then
-            clock.TerminalInfo = (If(details.ProductID, "").Trim & " " & details.OSVersion.Trim).Trim
+            clock.TerminalInfo = (If(details.ProductID, "").Trim & "/" & details.OSVersion.Trim).TrimStart("/"c)
         End If
         If details.AuxDevice IsNot Nothing Then
             If details.AuxDevice.Contains(strIdentify) Then

@@ -227,7 +227,7 @@ Public Class AdvancedStage
         Dim paths = Function(name As String) "<ScriptPath>" & eng & "/" & name & "/Scripts</ScriptPath><DownloadPath>" & eng & "/" & name & "/Downloads</DownloadPath>" &
                                              "<EventPath>" & eng & "/" & name & "/Events</EventPath><EngineName>" & name & "</EngineName><EngineEnabled>true</EngineEnabled>"
         File.WriteAllText(Path.Combine(Dir, "GalveLor.xml"), "<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf & "<GalveLorConfig FormatVersion=""1""><EngineConfigurations>" &
-            "<IxnoNorEnetConfig>" & paths("Ethernet") & "<EngineConfigType>Ethernet</EngineConfigType><DefaultReadTimeout>2000</DefaultReadTimeout>" &
+            "<IxnoNorEnetConfig>" & paths("Ethernet") & "<EngineConfigType>Ethernet</EngineConfigType>" &
             "<ListenPort>" & ListenPort & "</ListenPort><Discoverable>false</Discoverable></IxnoNorEnetConfig>" &
             "<IxnoNorSerialConfig>" & paths("Serial") & "<EngineConfigType>Serial</EngineConfigType><AutoAnsPath>" & eng & "/Serial/AutoAns</AutoAnsPath>" &
             "<ModemScriptPath>" & eng & "/Serial/ModemScripts</ModemScriptPath></IxnoNorSerialConfig></EngineConfigurations></GalveLorConfig>" & vbLf)
@@ -268,10 +268,14 @@ Public Class AdvancedStage
         Return p
     End Function
 
-    ''' <summary>A stand-in clock with this server id dials in; returns once the engine has it online.</summary>
+    ''' <summary>
+    ''' A stand-in clock with this server id dials in; returns once the engine has it online. It
+    ''' repeats its hello less often than the engine's read timeout (15 s once the engine settings
+    ''' have gone through the program), which ends the clock's answer at connect.
+    ''' </summary>
     Public Sub Clock(name As String)
         clocks.Add(Run("mono", """" & Path.Combine(Bin, "TimeClock.exe") & """ enet port=" & ListenPort & " name=" & name & " serial=SN-" & name &
-                       " ""os=OS version V3.6Ct4"" product=6112R3 aux=PROX mac=00112233447A tz=UTC keepalive=5"))
+                       " ""os=OS version V3.6Ct4"" product=6112R3 aux=PROX mac=00112233447A tz=UTC keepalive=20"))
         Assert.True(WaitFor(Function() If(General.GetEngineClockDetails(General.strEthernetEngineName), {}).Any(
                                 Function(c) c.Name = name And c.ClockStatus = GalveLor.ClockStatus.Online), 60), "clock " & name & " not online:" & vbLf & Log)
     End Sub
@@ -414,21 +418,5 @@ Public Class AdvancedEngineTests
         End Using
         Assert.Contains("command FW0001 first block", stage.Log)
         Assert.Contains("command FW0002 second block", stage.Log)
-    End Sub
-    <Fact>
-    Public Sub Scratch_RestartThenClock()
-        General.StopIxnoNorEngine(General.strEthernetEngineName)
-        WaitForState(General.strEthernetEngineName, GalveLor.EngineStateType.STOPPED)
-        Dim cfg = General.GetIxnoNorConfiguration(0)
-        cfg.EventPath = Path.Combine(stage.Dir, "eng", "Ethernet", "Events2")
-        Assert.True(General.SetIxnoNorConfiguration(0, cfg))
-        Assert.True(General.StartIxnoNorEngine(General.strEthernetEngineName))
-        WaitForState(General.strEthernetEngineName, GalveLor.EngineStateType.RUNNING)
-        AddClock("Gate", "ADVST01", 0)
-        Try
-            stage.Clock("ADVST01")
-        Finally
-            Process.Start("cp", "-r " & stage.Dir & " /tmp/hb/stagecopy").WaitForExit()
-        End Try
     End Sub
 End Class

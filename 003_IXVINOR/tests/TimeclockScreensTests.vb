@@ -265,14 +265,15 @@ Public Class TimeclockEngineTests
             Click(Ctl(form, "btnTCNext"))
             Click(Ctl(form, "rdoTCEthernet"))
             Assert.Contains("SN-TC1", CType(Ctl(form, "cbTCEthSerNum"), ComboBox).Items.Cast(Of String))
-            Assert.Empty(Add(form, "Front", "rdoTCEthernet", "SN-TC1"))
+            Dim added = "Clock successfully added." & vbCrLf & "Please run Timeclock Setup to set up the clock."
+            Assert.Equal({added}, Add(form, "Front", "rdoTCEthernet", "SN-TC1").ToArray)
             Dim front = TimeclockScreensTests.Stored("Front")
             Assert.Equal({"TC1", "E", "SN-TC1"}, {front.ClockID, front.CommType, front.ClockSerial})
 
             Assert.Equal({"Duplicate Clock Name, Please re-enter"}, Add(form, "FRONT", "rdoTCEthernet", "SN-TC1").ToArray)
             Assert.Equal({"Clock Name cannot be blank"}, Answering(Sub() Click(Ctl(form, "btnTCSave"))).ToArray)
 
-            Assert.Empty(Add(form, "Back", "rdoTCDirect", "SN-S1", TimeclockStage.SerialDevice))
+            Assert.Equal({added}, Add(form, "Back", "rdoTCDirect", "SN-S1", TimeclockStage.SerialDevice).ToArray)
             Dim back = TimeclockScreensTests.Stored("Back")
             Assert.Equal({"D", "SN-S1", TimeclockStage.SerialDevice}, {back.CommType, back.ClockSerial, back.PortNo})
 
@@ -308,8 +309,12 @@ Public Class TimeclockEngineTests
             Assert.Equal({"Update successfully posted to clock Lobby" & vbCrLf & "Clock is restarting."},
                          Answering(Sub() Click(Ctl(form, "btnUpdateClock"))).ToArray)
         End Using
-        Console.WriteLine(stage.Log)
-        Assert.Contains("HELLO", stage.Log)
+        ' The setup download from the template, with the clock's settings, then the TCM parameters;
+        ' the host search was unknown (-1), so it is switched off and the clock reset.
+        Assert.Contains("[clock] command L02C00 0100A|I|       HELLO        ", stage.Log)
+        Assert.Contains("[clock] command L03C00 6000B|US/Eastern ", stage.Log)
+        Assert.Contains("[clock] command ZZDONE", stage.Log)
+        Assert.True(AdvancedStage.WaitFor(Function() stage.Log.Contains("[clock] command NETCAT0"), 30), stage.Log)
         Assert.Equal(0, TimeclockScreensTests.Stored("Lobby").HostSearchEnabled)
     End Sub
 End Class
