@@ -9,6 +9,13 @@ Friend Module FormDriver
         Return CType(GetType(MainForm).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(form), Control)
     End Function
 
+    Friend Function Shown() As MainForm
+        Dim form As New MainForm
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
     Friend Sub Click(c As Control)
         GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
         Application.DoEvents()
@@ -92,9 +99,7 @@ Public Class AdvancedScreensTests
 
     <Fact>
     Public Sub CollectionSchedule_IsAddedChangedAndDeleted_InTheDatabaseAndTheTaskScheduler()
-        Using form As New MainForm
-            form.Show()
-            Application.DoEvents()
+        Using form = Shown()
             Menu(form, "Collection Schedule")
             Click(Ctl(form, "btnCollScheduleAdd"))
             Ctl(form, "cboCollScheduleName").Text = "Nightly"
@@ -123,9 +128,7 @@ Public Class AdvancedScreensTests
         End Using
         ' Delete asks first, then removes the task and the record. (A new window: Mono's combo box
         ' raises no TextChanged for a pick made after its list was refilled.)
-        Using form As New MainForm
-            form.Show()
-            Application.DoEvents()
+        Using form = Shown()
             Menu(form, "Collection Schedule")
             Click(Ctl(form, "btnCollScheduleDelete"))
             Dim names = CType(Ctl(form, "cboCollScheduleName"), ComboBox)
@@ -141,9 +144,7 @@ Public Class AdvancedScreensTests
     Public Sub HostSettings_AreSaved_AndWithTheClocksAndSchedulesBackedUpAndRestored()
         Dim saved = {IXVINOR.Settings.Default.PRIRORIONamespace, IXVINOR.Settings.Default.PRIRORIOCookieDomain, IXVINOR.Settings.Default.PRIRORIOAuthWebService, IXVINOR.Settings.Default.PRIRORIOCustNo}
         Try
-            Using form As New MainForm
-                form.Show()
-                Application.DoEvents()
+            Using form = Shown()
                 ' Home's button opens Advanced Settings.
                 Click(Ctl(form, "btnAdvanced"))
                 Assert.True(Ctl(form, "pnlAdvancedSettings").Visible)
@@ -210,7 +211,26 @@ Public Class AdvancedStage
     Private ReadOnly clocks As New List(Of Process)
     Private ReadOnly output As New Text.StringBuilder
 
+    ' The service ports are the program's own, so one run of these tests at a time on a machine.
+    Private Shared ReadOnly lockFile As String = Path.Combine(Path.GetTempPath(), "IXVINOR.Tests.Advanced.lock")
+
+    Private Shared Function TakeLock() As Boolean
+        Try
+            Using f As New FileStream(lockFile, FileMode.CreateNew)
+                Dim pid = Text.Encoding.ASCII.GetBytes(Process.GetCurrentProcess().Id.ToString)
+                f.Write(pid, 0, pid.Length)
+            End Using
+            Return True
+        Catch ex As IOException
+            ' A lock whose run has ended is stale.
+            Dim holder As Integer
+            If Integer.TryParse(File.ReadAllText(lockFile), holder) AndAlso Not Process.GetProcesses().Any(Function(p) p.Id = holder) Then File.Delete(lockFile)
+            Return False
+        End Try
+    End Function
+
     Public Sub New()
+        Assert.True(WaitFor(AddressOf TakeLock, 1800), "another run holds " & lockFile)
         If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
         Dim eng = Path.Combine(Dir, "eng")
         For Each engine In {"Ethernet", "Serial"}
@@ -227,7 +247,7 @@ Public Class AdvancedStage
         Dim paths = Function(name As String) "<ScriptPath>" & eng & "/" & name & "/Scripts</ScriptPath><DownloadPath>" & eng & "/" & name & "/Downloads</DownloadPath>" &
                                              "<EventPath>" & eng & "/" & name & "/Events</EventPath><EngineName>" & name & "</EngineName><EngineEnabled>true</EngineEnabled>"
         File.WriteAllText(Path.Combine(Dir, "GalveLor.xml"), "<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf & "<GalveLorConfig FormatVersion=""1""><EngineConfigurations>" &
-            "<IxnoNorEnetConfig>" & paths("Ethernet") & "<EngineConfigType>Ethernet</EngineConfigType>" &
+            "<IxnoNorEnetConfig>" & paths("Ethernet") & "<EngineConfigType>Ethernet</EngineConfigType><DefaultReadTimeout>2000</DefaultReadTimeout>" &
             "<ListenPort>" & ListenPort & "</ListenPort><Discoverable>false</Discoverable></IxnoNorEnetConfig>" &
             "<IxnoNorSerialConfig>" & paths("Serial") & "<EngineConfigType>Serial</EngineConfigType><AutoAnsPath>" & eng & "/Serial/AutoAns</AutoAnsPath>" &
             "<ModemScriptPath>" & eng & "/Serial/ModemScripts</ModemScriptPath></IxnoNorSerialConfig></EngineConfigurations></GalveLorConfig>" & vbLf)
@@ -268,14 +288,10 @@ Public Class AdvancedStage
         Return p
     End Function
 
-    ''' <summary>
-    ''' A stand-in clock with this server id dials in; returns once the engine has it online. It
-    ''' repeats its hello less often than the engine's read timeout (15 s once the engine settings
-    ''' have gone through the program), which ends the clock's answer at connect.
-    ''' </summary>
+    ''' <summary>A stand-in clock with this server id dials in; returns once the engine has it online.</summary>
     Public Sub Clock(name As String)
         clocks.Add(Run("mono", """" & Path.Combine(Bin, "TimeClock.exe") & """ enet port=" & ListenPort & " name=" & name & " serial=SN-" & name &
-                       " ""os=OS version V3.6Ct4"" product=6112R3 aux=PROX mac=00112233447A tz=UTC keepalive=20"))
+                       " ""os=OS version V3.6Ct4"" product=6112R3 aux=PROX mac=00112233447A tz=UTC keepalive=5"))
         Assert.True(WaitFor(Function() If(General.GetEngineClockDetails(General.strEthernetEngineName), {}).Any(
                                 Function(c) c.Name = name And c.ClockStatus = GalveLor.ClockStatus.Online), 60), "clock " & name & " not online:" & vbLf & Log)
     End Sub
@@ -298,12 +314,13 @@ Public Class AdvancedStage
         If Not service.WaitForExit(30000) Then service.Kill()
         Directory.Delete(Dir, True)
         DatabaseTests.Cleanup()
+        File.Delete(lockFile)
     End Sub
 End Class
 
 ''' <summary>
-''' The Advanced Settings jobs that talk to the engines: engine paths and Start/Stop over WCF,
-''' Timeclock Status, Update Firmware and Manage Enrollments with a stand-in clock.
+''' The Advanced Settings jobs that reach a clock through the engines: Timeclock Status, Update
+''' Firmware and Manage Enrollments, with stand-in clocks.
 ''' </summary>
 <Collection("Program folder")>
 Public Class AdvancedEngineTests
@@ -328,12 +345,57 @@ Public Class AdvancedEngineTests
         Return clk
     End Function
 
-    Private Shared Function Shown() As MainForm
-        Dim form As New MainForm
-        form.Show()
-        Application.DoEvents()
-        Return form
+
+    Private Shared Function Status(form As MainForm, clockName As String) As String
+        Menu(form, "Advanced Settings", "Timeclock Status")
+        Dim names = CType(Ctl(form, "cboASWorkClockName"), ComboBox)
+        names.SelectedIndex = names.Items.IndexOf(clockName)
+        Click(Ctl(form, "btnASWorkNext"))
+        Return Ctl(form, "lblTimeclockStatus").Text
     End Function
+
+    <Fact>
+    Public Sub TimeclockStatus_ShowsTheClockOnline_AndOfflineOnceDisconnected()
+        AddClock("Gate", "ADVST01", 0)
+        stage.Clock("ADVST01")
+        Using form = Shown()
+            Assert.Equal("Clock 'Gate' is Online.", Status(form, "Gate"))
+            Assert.True(General.DisconnectIxnoNorClocks(General.strEthernetEngineName))
+            Assert.Equal("Clock 'Gate' is Offline.", Status(form, "Gate"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UpdateFirmware_SendsTheChosenFileToTheChosenClock()
+        AddClock("Lobby", "ADVFW01", 0)
+        stage.Clock("ADVFW01")
+        Dim firmware = Path.Combine(stage.Dir, "firmware.dld")
+        File.WriteAllLines(firmware, {"FW0001 first block", "FW0002 second block"})
+        Using form = Shown()
+            Menu(form, "Advanced Settings", "Update Firmware")
+            Dim names = CType(Ctl(form, "cboASWorkClockName"), ComboBox)
+            names.SelectedIndex = names.Items.IndexOf("Lobby")
+            Assert.Equal({"Update transmission successful"}, Answering(Sub() Click(Ctl(form, "btnASWorkNext")), firmware).ToArray)
+        End Using
+        Assert.Contains("command FW0001 first block", stage.Log)
+        Assert.Contains("command FW0002 second block", stage.Log)
+    End Sub
+End Class
+
+''' <summary>
+''' Configure AEE / AES: the engine paths go to the settings and to the engines over WCF, and the
+''' engines stop and start. A service of its own: an engine whose settings came through WCF has the
+''' defaults of the settings WCF does not carry (a 15 s read timeout, slow for the stand-in clocks).
+''' </summary>
+<Collection("Program folder")>
+Public Class EngineScreensTests
+    Implements IClassFixture(Of AdvancedStage)
+
+    Private ReadOnly stage As AdvancedStage
+
+    Public Sub New(stage As AdvancedStage)
+        Me.stage = stage
+    End Sub
 
     Private Shared Sub WaitForState(engine As String, state As GalveLor.EngineStateType)
         Assert.True(AdvancedStage.WaitFor(Function() General.GetIxnoNorEngineInfo(engine).State = state, 60), engine & " not " & state.ToString)
@@ -383,40 +445,5 @@ Public Class AdvancedEngineTests
             Assert.Equal({"Serial Engine Started"}, Answering(Sub() Click(Ctl(form, "btnStopAES"))).ToArray)
             WaitForState(General.strSerialEngineName, GalveLor.EngineStateType.RUNNING)
         End Using
-    End Sub
-
-    Private Shared Function Status(form As MainForm, clockName As String) As String
-        Menu(form, "Advanced Settings", "Timeclock Status")
-        Dim names = CType(Ctl(form, "cboASWorkClockName"), ComboBox)
-        names.SelectedIndex = names.Items.IndexOf(clockName)
-        Click(Ctl(form, "btnASWorkNext"))
-        Return Ctl(form, "lblTimeclockStatus").Text
-    End Function
-
-    <Fact>
-    Public Sub TimeclockStatus_ShowsTheClockOnline_AndOfflineOnceDisconnected()
-        AddClock("Gate", "ADVST01", 0)
-        stage.Clock("ADVST01")
-        Using form = Shown()
-            Assert.Equal("Clock 'Gate' is Online.", Status(form, "Gate"))
-            Assert.True(General.DisconnectIxnoNorClocks(General.strEthernetEngineName))
-            Assert.Equal("Clock 'Gate' is Offline.", Status(form, "Gate"))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub UpdateFirmware_SendsTheChosenFileToTheChosenClock()
-        AddClock("Lobby", "ADVFW01", 0)
-        stage.Clock("ADVFW01")
-        Dim firmware = Path.Combine(stage.Dir, "firmware.dld")
-        File.WriteAllLines(firmware, {"FW0001 first block", "FW0002 second block"})
-        Using form = Shown()
-            Menu(form, "Advanced Settings", "Update Firmware")
-            Dim names = CType(Ctl(form, "cboASWorkClockName"), ComboBox)
-            names.SelectedIndex = names.Items.IndexOf("Lobby")
-            Assert.Equal({"Update transmission successful"}, Answering(Sub() Click(Ctl(form, "btnASWorkNext")), firmware).ToArray)
-        End Using
-        Assert.Contains("command FW0001 first block", stage.Log)
-        Assert.Contains("command FW0002 second block", stage.Log)
     End Sub
 End Class

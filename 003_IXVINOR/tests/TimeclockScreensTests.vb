@@ -194,7 +194,7 @@ Public Class TimeclockStage
     Implements IDisposable
 
     Public Shared ReadOnly SerialDevice As String = "/dev/ttyS" & (28460 + Process.GetCurrentProcess().Id Mod 1000)
-    Private ReadOnly serialClock As Process
+    Private serialClock As Process
 
     Shared Sub New()
         Dim config = Path.Combine(Path.GetTempPath(), "IXVINOR.Tests.mono.config")
@@ -205,17 +205,26 @@ Public Class TimeclockStage
 
     Public Sub New()
         Environment.SetEnvironmentVariable("MONO_CONFIG", Nothing)
-        Clock("TC1")
-        Dim opts = Path.Combine(Dir, "serialclock.txt")
-        File.WriteAllLines(opts, {"serial=SN-S1", "os=OS version V4.1", "product=6112R3", "aux=NONE", "mac=0011223344AB", "tz=UTC"})
-        serialClock = Process.Start(New ProcessStartInfo("socat", "PTY,link=" & SerialDevice & ",raw,echo=0 ""EXEC:mono " & Path.Combine(Bin, "TimeClock.exe") & " serial @" & opts & """") With {
-                                    .UseShellExecute = False, .RedirectStandardError = True})
-        serialClock.BeginErrorReadLine()
+        Try
+            Dim opts = Path.Combine(Dir, "serialclock.txt")
+            File.WriteAllLines(opts, {"serial=SN-S1", "os=OS version V4.1", "product=6112R3", "aux=NONE", "mac=0011223344AB", "tz=UTC"})
+            serialClock = Process.Start(New ProcessStartInfo("socat", "PTY,link=" & SerialDevice & ",raw,echo=0 ""EXEC:mono " & Path.Combine(Bin, "TimeClock.exe") & " serial @" & opts & """") With {
+                                        .UseShellExecute = False, .RedirectStandardError = True})
+            serialClock.BeginErrorReadLine()
+            Clock("TC1")
+        Catch
+            ' xunit disposes no fixture whose constructor failed.
+            Dispose()
+            Throw
+        End Try
     End Sub
 
     Public Overloads Sub Dispose() Implements IDisposable.Dispose
-        If Not serialClock.HasExited Then serialClock.Kill()
-        serialClock.WaitForExit()
+        If serialClock IsNot Nothing AndAlso Not serialClock.HasExited Then
+            ' socat ends its child clock when it is stopped.
+            Process.Start("kill", "-TERM " & serialClock.Id).WaitForExit()
+            serialClock.WaitForExit(10000)
+        End If
         File.Delete(SerialDevice)
         MyBase.Dispose()
     End Sub
