@@ -1,3 +1,4 @@
+Imports System.Data.SQLite
 Imports System.Reflection
 
 ''' <summary>
@@ -379,6 +380,43 @@ Public Class AdvancedEngineTests
         End Using
         Assert.Contains("command FW0001 first block", stage.Log)
         Assert.Contains("command FW0002 second block", stage.Log)
+    End Sub
+
+    <Fact>
+    Public Sub ManageEnrollments_DeleteAll_IsStored_AndUpdateSendsItToTheBiometricClocks()
+        File.Delete(ManageEnrollments.enrollmentDBPath)
+        Using con As New SQLiteConnection("Data Source=" & ManageEnrollments.enrollmentDBPath)
+            con.Open()
+            Using cmd = con.CreateCommand
+                cmd.CommandText = "CREATE TABLE Enrollments(BadgeID TEXT PRIMARY KEY, ClockID TEXT, AllowPINEntry TEXT, DeleteBadge TEXT, Pending INTEGER);" &
+                    "INSERT INTO Enrollments VALUES ('000101', 'ADVEN01', 'True', 'False', 0), ('000102', 'ADVEN01', 'False', 'False', 0)"
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        ManageEnrollments.listNewClocks.Clear()
+        AddClock("Plant", "ADVEN01", 1)
+        stage.Clock("ADVEN01")
+        Using form = Shown()
+            Menu(form, "Advanced Settings", "Manage Enrollments")
+            Dim grid = CType(Ctl(form, "dgvManageEnroll"), DataGridView)
+            Dim update = Ctl(form, "btnUpdateTCEnrollments")
+            Assert.Equal(2, grid.Rows.Count)
+            Assert.False(update.Enabled)
+            Click(Ctl(form, "cboDeleteAll"))
+            Assert.True(grid.Rows.Cast(Of DataGridViewRow).All(Function(r) CBool(r.Cells(2).Value)))
+            Assert.True(update.Enabled)
+            Assert.Equal({"Enrollment updates sent to the timeclocks."}, Answering(Sub() Click(update)).ToArray)
+            Assert.Equal(0, grid.Rows.Count)
+        End Using
+        Assert.Contains("command L10C00|000101|1|1|0", stage.Log)
+        Assert.Contains("command L10C00|000102|0|1|0", stage.Log)
+        Using con As New SQLiteConnection("Data Source=" & ManageEnrollments.enrollmentDBPath)
+            con.Open()
+            Using cmd = con.CreateCommand
+                cmd.CommandText = "SELECT COUNT(*) FROM Enrollments"
+                Assert.Equal(0L, CLng(cmd.ExecuteScalar()))
+            End Using
+        End Using
     End Sub
 End Class
 
