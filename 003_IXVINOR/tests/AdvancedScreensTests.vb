@@ -28,28 +28,34 @@ Friend Module FormDriver
         If subEntry IsNot Nothing Then Click(Ctl(form, "pnlSubMenu").Controls.OfType(Of Button)().First(Function(b) b.Text = subEntry))
     End Sub
 
-    ''' <summary>Runs act while a timer answers the dialogs; returns the message box texts.</summary>
+    ''' <summary>
+    ''' Runs act while a timer answers the dialogs it opens; returns the message box texts. Each
+    ''' answer is posted, so a dialog it opens in turn is answered too.
+    ''' </summary>
     Friend Function Answering(act As Action, Optional path As String = Nothing) As List(Of String)
         Dim texts As New List(Of String)
+        Dim answered As New HashSet(Of Form)
         Dim dialogForm = GetType(CommonDialog).GetNestedType("DialogForm", BindingFlags.NonPublic)
+        Dim field = Function(o As Object, t As Type, name As String) t.GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
         Using t As New Timer With {.Interval = 200}
             AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form).ToList
+                                   For Each f In Application.OpenForms.Cast(Of Form).Where(Function(o) answered.Add(o)).ToList
                                        If f.GetType.Name = "MessageBoxForm" Then
-                                           texts.Add(CStr(f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                                           texts.Add(CStr(field(f, f.GetType, "msgbox_text")))
                                            Dim yes = f.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")
-                                           If yes IsNot Nothing Then yes.PerformClick() Else f.Close()
+                                           f.BeginInvoke(New Action(Sub() If yes IsNot Nothing Then yes.PerformClick() Else f.Close()))
                                        ElseIf dialogForm.IsInstanceOfType(f) Then
-                                           Dim owner = dialogForm.GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
-                                           If TypeOf owner Is FolderBrowserDialog Then DirectCast(owner, FolderBrowserDialog).SelectedPath = path
+                                           Dim owner = field(f, dialogForm, "owner")
                                            If TypeOf owner Is FileDialog Then
                                                ' As the user does: the name typed in, then Open.
-                                               Dim field = Function(name As String) GetType(FileDialog).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner)
-                                               CType(field("fileNameComboBox"), ComboBox).Text = path
-                                               CType(field("openSaveButton"), Button).PerformClick()
-                                           Else
-                                               f.DialogResult = DialogResult.OK
+                                               CType(field(owner, GetType(FileDialog), "fileNameComboBox"), ComboBox).Text = path
+                                               f.BeginInvoke(New Action(AddressOf CType(field(owner, GetType(FileDialog), "openSaveButton"), Button).PerformClick))
+                                           ElseIf TypeOf owner Is FolderBrowserDialog Then
+                                               DirectCast(owner, FolderBrowserDialog).SelectedPath = path
+                                               f.BeginInvoke(New Action(Sub() f.DialogResult = DialogResult.OK))
                                            End If
+                                       Else
+                                           answered.Remove(f)
                                        End If
                                    Next
                                End Sub
@@ -376,7 +382,8 @@ Public Class AdvancedEngineTests
             Menu(form, "Advanced Settings", "Update Firmware")
             Dim names = CType(Ctl(form, "cboASWorkClockName"), ComboBox)
             names.SelectedIndex = names.Items.IndexOf("Lobby")
-            Assert.Equal({"Update transmission successful"}, Answering(Sub() Click(Ctl(form, "btnASWorkNext")), firmware).ToArray)
+            ' (Mono's file dialog may first say its start folder is missing.)
+            Assert.Equal("Update transmission successful", Answering(Sub() Click(Ctl(form, "btnASWorkNext")), firmware).Last)
         End Using
         Assert.Contains("command FW0001 first block", stage.Log)
         Assert.Contains("command FW0002 second block", stage.Log)
