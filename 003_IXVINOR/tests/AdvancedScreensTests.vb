@@ -37,7 +37,7 @@ Friend Module FormDriver
         Dim answered As New HashSet(Of Form)
         Dim dialogForm = GetType(CommonDialog).GetNestedType("DialogForm", BindingFlags.NonPublic)
         Dim field = Function(o As Object, t As Type, name As String) t.GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
-        Using t As New Timer With {.Interval = 200}
+        Using t As New Timer With {.Interval = 1000}
             AddHandler t.Tick, Sub()
                                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(o) answered.Add(o)).ToList
                                        If f.GetType.Name = "MessageBoxForm" Then
@@ -47,7 +47,9 @@ Friend Module FormDriver
                                        ElseIf dialogForm.IsInstanceOfType(f) Then
                                            Dim owner = field(f, dialogForm, "owner")
                                            If TypeOf owner Is FileDialog Then
-                                               ' As the user does: the name typed in, then Open.
+                                               ' As the user does: the name typed in, then Open (again on a later tick
+                                               ' while the dialog stays).
+                                               answered.Remove(f)
                                                CType(field(owner, GetType(FileDialog), "fileNameComboBox"), ComboBox).Text = path
                                                f.BeginInvoke(New Action(AddressOf CType(field(owner, GetType(FileDialog), "openSaveButton"), Button).PerformClick))
                                            ElseIf TypeOf owner Is FolderBrowserDialog Then
@@ -352,12 +354,11 @@ Public Class AdvancedEngineTests
         Return clk
     End Function
 
-
     Private Shared Function Status(form As MainForm, clockName As String) As String
         Menu(form, "Advanced Settings", "Timeclock Status")
         Dim names = CType(Ctl(form, "cboASWorkClockName"), ComboBox)
         names.SelectedIndex = names.Items.IndexOf(clockName)
-        Click(Ctl(form, "btnASWorkNext"))
+        Assert.Empty(Answering(Sub() Click(Ctl(form, "btnASWorkNext"))))
         Return Ctl(form, "lblTimeclockStatus").Text
     End Function
 
@@ -376,15 +377,20 @@ Public Class AdvancedEngineTests
     Public Sub UpdateFirmware_SendsTheChosenFileToTheChosenClock()
         AddClock("Lobby", "ADVFW01", 0)
         stage.Clock("ADVFW01")
-        Dim firmware = Path.Combine(stage.Dir, "firmware.dld")
+        ' The file is picked in the firmware folder beside the program, where the dialog opens.
+        Directory.CreateDirectory(General.firmwareLoc)
+        Dim firmware = Path.Combine(General.firmwareLoc, "firmware.dld")
         File.WriteAllLines(firmware, {"FW0001 first block", "FW0002 second block"})
-        Using form = Shown()
-            Menu(form, "Advanced Settings", "Update Firmware")
-            Dim names = CType(Ctl(form, "cboASWorkClockName"), ComboBox)
-            names.SelectedIndex = names.Items.IndexOf("Lobby")
-            ' (Mono's file dialog may first say its start folder is missing.)
-            Assert.Equal("Update transmission successful", Answering(Sub() Click(Ctl(form, "btnASWorkNext")), firmware).Last)
-        End Using
+        Try
+            Using form = Shown()
+                Menu(form, "Advanced Settings", "Update Firmware")
+                Dim names = CType(Ctl(form, "cboASWorkClockName"), ComboBox)
+                names.SelectedIndex = names.Items.IndexOf("Lobby")
+                Assert.Equal({"Update transmission successful"}, Answering(Sub() Click(Ctl(form, "btnASWorkNext")), firmware).ToArray)
+            End Using
+        Finally
+            Directory.Delete(General.firmwareLoc, True)
+        End Try
         Assert.Contains("command FW0001 first block", stage.Log)
         Assert.Contains("command FW0002 second block", stage.Log)
     End Sub
@@ -392,38 +398,42 @@ Public Class AdvancedEngineTests
     <Fact>
     Public Sub ManageEnrollments_DeleteAll_IsStored_AndUpdateSendsItToTheBiometricClocks()
         File.Delete(ManageEnrollments.enrollmentDBPath)
-        Using con As New SQLiteConnection("Data Source=" & ManageEnrollments.enrollmentDBPath)
-            con.Open()
-            Using cmd = con.CreateCommand
-                cmd.CommandText = "CREATE TABLE Enrollments(BadgeID TEXT PRIMARY KEY, ClockID TEXT, AllowPINEntry TEXT, DeleteBadge TEXT, Pending INTEGER);" &
-                    "INSERT INTO Enrollments VALUES ('000101', 'ADVEN01', 'True', 'False', 0), ('000102', 'ADVEN01', 'False', 'False', 0)"
-                cmd.ExecuteNonQuery()
+        Try
+            Using con As New SQLiteConnection("Data Source=" & ManageEnrollments.enrollmentDBPath)
+                con.Open()
+                Using cmd = con.CreateCommand
+                    cmd.CommandText = "CREATE TABLE Enrollments(BadgeID TEXT PRIMARY KEY, ClockID TEXT, AllowPINEntry TEXT, DeleteBadge TEXT, Pending INTEGER);" &
+                        "INSERT INTO Enrollments VALUES ('000101', 'ADVEN01', 'True', 'False', 0), ('000102', 'ADVEN01', 'False', 'False', 0)"
+                    cmd.ExecuteNonQuery()
+                End Using
             End Using
-        End Using
-        ManageEnrollments.listNewClocks.Clear()
-        AddClock("Plant", "ADVEN01", 1)
-        stage.Clock("ADVEN01")
-        Using form = Shown()
-            Menu(form, "Advanced Settings", "Manage Enrollments")
-            Dim grid = CType(Ctl(form, "dgvManageEnroll"), DataGridView)
-            Dim update = Ctl(form, "btnUpdateTCEnrollments")
-            Assert.Equal(2, grid.Rows.Count)
-            Assert.False(update.Enabled)
-            Click(Ctl(form, "cboDeleteAll"))
-            Assert.True(grid.Rows.Cast(Of DataGridViewRow).All(Function(r) CBool(r.Cells(2).Value)))
-            Assert.True(update.Enabled)
-            Assert.Equal({"Enrollment updates sent to the timeclocks."}, Answering(Sub() Click(update)).ToArray)
-            Assert.Equal(0, grid.Rows.Count)
-        End Using
-        Assert.Contains("command L10C00|000101|1|1|0", stage.Log)
-        Assert.Contains("command L10C00|000102|0|1|0", stage.Log)
-        Using con As New SQLiteConnection("Data Source=" & ManageEnrollments.enrollmentDBPath)
-            con.Open()
-            Using cmd = con.CreateCommand
-                cmd.CommandText = "SELECT COUNT(*) FROM Enrollments"
-                Assert.Equal(0L, CLng(cmd.ExecuteScalar()))
+            ManageEnrollments.listNewClocks.Clear()
+            AddClock("Plant", "ADVEN01", 1)
+            stage.Clock("ADVEN01")
+            Using form = Shown()
+                Menu(form, "Advanced Settings", "Manage Enrollments")
+                Dim grid = CType(Ctl(form, "dgvManageEnroll"), DataGridView)
+                Dim update = Ctl(form, "btnUpdateTCEnrollments")
+                Assert.Equal(2, grid.Rows.Count)
+                Assert.False(update.Enabled)
+                Click(Ctl(form, "cboDeleteAll"))
+                Assert.True(grid.Rows.Cast(Of DataGridViewRow).All(Function(r) CBool(r.Cells(2).Value)))
+                Assert.True(update.Enabled)
+                Assert.Equal({"Enrollment updates sent to the timeclocks."}, Answering(Sub() Click(update)).ToArray)
+                Assert.Equal(0, grid.Rows.Count)
             End Using
-        End Using
+            Assert.Contains("command L10C00|000101|1|1|0", stage.Log)
+            Assert.Contains("command L10C00|000102|0|1|0", stage.Log)
+            Using con As New SQLiteConnection("Data Source=" & ManageEnrollments.enrollmentDBPath)
+                con.Open()
+                Using cmd = con.CreateCommand
+                    cmd.CommandText = "SELECT COUNT(*) FROM Enrollments"
+                    Assert.Equal(0L, CLng(cmd.ExecuteScalar()))
+                End Using
+            End Using
+        Finally
+            File.Delete(ManageEnrollments.enrollmentDBPath)
+        End Try
     End Sub
 End Class
 
