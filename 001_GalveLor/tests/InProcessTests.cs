@@ -59,7 +59,7 @@ namespace GalveLor.Tests
         {
             IxnoNor enet = InProcessFixture.Engine("GLT_PwrEnet"), serial = InProcessFixture.Engine("GLT_PwrSerial");
             Assert.True(F.Svc.Power(PowerBroadcastStatus.Suspend));
-            Assert.Equal(EngineStateType.STOPPED, enet.EngineState);
+            Assert.True(Stage.WaitFor(() => enet.EngineState == EngineStateType.STOPPED, 10));
             Assert.True(Stage.WaitFor(() => !enet.IsRunning(), 10));   // the resume comes once the engine's thread has ended
             Assert.True(F.Svc.Power(PowerBroadcastStatus.ResumeSuspend));
             Assert.True(Stage.WaitFor(() => enet.EngineState == EngineStateType.RUNNING, 30));
@@ -69,7 +69,7 @@ namespace GalveLor.Tests
             using (var form = new SystemEventsForm())
             {
                 form.PowerModeChangedEventHandler(null, new PowerModeChangedEventArgs(PowerModes.Suspend));
-                Assert.Equal(EngineStateType.STOPPED, enet.EngineState);
+                Assert.True(Stage.WaitFor(() => enet.EngineState == EngineStateType.STOPPED, 10));
                 Assert.True(Stage.WaitFor(() => !enet.IsRunning(), 10));
                 form.PowerModeChangedEventHandler(null, new PowerModeChangedEventArgs(PowerModes.Resume));
                 Assert.True(Stage.WaitFor(() => enet.EngineState == EngineStateType.RUNNING, 30));

@@ -43,12 +43,20 @@ namespace GalveLor.Tests
         {
             S.StartSmtp();
             S.StartService();
-            Assert.True(Stage.WaitFor(() => G.GetEngines().Any(e => e.Name == "GLT_Enet" && e.State == EngineStateType.RUNNING), 60), S.Output);
+            Assert.True(Stage.WaitFor(() => Call(g => g.GetEngines()).Any(e => e.Name == "GLT_Enet" && e.State == EngineStateType.RUNNING), 60), S.Output);
         }
 
         public IGalveLor G { get { return S.Client<IGalveLor>("IGalveLor"); } }
         public IIxnoNor X { get { return S.Client<IIxnoNor>("IIxnoNor"); } }
-        public string Id(string name) { return G.GetEngines().Single(e => e.Name == name).EngineID; }
+        public string Id(string name) { return Call(g => g.GetEngines()).Single(e => e.Name == name).EngineID; }
+
+        // One call on its own channel, closed after it: the service takes only so many open sessions.
+        public R Call<R>(Func<IGalveLor, R> call)
+        {
+            IGalveLor g = G;
+            try { return call(g); }
+            finally { ((IClientChannel)g).Abort(); }
+        }
 
         public void Dispose()
         {
@@ -65,16 +73,18 @@ namespace GalveLor.Tests
         [Fact]
         public void StartedServiceServesVersionAndEngines()
         {
-            Assert.Equal(typeof(GalveLorImpl).Assembly.GetName().Version.ToString(), F.G.GetVersion());
-            EngineInfo[] engines = F.G.GetEngines();
+            Assert.Equal(typeof(GalveLorImpl).Assembly.GetName().Version.ToString(), F.Call(g => g.GetVersion()));
+            EngineInfo[] engines = F.Call(g => g.GetEngines());
             Assert.Equal(new[] { "GLT_Enet", "GLT_Serial" }, engines.Select(e => e.Name));
-            EngineInfo enet = F.X.GetEngineInfo(engines[0].EngineID);
+            IIxnoNor x = F.X;
+            EngineInfo enet = x.GetEngineInfo(engines[0].EngineID);
             Assert.Equal(EngineConfigType.Ethernet, enet.ConfigTypeName);
             Assert.Equal(EngineStateType.RUNNING, enet.State);
             Assert.True(Stage.Listening(47316));
             // by name as well as by id; the engine that failed to start stays stopped
-            Assert.Equal(EngineStateType.STOPPED, F.X.GetEngineInfo("GLT_Serial").State);
-            Assert.Null(F.X.GetEngineInfo("nosuchengine"));
+            Assert.Equal(EngineStateType.STOPPED, x.GetEngineInfo("GLT_Serial").State);
+            Assert.Null(x.GetEngineInfo("nosuchengine"));
+            ((IClientChannel)x).Close();
         }
 
         [Fact]
@@ -143,6 +153,7 @@ namespace GalveLor.Tests
                                                  && a.ClockStatusInfo.ClockStatus == ClockStatus.Offline);
             Assert.True(x.RemoveEngineClock(enet, "GLTCLK2"));
             Assert.Equal(-1, x.SendEngineCommand(enet, "NoSuchCommand", null));
+            ((IClientChannel)x).Close();
             ((IClientChannel)events).Abort();   // Mono's duplex channel does not close cleanly
         }
 
@@ -195,6 +206,7 @@ namespace GalveLor.Tests
             string mail = F.S.Mails.Single(m => m.Contains("IxnoNor test notification message"));
             Assert.Contains("To: ops@example.com, boss@example.com", mail);
             Assert.Contains("Subject: IxnoNor Event Notification", mail);
+            ((IClientChannel)g).Close();
         }
 
         [Fact]

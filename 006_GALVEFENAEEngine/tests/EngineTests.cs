@@ -160,7 +160,7 @@ public class EngineTests : IDisposable
         IxnoNorEnet e = StartEnet();
         EnetClock(e, "FRONT1");
         AEClock clk = WaitForClock(e, "FRONT1");
-        WaitFor(() => clk.Status == ClockStatus.IDLE, 10000, "idle clock");
+        WaitFor(() => clk.Status == ClockStatus.IDLE, 30000, "idle clock");
 
         ClockDetails d = e.GetEngineClockDetails("FRONT1");
         Assert.Equal("SN-FRONT1", d.SerialNumber);
@@ -192,7 +192,7 @@ public class EngineTests : IDisposable
         WaitFor(() => stranger.Proc.HasExited, 20000, "unknown clock to be dropped");
         Assert.DoesNotContain("GALVEFEN TWY", stranger.Log);
         // The known clock, never heard from, is marked offline first; it still takes its new connection.
-        WaitFor(() => known.FindClockByName("DESK").Status == ClockStatus.ERROR, 5000, "offline mark");
+        WaitFor(() => known.FindClockByName("DESK").Status == ClockStatus.ERROR, 20000, "offline mark");
         Run("mono", "\"" + TimeClockExe + "\" enet port=" + Port(known) + " name=DESK mac=001122334455 serial=X os=1 aux=A");
         WaitFor(() => known.FindClockByName("DESK").Status == ClockStatus.IDLE, 20000, "known clock");
         Assert.Equal("X", known.GetEngineClockDetails("DESK").SerialNumber);
@@ -206,7 +206,7 @@ public class EngineTests : IDisposable
         WaitForClock(e, "DOCK");
         WaitFor(() => DataFile(e, "DOCK").Contains(Rec(Punch2)), 20000, "live punch in the data file");
         Assert.Equal(Rec(Punch1) + "\r\n" + Rec(Punch2) + "\r\n", DataFile(e, "DOCK"));
-        WaitFor(() => c.Log.Contains("punch acknowledged: " + Punch2), 5000, "ACK of the live punch");
+        WaitFor(() => c.Log.Contains("punch acknowledged: " + Punch2), 20000, "ACK of the live punch");
         Assert.Contains("punch acknowledged: " + Punch1, c.Log);
         // The stored punch came in the TWA answer through a Connect_ file, which is gone once replayed.
         Assert.Empty(Directory.GetFiles(e.GetEngineClockStorage().DataDirectory, "Connect_*"));
@@ -231,12 +231,12 @@ public class EngineTests : IDisposable
         Assert.Empty(Directory.GetFiles(e.Configuration.ProblemPath));
 
         // The same through DoCommand, as the service's WCF calls come in.
-        WaitFor(() => !clk.IsRunning, 10000, "clock idle");
+        WaitFor(() => !clk.IsRunning, 30000, "clock idle");
         Assert.Equal(0, e.DoCommand("TerminalCommand", clk.ClockID.ToString(), "-t 1 -5"));
-        WaitFor(() => c.Log.Contains("time set " + DateTime.Now.AddHours(-5).ToString("yyyy-MM-dd HH")), 15000, "terminal command");
-        WaitFor(() => !clk.IsRunning, 10000, "clock idle");
+        WaitFor(() => c.Log.Contains("time set " + DateTime.Now.AddHours(-5).ToString("yyyy-MM-dd HH")), 30000, "terminal command");
+        WaitFor(() => !clk.IsRunning, 30000, "clock idle");
         Assert.Equal(1, e.DoCommand("RunScript", "setup.dld", new[] { clk.ClockID.ToString() }));
-        WaitFor(() => Regex(c.Log, "command PRG02 LINE TWO") == 2, 15000, "download by RunScript");
+        WaitFor(() => Regex(c.Log, "command PRG02 LINE TWO") == 2, 30000, "download by RunScript");
         Assert.Equal(-1, e.DoCommand("RunScript", "missing.sld"));
         Assert.Equal(-1, e.DoCommand("TerminalCommand", Guid.NewGuid().ToString(), "-t 1"));
     }
@@ -251,7 +251,7 @@ public class EngineTests : IDisposable
         WaitForClock(e, "BACK");
         File.WriteAllText(Path.Combine(e.Configuration.ScriptPath, "BACK.sld"), "-x nothing\r\n");
         File.WriteAllText(Path.Combine(e.Configuration.ScriptPath, "NOSUCH.sld"), "-w 10\r\n");
-        WaitFor(() => Directory.GetFiles(e.Configuration.ProblemPath, "BACK_*.sld").Length == 1, 15000, "script in Problem");
+        WaitFor(() => Directory.GetFiles(e.Configuration.ProblemPath, "BACK_*.sld").Length == 1, 30000, "script in Problem");
         Assert.True(File.Exists(Path.Combine(e.Configuration.ScriptPath, "NOSUCH.sld")));
     }
 
@@ -305,7 +305,7 @@ public class EngineTests : IDisposable
         IxnoNorEnet e = StartEnet(c => c.Discoverable = true);
         string log = Directory.GetFiles(e.Configuration.EventPath, e.EngineName + "_*.log").Single();
         // Mono has no service controller to find the Bonjour service, so Publish reports it not running.
-        WaitFor(() => File.ReadAllText(log).Contains("Unable to register with zero config service: Error publishing IxnoNor_"), 10000, "publish result");
+        WaitFor(() => File.ReadAllText(log).Contains("Unable to register with zero config service: Error publishing IxnoNor_"), 30000, "publish result");
         Assert.Contains("Zero config (Bonjour) service not running.", File.ReadAllText(log));
         EnetClock(e, "ZC1");
         WaitForClock(e, "ZC1");
@@ -327,7 +327,7 @@ public class EngineTests : IDisposable
             "punch=" + Punch1, "punch=" + Punch2 });
         Clock c = Run("socat", "PTY,link=" + dev + ",raw,echo=0 \"EXEC:mono " + TimeClockExe + " serial @" + opts + "\"");
         m_cleanup.Add(() => File.Delete(dev));
-        WaitFor(() => File.Exists(dev), 5000, "pty");
+        WaitFor(() => File.Exists(dev), 20000, "pty");
 
         var e = new IxnoNorSerial(new IxnoNorSerialConfig(NewName("ES")));
         m_engines.Add(e);

@@ -111,8 +111,14 @@ namespace TimeClock
 
         static int RunEnet()
         {
-            var tcp = new TcpClient();
-            tcp.Connect(O("host", "127.0.0.1"), int.Parse(O("port", "2500")));
+            TcpClient tcp;
+            for (int tries = 1; ; tries++)
+            {
+                // a clock dials again while its server is not listening yet
+                tcp = new TcpClient();
+                try { tcp.Connect(O("host", "127.0.0.1"), int.Parse(O("port", "2500"))); break; }
+                catch (SocketException) when (tries < 20) { tcp.Close(); Thread.Sleep(500); }
+            }
             net = tcp.GetStream();
             Log("connected to " + tcp.Client.RemoteEndPoint);
             SendIdent();
