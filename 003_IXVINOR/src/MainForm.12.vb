@@ -222,6 +222,7 @@ Partial Public Class MainForm
             Me.Cursor = Cursors.Default
 
             If failed = "" Then
+                ClearPendingEnrollments()
                 MessageBox.Show("Enrollment updates sent to the timeclocks.", "Manage Enrollments")
                 btnUpdateTCEnrollments.Enabled = False
             Else

@@ -120,7 +120,7 @@ Public Module ManageEnrollments
     ''' <summary>
     ''' Appends the enrollment records for the clock to its setup download dldFile: the pending
     ''' badges, or all badges for a new clock or with bForce. vFilesAndFP also asks for the
-    ''' fingerprint templates. Deleted badges leave the database once written. Returns 0 or -1.
+    ''' fingerprint templates. Returns 0 or -1.
     ''' </summary>
     Public Function SetupDldEnrollmentsUpdates(ByVal dldFile As String, ByVal clockName As String, ByVal setupType As enrollmentUpdateType, ByVal bForce As Boolean) As Integer
         Try
@@ -143,13 +143,6 @@ Public Module ManageEnrollments
                         End Using
                     End Using
                 End Using
-                Using cmd As SQLiteCommand = con.CreateCommand
-                    cmd.CommandText = "DELETE FROM Enrollments WHERE DeleteBadge = @checked"
-                    cmd.Parameters.AddWithValue("@checked", checked.ToString)
-                    cmd.ExecuteNonQuery()
-                    cmd.CommandText = "UPDATE Enrollments SET Pending = 0"
-                    cmd.ExecuteNonQuery()
-                End Using
             End Using
             If newClock >= 0 Then listNewClocks.RemoveAt(newClock)
             logEnrollMessage("Enrollment updates added to " & dldFile & " for clock " & clockName)
@@ -160,5 +153,21 @@ Public Module ManageEnrollments
             Return -1
         End Try
     End Function
+
+    ''' <summary>
+    ''' Once every biometric clock has been sent the pending changes: deleted badges leave the
+    ''' database and no change is pending any more.
+    ''' </summary>
+    Public Sub ClearPendingEnrollments()
+        Using con As SQLiteConnection = OpenEnrollmentDB()
+            Using cmd As SQLiteCommand = con.CreateCommand
+                cmd.CommandText = "DELETE FROM Enrollments WHERE DeleteBadge = @checked"
+                cmd.Parameters.AddWithValue("@checked", checked.ToString)
+                cmd.ExecuteNonQuery()
+                cmd.CommandText = "UPDATE Enrollments SET Pending = 0"
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
 
 End Module

@@ -1,5 +1,6 @@
 Imports System.Data.SQLite
 Imports System.Reflection
+Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' Drives the real main window: finds its controls, clicks them, and answers the dialogs the jobs
@@ -408,8 +409,11 @@ Public Class AdvancedEngineTests
                 End Using
             End Using
             ManageEnrollments.listNewClocks.Clear()
+            ' two biometric clocks: each is sent the pending changes
             AddClock("Plant", "ADVEN01", 1)
             stage.Clock("ADVEN01")
+            AddClock("Yard", "ADVEN02", 1)
+            stage.Clock("ADVEN02")
             Using form = Shown()
                 Menu(form, "Advanced Settings", "Manage Enrollments")
                 Dim grid = CType(Ctl(form, "dgvManageEnroll"), DataGridView)
@@ -422,8 +426,8 @@ Public Class AdvancedEngineTests
                 Assert.Equal({"Enrollment updates sent to the timeclocks."}, Answering(Sub() Click(update)).ToArray)
                 Assert.Equal(0, grid.Rows.Count)
             End Using
-            Assert.Contains("command L10C00|000101|1|1|0", stage.Log)
-            Assert.Contains("command L10C00|000102|0|1|0", stage.Log)
+            Assert.Equal(2, Regex.Matches(stage.Log, Regex.Escape("command L10C00|000101|1|1|0")).Count)
+            Assert.Equal(2, Regex.Matches(stage.Log, Regex.Escape("command L10C00|000102|0|1|0")).Count)
             Using con As New SQLiteConnection("Data Source=" & ManageEnrollments.enrollmentDBPath)
                 con.Open()
                 Using cmd = con.CreateCommand

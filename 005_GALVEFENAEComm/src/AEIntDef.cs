@@ -23,7 +23,8 @@ namespace GALVEFEN.AEClocks
     public enum ClockStatus
     {
         [EnumMember] Unknown = 0, STATUS_UNKNOWN = Unknown,
-        [EnumMember] Offline = 1, OFFLINE = Offline, DISCONNECTED = Offline, Disconnected = Offline,
+        // the Ethernet engine's ERROR labels a clock offline (no answer, failed connect)
+        [EnumMember] Offline = 1, OFFLINE = Offline, DISCONNECTED = Offline, Disconnected = Offline, ERROR = Offline,
         [EnumMember] Connecting = 2,
         [EnumMember] Online = 3, ONLINE = Online, CONNECTED = Online, IDLE = Online, STATUS_READY = Online, Active = Online,
         [EnumMember] Running = 4, RUNNING = Running, STATUS_RUNNING = Running,
@@ -31,7 +32,7 @@ namespace GALVEFEN.AEClocks
         [EnumMember] Paused = 6, STATUS_PAUSED = Paused,
         [EnumMember] Disabled = 7, STATUS_DISABLED = Disabled,
         [EnumMember] NotOperational = 8, NOT_OPERATIONAL = NotOperational,
-        [EnumMember] Error = 9, ERROR = Error,
+        [EnumMember] Error = 9,
         // AEClock.IsRunning counts it as busy; the engines' ERROR (no answer, offline) must not
         // be, or an offline clock could never take its reconnect channel.
         STATUS_ERROR = 10,

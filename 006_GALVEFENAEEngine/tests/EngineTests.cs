@@ -192,7 +192,7 @@ public class EngineTests : IDisposable
         WaitFor(() => stranger.Proc.HasExited, 20000, "unknown clock to be dropped");
         Assert.DoesNotContain("GALVEFEN TWY", stranger.Log);
         // The known clock, never heard from, is marked offline first; it still takes its new connection.
-        WaitFor(() => known.FindClockByName("DESK").Status == ClockStatus.ERROR, 20000, "offline mark");
+        WaitFor(() => known.FindClockByName("DESK").Status == ClockStatus.Offline, 20000, "offline mark");
         Run("mono", "\"" + TimeClockExe + "\" enet port=" + Port(known) + " name=DESK mac=001122334455 serial=X os=1 aux=A");
         WaitFor(() => known.FindClockByName("DESK").Status == ClockStatus.IDLE, 20000, "known clock");
         Assert.Equal("X", known.GetEngineClockDetails("DESK").SerialNumber);
