@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' The main window as the program opens it: its Load builds the left menu, and each entry
 ''' shows its screen.
@@ -14,15 +12,6 @@ Public Class NavigationTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         DatabaseTests.Cleanup()
-    End Sub
-
-    Private Shared Function Ctl(form As MainForm, name As String) As Control
-        Return CType(GetType(MainForm).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(form), Control)
-    End Function
-
-    Private Shared Sub Click(c As Control)
-        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
-        Application.DoEvents()
     End Sub
 
     <Fact>

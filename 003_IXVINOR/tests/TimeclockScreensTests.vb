@@ -19,13 +19,6 @@ Public Class TimeclockScreensTests
         DatabaseTests.Cleanup()
     End Sub
 
-    Private Shared Function Shown() As MainForm
-        Dim form As New MainForm
-        form.Show()
-        Application.DoEvents()
-        Return form
-    End Function
-
     Friend Shared Function NewClock(name As String, id As String) As General.Clock
         Dim clk As New General.Clock
         General.defaultClockVal(clk)
@@ -244,13 +237,6 @@ Public Class TimeclockEngineTests
         File.Delete(General.GetDBSource())
         General.InitDB()
     End Sub
-
-    Private Shared Function Shown() As MainForm
-        Dim form As New MainForm
-        form.Show()
-        Application.DoEvents()
-        Return form
-    End Function
 
     ''' <summary>Add mode with a name, its connection and serial number, then OK; returns the messages.</summary>
     Private Shared Function Add(form As MainForm, name As String, connection As String, serial As String, Optional port As String = "") As List(Of String)
