@@ -150,7 +150,8 @@ public class EngineTests : IDisposable
         using (var tcp = new TcpClient("127.0.0.1", cfg.ListenPort)) Assert.True(tcp.Connected);
 
         Assert.True(e.Shutdown());
-        Assert.Equal(EngineStateType.STOPPED, e.EngineState);
+        // The engine's thread signals its end just before it sets STOPPED.
+        WaitFor(() => e.EngineState == EngineStateType.STOPPED, 5000, "STOPPED");
         Assert.Throws<SocketException>(() => new TcpClient("127.0.0.1", cfg.ListenPort));
     }
 
