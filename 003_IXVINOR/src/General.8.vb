@@ -207,9 +207,9 @@ Partial Public Module General
         End Try
     End Sub
     Private Sub BackgroundSendDownload_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles dnldBackgroundWorker.RunWorkerCompleted
-        ' Hiding the modal dialog ends ShowDialog in SendDownload.
+        ' Closing the modal dialog ends ShowDialog in SendDownload and gives its owner back.
         If Not statusDlg Is Nothing AndAlso statusDlg.Visible Then
-            statusDlg.Visible = False
+            statusDlg.Close()
         End If
     End Sub
     Public Function SendDownload(ByRef clock As General.Clock, ByRef dld As String, ByRef auxScript As String, Optional ByVal dnldDesc As String = Nothing) As Integer

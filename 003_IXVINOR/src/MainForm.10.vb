@@ -292,8 +292,8 @@ Partial Public Class MainForm
         Next
         cboTCClockName.Items.Clear()
         cboTCClockName.Text = strAddNamePrompt
-        btnTCNext.Enabled = True
-        btnTCNext.Visible = True
+        btnTCNext.Enabled = False
+        btnTCNext.Visible = False
         btnTCRefresh.Enabled = True
         btnTCRefresh.Visible = True
         cboTCClockName.Focus()

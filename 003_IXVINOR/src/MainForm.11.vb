@@ -393,6 +393,7 @@ Partial Public Class MainForm
     ''' Copy: the clock list, with its column titles, to the clipboard.
     ''' </summary>
     Private Sub btnClockCopyPasteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClockCopyPasteButton.Click
+        dgvClockList.ClipboardCopyMode = DataGridViewClipboardCopyMode.EnableAlwaysIncludeHeaderText
         dgvClockList.SelectAll()
         If dgvClockList.GetClipboardContent() IsNot Nothing Then
             Clipboard.SetDataObject(dgvClockList.GetClipboardContent())

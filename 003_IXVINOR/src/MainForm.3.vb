@@ -11,6 +11,9 @@ Partial Public Class MainForm
 #Region "Published Events"
 
     Protected Sub MainForm_CommProblem(ByVal Reason As String) Handles Me.CommProblem
+        NotifyIconCommProblem.Visible = True
+        NotifyIconCommProblem.ShowBalloonTip(3000)
+        NotifyIconTimer.Enabled = True
     End Sub
 #End Region
 

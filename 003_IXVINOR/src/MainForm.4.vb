@@ -36,8 +36,8 @@ Partial Public Class MainForm
 
     ''' <summary>
     ''' SendADP returns 0 on success; only then are the mail-problem icon and the stored send
-    ''' error cleared. Any other value leaves both set and shows one generic error, with the detail
-    ''' in the log.
+    ''' error cleared. Any other value leaves the error set, raises CommProblem (which shows the
+    ''' icon) and shows one generic error, with the detail in the log.
     ''' </summary>
     Public Sub finishPRIRORIOSend()
         Try
@@ -59,6 +59,7 @@ Partial Public Class MainForm
                     MessageBox.Show("Collection complete. No punches found.")
                 End If
             Else
+                RaiseEvent CommProblem("Punch transmit failed")
                 MessageBox.Show("Error with Clock Communications or Punch Transmit; check log.")
             End If
         Catch ex As Exception

@@ -386,10 +386,10 @@ ErrorHandler:
         End If
 
         regKey = My.Computer.Registry.LocalMachine.OpenSubKey(regKeyPrefixSer, True)
+        ' Without the key or its value no port is ticked.
+        comList = {}
         If Not (regKey Is Nothing) Then
-            regComs = regKey.GetValue(regValueComPorts).ToString
-            ' comList is replaced only when the registry key opens. Otherwise the list from an
-            ' earlier call stays in use.
+            regComs = regKey.GetValue(regValueComPorts, "").ToString
             comList = regComs.Split(CType(",", Char))
         End If
 

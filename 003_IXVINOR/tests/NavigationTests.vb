@@ -46,6 +46,13 @@ Public Class NavigationTests
             Dim subMenu = Ctl(form, "pnlSubMenu")
             Click(subMenu.Controls.OfType(Of Button)().First(Function(b) b.Text = "Configure AEE"))
             Assert.True(Ctl(form, "pnlConfigureAEE").Visible)
+
+            ' About names the version of the window's title.
+            Click(Ctl(form, "Button1"))
+            Using about = Application.OpenForms.OfType(Of AboutTCM).Single
+                Assert.EndsWith(" 5.1.1", form.Text)
+                Assert.StartsWith("PRIRORIO Time Collection Manager - Version  5.1.1 - Date", about.Controls.Find("lblAboutTCM", True).Single.Text)
+            End Using
         End Using
     End Sub
 End Class

@@ -136,6 +136,7 @@ Public Class TimeclockScreensTests
                 Dim grid = CType(Ctl(form, "dgvClockList"), DataGridView)
                 Assert.Equal({"Dock", "Yard"}, grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray)
                 Click(Ctl(form, "btnClockCopyPasteButton"))
+                Assert.Contains("Timeclock" & vbTab & "Serial Number" & vbTab & "Cloud ID", Clipboard.GetText())
                 Assert.Contains("Dock" & vbTab & "SN-CU000001", Clipboard.GetText())
                 Click(Ctl(form, "btnRegTcNext"))
                 Assert.True(Ctl(form, "pnlRegisterClock").Visible)
@@ -267,6 +268,10 @@ Public Class TimeclockEngineTests
 
             Assert.Equal({"Duplicate Clock Name, Please re-enter"}, Add(form, "FRONT", "rdoTCEthernet", "SN-TC1").ToArray)
             Assert.Equal({"Clock Name cannot be blank"}, Answering(Sub() Click(Ctl(form, "btnTCSave"))).ToArray)
+            ' Add shows the name prompt, which is no name: Next waits for one.
+            Click(Ctl(form, "btnTCAdd"))
+            Assert.Equal("<Enter Clock Name>", Ctl(form, "cboTCClockName").Text)
+            Assert.False(Ctl(form, "btnTCNext").Enabled)
 
             Assert.Equal({added}, Add(form, "Back", "rdoTCDirect", "SN-S1", TimeclockStage.SerialDevice).ToArray)
             Dim back = TimeclockScreensTests.Stored("Back")
@@ -292,6 +297,26 @@ Public Class TimeclockEngineTests
     End Sub
 
     <Fact>
+    Public Sub ConfigurePorts_OnAFreshMachine_ListsThePortsUnticked_AndStoresAPortsSettings()
+        Dim serialKey = Microsoft.Win32.Registry.LocalMachine
+        serialKey.DeleteSubKeyTree(General.regKeyPrefixSer, False)
+        Using form = Shown()
+            Menu(form, "Timeclock Connections")
+            Click(Ctl(form, "btnTCPortConfig"))
+            Dim boxes = Ctl(form, "pnlPorts").Controls.OfType(Of CheckBox).ToList
+            Assert.Equal(IO.Ports.SerialPort.GetPortNames.OrderBy(Function(n) n), boxes.Select(Function(c) c.Name).OrderBy(Function(n) n))
+            Assert.DoesNotContain(boxes, Function(c) c.Checked)
+            Click(boxes.Single(Function(c) c.Name = TimeclockStage.SerialDevice))
+            Dim settings = Application.OpenForms.OfType(Of frmCommPortSettings).Single
+            For Each name In {"rdoBitRate9600", "rdoParityEven", "rdoStopBits1"}
+                CType(settings.Controls.Find(name, True).Single, RadioButton).Checked = True
+            Next
+            Click(settings.Controls.Find("btnComPortOK", True).Single)
+        End Using
+        Assert.Equal("9600,e,1", serialKey.OpenSubKey(General.regKeyPrefixSer & "\" & TimeclockStage.SerialDevice).GetValue("Settings"))
+    End Sub
+
+    <Fact>
     Public Sub UpdateClock_SendsTheStoredSetupToTheClockThroughTheEngine()
         Dim lobby = TimeclockScreensTests.NewClock("Lobby", "TC1")
         lobby.WelcomeMessage = Space(7) & "HELLO" & Space(8)
@@ -303,6 +328,8 @@ Public Class TimeclockEngineTests
             Application.DoEvents()
             Assert.Equal({"Update successfully posted to clock Lobby" & vbCrLf & "Clock is restarting."},
                          Answering(Sub() Click(Ctl(form, "btnUpdateClock"))).ToArray)
+            ' The progress dialog is gone and the main window takes clicks again.
+            Assert.True(form.Enabled)
         End Using
         ' The setup download from the template, with the clock's settings, then the TCM parameters;
         ' the host search was unknown (-1), so it is switched off and the clock reset.

@@ -1187,8 +1187,10 @@ namespace GALVEFEN.AEClocks
                 case (ClockTaskCtrlStatus.TASK_CTRL_STOPPING):
                     {
                         // STATUS_READY goes through the Status setter, so writers are told each
-                        // time.
+                        // time. The sequence is over: events come back on, so the report of its
+                        // end reaches the engine.
                         Status = ClockStatus.STATUS_READY;
+                        this.EventsEnabled = true;
                         FireUpdateEvent(args);
 
                         break;
@@ -1224,15 +1226,11 @@ namespace GALVEFEN.AEClocks
                         // Status becomes READY before the event is raised, so listeners reading
                         // Status see READY.
                         Status = ClockStatus.STATUS_READY;
-                        FireUpdateEvent(args);
-
-                        // Events come back on only after FireUpdateEvent has run. If STARTING
-                        // turned them off for a network clock, this STOPPED update is not raised
-                        // to listeners.
                         if (!this.EventsEnabled)
                         {
                             this.EventsEnabled = true;
                         }
+                        FireUpdateEvent(args);
 
                     }
                     break;

@@ -253,6 +253,9 @@ public class EngineTests : IDisposable
         File.WriteAllText(Path.Combine(e.Configuration.ScriptPath, "BACK.sld"), "-x nothing\r\n");
         File.WriteAllText(Path.Combine(e.Configuration.ScriptPath, "NOSUCH.sld"), "-w 10\r\n");
         WaitFor(() => Directory.GetFiles(e.Configuration.ProblemPath, "BACK_*.sld").Length == 1, 30000, "script in Problem");
+        // A download whose file is missing fails before the clock answers anything.
+        File.WriteAllText(Path.Combine(e.Configuration.ScriptPath, "BACK-2.sld"), "-d absent.dld 1\r\n");
+        WaitFor(() => Directory.GetFiles(e.Configuration.ProblemPath, "BACK-2_*.sld").Length == 1, 30000, "failed download in Problem");
         Assert.True(File.Exists(Path.Combine(e.Configuration.ScriptPath, "NOSUCH.sld")));
     }
 

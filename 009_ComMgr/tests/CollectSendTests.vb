@@ -20,6 +20,9 @@ Public Module ProgramFolder
         For Each d In {General.strRawPunch, "\Files\ToADP\", General.strArchiveRawPunch, General.strArchiveToPRIRORIO, General.strArchiveDB}
             Directory.CreateDirectory(General.appPath & d)
         Next
+        For Each ico In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Files"), "*.ico")
+            File.Copy(ico, Path.Combine(General.filesDir, Path.GetFileName(ico)))
+        Next
         Assert.Equal(0, General.InitDB())
     End Sub
 
@@ -108,9 +111,22 @@ Public Class CollectSendTests
         File.WriteAllText(General.schedCommErrNotifyFlagFile, "")
         Dim listed As String() = Nothing
 
-        Using form As New MainForm
+        ' frmSelectClocks goes on in MainForm's default instance, the program's startup form.
+        Dim forms = GetType(MainForm).Assembly.GetType("IXVINOR.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Using form = CType(forms.GetType.GetProperty("MainForm").GetValue(forms), MainForm)
             form.Show()
             Application.DoEvents()
+            ' With the payroll host down the send fails and the comm-problem icon blinks.
+            stage.StopHost()
+            Try
+                Assert.Equal({"Error with Clock Communications or Punch Transmit; check log."},
+                             Answering(Sub() Click(Ctl(form, "btnCollectSend")), Sub(sel) DirectCast(sel.Controls("pnlClockList").Controls("Dock"), CheckBox).Checked = True))
+            Finally
+                stage.StartHost()
+            End Try
+            Assert.True(form.NotifyIconCommProblem.Visible)
+            Assert.True(CType(GetType(MainForm).GetProperty("NotifyIconTimer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), Timer).Enabled)
+
             Dim texts = Answering(Sub() Click(Ctl(form, "btnCollectSend")),
                                   Sub(sel)
                                       Dim boxes = sel.Controls("pnlClockList").Controls.OfType(Of CheckBox)
@@ -126,6 +142,7 @@ Public Class CollectSendTests
             Assert.DoesNotContain("GATE2", sent)
             Assert.True(File.Exists(gateFile))
             Assert.False(File.Exists(General.schedCommErrNotifyFlagFile))
+            Assert.False(form.NotifyIconCommProblem.Visible)
         End Using
     End Sub
 
