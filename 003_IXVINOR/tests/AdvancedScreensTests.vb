@@ -271,8 +271,11 @@ Public Class AdvancedStage
         service = Run("mono-service", "--no-daemon -l:" & Path.Combine(Dir, "svc.lock") & " -d:" & Dir & " GalveLor.exe")
         ' The -noservice switch of the program: ServiceController cannot see services here.
         General.CheckAEServiceRunning = False
-        Assert.True(WaitFor(Function() General.IsIxnoNorRunning(General.strEthernetEngineName) And General.IsIxnoNorRunning(General.strSerialEngineName), 90),
-                    "service not up:" & vbLf & Log)
+        If Not WaitFor(Function() General.IsIxnoNorRunning(General.strEthernetEngineName) And General.IsIxnoNorRunning(General.strSerialEngineName), 90) Then
+            ' xunit disposes no fixture whose constructor failed: the lock would hold up the next one.
+            Dispose()
+            Assert.Fail("service not up:" & vbLf & Log)
+        End If
     End Sub
 
     Public ReadOnly Property Log As String
