@@ -303,8 +303,9 @@ Public Class AdvancedStage
 
     ''' <summary>A stand-in clock with this server id dials in; returns once the engine has it online.</summary>
     Public Sub Clock(name As String)
+        ' Keep-alives further apart than the 5 s of quiet that ends a script's data input task.
         clocks.Add(Run("mono", """" & Path.Combine(Bin, "TimeClock.exe") & """ enet port=" & ListenPort & " name=" & name & " serial=SN-" & name &
-                       " ""os=OS version V3.6Ct4"" product=6112R3 aux=PROX mac=00112233447A tz=UTC keepalive=5"))
+                       " ""os=OS version V3.6Ct4"" product=6112R3 aux=PROX mac=00112233447A tz=UTC keepalive=10"))
         Assert.True(WaitFor(Function() If(General.GetEngineClockDetails(General.strEthernetEngineName), {}).Any(
                                 Function(c) c.Name = name And c.ClockStatus = GalveLor.ClockStatus.Online), 60), "clock " & name & " not online:" & vbLf & Log)
     End Sub

@@ -96,8 +96,9 @@ Public Class PayrollStage
         If clocks.ContainsKey(name) Then Kill(clocks(name))
         Dim mark = Guid.NewGuid.ToString("N")
         SyncLock output : output.AppendLine(mark) : End SyncLock
+        ' Keep-alives further apart than the 5 s of quiet that ends a script's data input task.
         clocks(name) = Run("mono", """" & Path.Combine(Bin, "TimeClock.exe") & """ enet port=" & Port + 5 & " name=" & name & " serial=SN-" & name &
-                           " ""os=OS version V3.6Ct4"" product=6112R3 aux=PROX mac=0011223344" & (&H70 + clocks.Count).ToString("X2") & " tz=UTC keepalive=5" &
+                           " ""os=OS version V3.6Ct4"" product=6112R3 aux=PROX mac=0011223344" & (&H70 + clocks.Count).ToString("X2") & " tz=UTC keepalive=10" &
                            String.Concat(punches.Select(Function(p) " ""live=" & p & """")))
         Dim since = Function() Log.Substring(Log.IndexOf(mark))
         Assert.True(WaitFor(Function() since().Contains("TZR00<1E>UTC") And
