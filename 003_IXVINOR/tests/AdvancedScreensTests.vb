@@ -271,12 +271,21 @@ Public Class AdvancedStage
         service = Run("mono-service", "--no-daemon -l:" & Path.Combine(Dir, "svc.lock") & " -d:" & Dir & " GalveLor.exe")
         ' The -noservice switch of the program: ServiceController cannot see services here.
         General.CheckAEServiceRunning = False
-        If Not WaitFor(Function() General.IsIxnoNorRunning(General.strEthernetEngineName) And General.IsIxnoNorRunning(General.strSerialEngineName), 90) Then
+        If Not WaitFor(AddressOf EnginesRunning, 90) Then
             ' xunit disposes no fixture whose constructor failed: the lock would hold up the next one.
             Dispose()
             Assert.Fail("service not up:" & vbLf & Log)
         End If
     End Sub
+
+    ''' <summary>
+    ''' Whether the service runs both engines. Mono's net.tcp can leave a connection made while the
+    ''' service opens unanswered for good, so a probe that hangs counts as no and the next one tries anew.
+    ''' </summary>
+    Public Shared Function EnginesRunning() As Boolean
+        Dim probe = Threading.Tasks.Task.Run(Function() General.IsIxnoNorRunning(General.strEthernetEngineName) And General.IsIxnoNorRunning(General.strSerialEngineName))
+        Return probe.Wait(15000) AndAlso probe.Result
+    End Function
 
     Public ReadOnly Property Log As String
         Get

@@ -16,8 +16,7 @@ Public Class GalveLorService
         ' The -noservice switch of the program: ServiceController cannot see services here.
         General.CheckAEServiceRunning = False
         Dim waitUntil = DateTime.Now.AddSeconds(90)
-        While Not (General.IsIxnoNorRunning(General.strEthernetEngineName) And General.IsIxnoNorRunning(General.strSerialEngineName)) _
-              And DateTime.Now < waitUntil And Not Process.HasExited
+        While Not AdvancedStage.EnginesRunning() And DateTime.Now < waitUntil And Not Process.HasExited
             Threading.Thread.Sleep(1000)
         End While
     End Sub
