@@ -66,7 +66,7 @@ Partial Public Class MainForm
         End If
 
         ' IsNullOrEmpty does not trim, so a name of only spaces passes this check.
-        If String.IsNullOrEmpty(cboTCClockName.Text) Then
+        If String.IsNullOrEmpty(cboTCClockName.Text) OrElse cboTCClockName.Text = strAddNamePrompt Then
             MessageBox.Show("Clock Name cannot be blank", "Warning", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If

@@ -273,7 +273,22 @@ Public Class TimeclockEngineTests
             Assert.Equal("<Enter Clock Name>", Ctl(form, "cboTCClockName").Text)
             Assert.False(Ctl(form, "btnTCNext").Enabled)
 
-            Assert.Equal({added}, Add(form, "Back", "rdoTCDirect", "SN-S1", TimeclockStage.SerialDevice).ToArray)
+            ' A name emptied after Next gets the prompt back as the box is left; that is still no name.
+            Dim nameBox = Ctl(form, "cboTCClockName")
+            nameBox.Text = "Back"
+            Click(Ctl(form, "btnTCNext"))
+            Click(Ctl(form, "rdoTCDirect"))
+            Ctl(form, "cbTCSerialSerNum").Text = "SN-S1"
+            Ctl(form, "txtTCPortNo").Text = TimeclockStage.SerialDevice
+            nameBox.Focus()
+            nameBox.Text = ""
+            Ctl(form, "btnTCSave").Focus()
+            Assert.Equal("<Enter Clock Name>", nameBox.Text)
+            Assert.Equal({"Clock Name cannot be blank"}, Answering(Sub() Click(Ctl(form, "btnTCSave"))).ToArray)
+            General.GetClockDBList()
+            Assert.Equal({"Front"}, General.ClockDBName.ToArray)
+            nameBox.Text = "Back"
+            Assert.Equal({added}, Answering(Sub() Click(Ctl(form, "btnTCSave"))).ToArray)
             Dim back = TimeclockScreensTests.Stored("Back")
             Assert.Equal({"D", "SN-S1", TimeclockStage.SerialDevice}, {back.CommType, back.ClockSerial, back.PortNo})
 
