@@ -239,14 +239,19 @@ Public Class TimeclockEngineTests
         General.InitDB()
     End Sub
 
-    ''' <summary>Add mode with a name, its connection and serial number, then OK; returns the messages.</summary>
-    Private Shared Function Add(form As MainForm, name As String, connection As String, serial As String, Optional port As String = "") As List(Of String)
+    ''' <summary>Add mode with a name, then Next, its connection and serial number.</summary>
+    Private Shared Sub Fill(form As MainForm, name As String, connection As String, serial As String, Optional port As String = "")
         If Not Ctl(form, "btnTCNext").Visible Then Click(Ctl(form, "btnTCAdd"))
         Ctl(form, "cboTCClockName").Text = name
         Click(Ctl(form, "btnTCNext"))
         Click(Ctl(form, connection))
         Ctl(form, If(connection = "rdoTCEthernet", "cbTCEthSerNum", "cbTCSerialSerNum")).Text = serial
         Ctl(form, "txtTCPortNo").Text = port
+    End Sub
+
+    ''' <summary>Fill, then OK; returns the messages.</summary>
+    Private Shared Function Add(form As MainForm, name As String, connection As String, serial As String, Optional port As String = "") As List(Of String)
+        Fill(form, name, connection, serial, port)
         Return Answering(Sub() Click(Ctl(form, "btnTCSave")))
     End Function
 
@@ -274,12 +279,8 @@ Public Class TimeclockEngineTests
             Assert.False(Ctl(form, "btnTCNext").Enabled)
 
             ' A name emptied after Next gets the prompt back as the box is left; that is still no name.
+            Fill(form, "Back", "rdoTCDirect", "SN-S1", TimeclockStage.SerialDevice)
             Dim nameBox = Ctl(form, "cboTCClockName")
-            nameBox.Text = "Back"
-            Click(Ctl(form, "btnTCNext"))
-            Click(Ctl(form, "rdoTCDirect"))
-            Ctl(form, "cbTCSerialSerNum").Text = "SN-S1"
-            Ctl(form, "txtTCPortNo").Text = TimeclockStage.SerialDevice
             nameBox.Focus()
             nameBox.Text = ""
             Ctl(form, "btnTCSave").Focus()
