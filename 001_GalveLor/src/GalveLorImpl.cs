@@ -1134,6 +1134,8 @@ namespace GalveLor
                 {
                     if (cbi.ClientCount == 0)
                     {
+                        eng.IxnoNorEvent -= new EventHandler<IxnoNorEventArg>(HandleEngineEvent);
+                        eng.IxnoNorClockEvent -= new EventHandler<IxnoNorClockEventArg>(HandleEngineClockEvent);
                         eng.IxnoNorEvent += new EventHandler<IxnoNorEventArg>(HandleEngineEvent);
                         eng.IxnoNorClockEvent += new EventHandler<IxnoNorClockEventArg>(HandleEngineClockEvent);
                     }
@@ -1233,6 +1235,7 @@ namespace GalveLor
 
                 if (bFirstClient)
                 {
+                    clock.ClockDataEvent -= new EventHandler<ClockDataEventArgs>(HandleClockDataEvent);
                     clock.ClockDataEvent += new EventHandler<ClockDataEventArgs>(HandleClockDataEvent);
                     GalveLor.WriteLog(LogLevel.Debug, string.Format("Service connected Engine {0} to terminal {1} data events", eng.EngineName, clock.ClockName), null);
                 }
