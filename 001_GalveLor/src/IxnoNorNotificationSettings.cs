@@ -193,8 +193,7 @@ namespace GalveLor
                 config.AppSettings.Settings.Add("ClientDomain", settings.DomainName);
                 
                 if (string.IsNullOrEmpty(settings.UserName) ||
-                    string.IsNullOrEmpty(settings.Password) ||
-                    string.IsNullOrEmpty(settings.DomainName))
+                    string.IsNullOrEmpty(settings.Password))
                 {
                     smtpSection.Network.DefaultCredentials = true;
                 }

@@ -488,8 +488,7 @@ namespace GalveLor
 
                 // Credentials
                 if (string.IsNullOrEmpty(m_notifySettings.UserName) ||
-                    string.IsNullOrEmpty(m_notifySettings.Password) ||
-                    string.IsNullOrEmpty(m_notifySettings.DomainName))
+                    string.IsNullOrEmpty(m_notifySettings.Password))
                 {
                     // What UseDefaultCredentials = true sets; Mono's setter throws NotImplementedException.
                     smtp.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials;
