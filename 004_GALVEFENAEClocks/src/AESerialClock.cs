@@ -873,9 +873,14 @@ namespace GALVEFEN.AEClocks
                         if ( writer == null )
                         {
                             // No delegate for writing, then just process the record ourself...
-                            if ( ProcessDataRecord(null , recResponse) < 0 )
+                            int processed = ProcessDataRecord(null , recResponse);
+                            if ( processed < 0 )
                             {
                                 throw ( new Exception("Error processing data record during SendRcvClockCommand: " + respPattern));
+                            }
+                            if ( processed > 0 )
+                            {
+                                SendAck(hCancel);
                             }
                         }
                         else
