@@ -317,6 +317,7 @@ namespace GALVEFEN.AEClocks
             DateTime tstart;
             TimeSpan tspan;
             TimeSpan tout = new TimeSpan(0,0,0,0,5000);
+            int strtInd = 0; // index of the record start in the buffer
 
             if (bWait && iComm.ReadTimeOut > 0)
             {
@@ -346,7 +347,8 @@ namespace GALVEFEN.AEClocks
                         infLen = iComm.BufferCount;
                         if (iComm.Peek(infLen - 1) == ClockUCSDataRecord.nRS)
                         {
-                            recLen = infLen;
+                            recLen = infLen - nxtInd;
+                            strtInd = nxtInd;
                             // Both flags are set so the loop exits at once.
                             bTimedOut = bRecExtracted = true;
                         }
@@ -354,6 +356,7 @@ namespace GALVEFEN.AEClocks
                     else
                     {
                         recLen = endInd - nxtInd;
+                        strtInd = nxtInd;
                         bRecExtracted = bTimedOut = true;
                     }
                 }
@@ -384,6 +387,14 @@ namespace GALVEFEN.AEClocks
             }
             if (bRecExtracted)
             {
+                if (strtInd > 0)
+                {
+                    byte[] skipArray = new byte[strtInd];
+                    if (iComm.ReadData(ref skipArray, strtInd, false) < 0)
+                    {
+                        return -1;
+                    }
+                }
                 byte[] destArray = new byte[recLen];
                 // The record is read into its own array before Extract parses it. A read failure
                 // returns -1 without touching the record fields.
@@ -858,6 +869,7 @@ namespace GALVEFEN.AEClocks
             TimeSpan tout = new TimeSpan(0, 0, 0, 0, 5000);
 
             bRecExtracted = bTimedOut = false;
+            int strtInd = 0; // index of the record start in the buffer
             if (bWait && iComm.ReadTimeOut > 0)
             {
                 tout = new TimeSpan(0, 0, 0, 0, iComm.ReadTimeOut);
@@ -880,6 +892,7 @@ namespace GALVEFEN.AEClocks
                     if (endInd > 0)
                     {
                         recLen = endInd - nxtInd + 1;
+                        strtInd = nxtInd;
                         bTimedOut = bRecExtracted = true;
                     }
                 }
@@ -888,6 +901,7 @@ namespace GALVEFEN.AEClocks
                 if (nxtInd == 0)
                 {
                     recLen = 1;
+                    strtInd = 0;
                     bTimedOut = bRecExtracted = true;
                 }
                 if (!bRecExtracted)
@@ -915,6 +929,14 @@ namespace GALVEFEN.AEClocks
             }
             if (bRecExtracted)
             {
+                if (strtInd > 0)
+                {
+                    byte[] skipArray = new byte[strtInd];
+                    if (iComm.ReadData(ref skipArray, strtInd, false) < 0)
+                    {
+                        return -1;
+                    }
+                }
                 byte[] destArray = new byte[recLen];
                 if (iComm.ReadData(ref destArray, recLen, false) < 0)
                 {

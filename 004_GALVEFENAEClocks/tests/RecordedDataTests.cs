@@ -1,4 +1,5 @@
 using System.IO;
+using System.Linq;
 using System.Text;
 using GALVEFEN.AEClocks;
 using GALVEFEN.AEComm;
@@ -9,10 +10,7 @@ public class RecordedDataTests
     // Reads a recorded file through the file channel, as the engine's replay of connect data does.
     static byte[] ReadThroughFileChannel(byte[] recorded)
     {
-        string path = Path.GetTempFileName();
-        File.WriteAllBytes(path, recorded);
-        var chan = new ClockFileCommChan(path);
-        Assert.True(chan.Connect());
+        ClockFileCommChan chan = Channel(recorded);
         byte[] buf = new byte[recorded.Length];
         Assert.Equal(recorded.Length, chan.ReadData(ref buf, -1, false));
         chan.Disconnect();
@@ -59,5 +57,33 @@ public class RecordedDataTests
         Assert.False(rec.Extract(frame));
         Assert.True(rec.Extract(new byte[] { 0x04 }));              // a lone EOT
         Assert.Equal(ClockUCSDataRecord.RecordType.EOT, rec.CommRecordType);
+    }
+
+    [Fact]
+    public void RecordsAreReadPastStrayBytesInTheStream()
+    {
+        // As the engine's replay of connect data reads them: record by record from the file channel.
+        var sent = new ClockUCSSerialDataRecord('A', '!', '!');
+        sent.SetData("PN00\x1E" + "0042");
+        sent.Encode();
+        var serial = new ClockUCSSerialDataRecord();
+        Assert.True(serial.Read(Channel(new byte[] { 0x7F, 0x00 }.Concat(sent.RecordData).ToArray()), null, false) > 0);
+        Assert.Equal("0042", serial.GetRecordDataString(2));
+
+        ClockFileCommChan chan = Channel(Ascii("~~\\A!\x1DPN00\x1E" + "0042\x1E\\A!\x1DPN00\x1E" + "0043\x1E"));
+        var enet = new ClockUCSEnetDataRecord();
+        Assert.True(enet.Read(chan, null, false) > 0);
+        Assert.Equal("0042", enet.GetRecordDataString(2));
+        Assert.True(enet.Read(chan, null, false) > 0);
+        Assert.Equal("0043", enet.GetRecordDataString(2));
+    }
+
+    static ClockFileCommChan Channel(byte[] recorded)
+    {
+        string path = Path.GetTempFileName();
+        File.WriteAllBytes(path, recorded);
+        var chan = new ClockFileCommChan(path);
+        Assert.True(chan.Connect());
+        return chan;
     }
 }
