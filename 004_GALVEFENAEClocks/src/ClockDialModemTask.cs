@@ -56,12 +56,12 @@ namespace GALVEFEN.AEClocks
 
                 // See if there are any non-numeric parts in the phone number string
                 Boolean foundNonNumber = false;
-                int v;
+                long v;
                 foreach(String s in argSplit)
                 {
-                    // Each part must parse as an Int32, so a single part above 2147483647 or with
-                    // a sign other than a leading minus fails.
-                    if (!Int32.TryParse(s, out v))
+                    // Each part must parse as an Int64, so a single part above 9223372036854775807
+                    // or with a sign other than a leading plus or minus fails.
+                    if (!Int64.TryParse(s, out v))
                     {
                         foundNonNumber = true;
                     }
