@@ -61,8 +61,8 @@ namespace GALVEFEN.AEClocks
                 if (nEnd > 0)
                 {
                     arg = arg.Substring(0, nEnd);
-                    // The result of Trim is discarded, so the kept message can end in spaces.
-                    arg.Trim();
+                    // Remove any spaces left between the message and the suffix.
+                    arg = arg.Trim();
                 }
 
                 m_message = arg;
