@@ -84,8 +84,7 @@ namespace GALVEFEN.AEClocks
                     if ((cmdLnArgs.pauseEvent != null) && cmdLnArgs.pauseEvent.WaitOne(0))
                     {
                         // This waits up to 5000 ms for the pause event. The result decides whether
-                        // this pass reads. When the event is not signalled, bProceed keeps its
-                        // value from the previous pass.
+                        // this pass reads. When the event is not signalled, the pass reads.
                         if (!cmdLnArgs.pauseEvent.WaitOne((int)5000))
                         {
                             bProceed = false;
@@ -94,6 +93,10 @@ namespace GALVEFEN.AEClocks
                         {
                             bProceed = true;
                         }
+                    }
+                    else
+                    {
+                        bProceed = true;
                     }
 
                     if (bProceed && !bDone)
