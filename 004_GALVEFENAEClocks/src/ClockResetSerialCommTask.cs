@@ -147,6 +147,13 @@ namespace GALVEFEN.AEClocks
                     {
                         throw new Exception("Invalid number of stop bits specified for reset comm task");
                     }
+
+                    // Store the validated settings
+                    m_baudRate = (SerialBaud)selectedBaudRate;
+                    m_parity = (parity == 'n') ? (int)System.IO.Ports.Parity.None :
+                        ((parity == 'o') ? (int)System.IO.Ports.Parity.Odd : (int)System.IO.Ports.Parity.Even);
+                    m_dataBits = dataBits;
+                    m_stopBits = stopBits;
                     return true;
                 }
                 catch (Exception)
