@@ -50,9 +50,9 @@ namespace GALVEFEN.AEClocks
                 if (nEnd > 0)
                 {
                     arg = arg.Substring(0, nEnd);
-                    // The result of Trim is discarded, so trailing spaces before the terminal ID
+                    // Trim so trailing spaces before the terminal ID do not
                     // stay in the path.
-                    arg.Trim();
+                    arg = arg.Trim();
                 }
 
                 FileInfo = new ClockFilePath(arg);
