@@ -48,12 +48,12 @@ namespace GALVEFEN.AEClocks
 
             // Set a time off into the future equal to sleep time
             DateTime waitTimeOff            = DateTime.Now + TimeSpan.FromMilliseconds(m_taskParams.SleepTime);
-            // A zero or negative SleepTime skips the loop entirely, so neither a done status nor a
-            // canceled status is ever reported.
+            // A zero or negative SleepTime still runs the loop body once, so a done or canceled
+            // status is always reported.
             TimeSpan waitTime               = TimeSpan.FromMilliseconds(m_taskParams.SleepTime);
         
             // Loop waiting for sleep time to run out
-            while(waitTime.TotalSeconds > 0d)
+            do
             {
                 // Recalculate the wait time
                 waitTime = waitTimeOff - DateTime.Now;
@@ -82,7 +82,7 @@ namespace GALVEFEN.AEClocks
                     // can overshoot the requested time by up to that much.
                     Thread.Sleep(500);
                 }
-            }
+            } while(waitTime.TotalSeconds > 0d);
         }
     }
 

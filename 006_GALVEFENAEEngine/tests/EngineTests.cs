@@ -220,7 +220,7 @@ public class EngineTests : IDisposable
         Clock c = EnetClock(e, "GATE", "live=" + Punch2, "delay=3000");
         AEClock clk = WaitForClock(e, "GATE");
         File.WriteAllText(Path.Combine(e.Configuration.DownloadPath, "setup.dld"), "PRG01 LINE ONE\r\nPRG02 LINE TWO\r\n");
-        File.WriteAllText(Path.Combine(e.Configuration.ScriptPath, "GATE-1.sld"), "-l gate_script.dat\r\n-t 1 2\r\n-d setup.dld\r\n-w 2\r\n");
+        File.WriteAllText(Path.Combine(e.Configuration.ScriptPath, "GATE-1.sld"), "-l gate_script.dat\r\n-t 1 2\r\n-d setup.dld\r\n-w 2\r\n-w 0\r\n");
 
         WaitFor(() => c.Log.Contains("command PRG02 LINE TWO"), 20000, "script run");
         Assert.Contains("command PRG01 LINE ONE", c.Log);
