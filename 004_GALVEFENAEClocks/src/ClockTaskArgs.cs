@@ -108,7 +108,7 @@ namespace GALVEFEN.AEClocks
                     }
                     return -1;
                 }
-                ind = cmdArgs.IndexOf("all", nTermStartInd, StringComparison.CurrentCultureIgnoreCase);
+                ind = String.Equals(cmdArgs.Substring(nTermStartInd).Trim(), "all", StringComparison.CurrentCultureIgnoreCase) ? nTermStartInd : -1;
                 if (ind >= 0)
                 {
                     // "all" sets both addresses to a space.
