@@ -41,11 +41,11 @@ namespace GALVEFEN.AEClocks
         private void Initiaize()
         {
             // The pause and cancel events start cleared. The run event starts set, and pause works
-            // by setting the pause event rather than clearing the run event.
+            // by setting the pause event and clearing the run event.
             m_pauseEvent        = new ManualResetEvent(false);
             m_cancelEvent       = new ManualResetEvent(false);
-            // The run event is never reset in this class, so while paused, the wait on the run
-            // event and cancel event returns the run event at once.
+            // Pause resets the run event, so while paused, the wait on the run event and cancel
+            // event blocks until resume or cancel.
             m_runEvent          = new ManualResetEvent(true);
             m_ctrlStatus        = ClockTaskCtrlStatus.TASK_CTRL_STOPPED;
             m_propLock          = new object();
@@ -156,16 +156,20 @@ namespace GALVEFEN.AEClocks
             // Pause only takes effect while running. The worker sees it the next time it waits
             // between task events.
             if (this.Status == ClockTaskCtrlStatus.TASK_CTRL_RUNNING){
+                m_runEvent.Reset();
                 m_pauseEvent.Set();
             }
         }
 
         public void Resume()
         {
-           // Clearing the pause event only unblocks a pause that happened during a retry wait. A
-           // pause during a task is released by the run event instead.
+           // Clearing the pause event unblocks a pause that happened during a retry wait. A
+           // pause during a task is released by setting the run event.
            if (this.Status == ClockTaskCtrlStatus.TASK_CTRL_PAUSED) 
+           {
                 m_pauseEvent.Reset();
+                m_runEvent.Set();
+           }
         }
 
         public void Cancel()
@@ -246,6 +250,8 @@ namespace GALVEFEN.AEClocks
             {
                 if (m_taskCtrlThread != null && m_taskCtrlThread.IsAlive)
                     m_cancelEvent.Set();
+                else
+                    m_taskCtrlThread = null;
 
                 this.Status = ClockTaskCtrlStatus.TASK_CTRL_STOPPED;
                 FireUpdateEvent();
@@ -412,13 +418,17 @@ namespace GALVEFEN.AEClocks
                 // return.
                 seq.DataRecordCount = m_dataRecordCount;
                 seq.KeepAliveCount = m_kAliveCount;
+                // Cleared before the STOPPED event below, so a listener can start the next sequence from it.
+                m_taskCtrlThread = null;
 
                 
                 FireUpdateEvent();
 
-                this.ActiveSequence = null;
-                // Cleared last, so RunSequence stays refused until everything above has finished.
-                m_taskCtrlThread = null;
+                lock (GetLockObject())
+                {
+                    if (m_activeSequence == seq)
+                        m_activeSequence = null;
+                }
             }
         }
 
