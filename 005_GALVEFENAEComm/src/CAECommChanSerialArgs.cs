@@ -63,9 +63,11 @@ namespace GALVEFEN.AEComm
 
         public CAECommChanSerialArgs( CAECommChanSerialArgs src )
         {
-            // This copy leaves the modem init string unset and does not copy CommType, so the
-            // copy's CommType keeps the enum default.
+            // This copy takes every setting from the source, including the modem init string
+            // and CommType.
             m_baudRate = src.m_baudRate;
+            m_modemInitStr = src.m_modemInitStr;
+            m_commType = src.m_commType;
             m_dataBits = src.m_dataBits;
             m_deviceName = src.m_deviceName;
             m_handShake = src.m_handShake;
