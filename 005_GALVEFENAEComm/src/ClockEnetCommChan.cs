@@ -315,9 +315,12 @@ namespace GALVEFEN.AEComm
         }
         public int ReadData(WaitHandle hCancel, bool bWait)
         {
-            // hCancel is not used. The return value is the buffered count, and any read error is
-            // ignored.
-            this.GetData(bWait);
+            // hCancel is not used. The return value is the buffered count, or -1 on a read
+            // error.
+            if (this.GetData(bWait) < 0)
+            {
+                return -1;
+            }
             return this.Buffer.DataCount;
         }
 
