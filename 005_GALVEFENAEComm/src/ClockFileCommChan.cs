@@ -328,9 +328,18 @@ namespace GALVEFEN.AEComm
             if (m_fStream == null)
                return -1;
 
-            // Writing goes into the same stream at the current position, which moves the read
-            // position forward past the written bytes.
-            m_fStream.Write(dataBuf, 0, dataBuf.Length);
+            // Writing goes to the end of the same stream; the read position is kept, so unread
+            // data is neither overwritten nor skipped.
+            long readPos = m_fStream.Position;
+            try
+            {
+               m_fStream.Seek(0, SeekOrigin.End);
+               m_fStream.Write(dataBuf, 0, dataBuf.Length);
+            }
+            finally
+            {
+               m_fStream.Position = readPos;
+            }
 
             if(HaveDataListeners)
             {
