@@ -68,11 +68,14 @@ namespace GALVEFEN
         /// <param name="item">Item to add</param>
         public new void Add(T item)
         {
-            // Contains and Add each lock separately, so two threads adding the same item at once
-            // can both pass this check and add a duplicate.
-            if (!Contains(item))
+            // The check and the add run under the collection's sync root, so the item is added
+            // at most once.
+            lock (SyncRoot)
             {
-                base.Add(item);
+                if (!Contains(item))
+                {
+                    base.Add(item);
+                }
             }
             // The event fires even when the item was already present and nothing was added.
             FireListUpdate(SimpleListOperation.AddItem, item);
