@@ -119,13 +119,13 @@ namespace GALVEFEN.AEEngine {
 			this.ReadSettings(null);
 		}
 		/// <summary>
-		/// The url argument is not used. EngineName is set after ReadSettings, so settings are read
-		/// under a null engine name here.
+		/// The url argument is passed to ReadSettings; a null or empty url uses the engine's
+		/// settings key.
 		/// </summary>
 		public IxnoNorClockFileStorage(String enginename, String url) {
 			this.SetDefaults();
-			this.ReadSettings(null);
 			this.EngineName = enginename;
+			this.ReadSettings(url);
 		}
 		~IxnoNorClockFileStorage() {
 			lock(m_ClockFileStorageInfo) {
@@ -373,10 +373,10 @@ namespace GALVEFEN.AEEngine {
 			lock(GetSyncObject()) {
 				if(this.AppendDatetoDataFile) {
 					StringBuilder buf = new StringBuilder(m_commonDataFileName);
-					buf.AppendFormat("_{0}{1}", DateTime.Now.ToString(this.m_dateFormat), this.m_defaultExt);
+					buf.AppendFormat("_{0}{1}", DateTime.Now.ToString(this.DateFormat), this.DefaultExtension);
 					commondatafile = buf.ToString();
 				} else {
-					commondatafile = m_commonDataFileName + this.m_defaultExt;
+					commondatafile = m_commonDataFileName + this.DefaultExtension;
 				}
 				return commondatafile;
 			}
@@ -471,10 +471,12 @@ namespace GALVEFEN.AEEngine {
 		/// </summary>
 		ClockFileStorageItem GetClockStorageItem(String clockname) {
 			try {
-				if(this.m_ClockFileStorageInfo.ContainsKey(clockname)) {
-					return m_ClockFileStorageInfo[clockname];
+				lock(this.m_ClockFileStorageInfo) {
+					if(this.m_ClockFileStorageInfo.ContainsKey(clockname)) {
+						return m_ClockFileStorageInfo[clockname];
+					}
+					return this.AddClockFileStorage(clockname);
 				}
-				return this.AddClockFileStorage(clockname);
 			} catch(KeyNotFoundException) {
 				return null;
 			}
@@ -496,7 +498,7 @@ namespace GALVEFEN.AEEngine {
 					dir = this.DataDirectory;
 				}
 				if(String.IsNullOrEmpty(ext)) {
-					ext = this.m_defaultExt;
+					ext = this.DefaultExtension;
 				}
 				if(String.IsNullOrEmpty(basename)) {
 					basename = "GALVEFENClockData";
@@ -506,7 +508,7 @@ namespace GALVEFEN.AEEngine {
 					return null;
 				}
 				dir = this.DataDirectory;
-				ext = this.m_defaultExt;
+				ext = this.DefaultExtension;
 				basename = clockname;
 			}
 			// Throws rather than return a partial path. The callers in Write turn this into -1.
@@ -519,7 +521,7 @@ namespace GALVEFEN.AEEngine {
 				try {
 					DateTime now = DateTime.Now;
 					StringBuilder buf = new StringBuilder(basename);
-					buf.AppendFormat("_{0}{1}", now.ToString(this.m_dateFormat), ext);
+					buf.AppendFormat("_{0}{1}", now.ToString(this.DateFormat), ext);
 					String fn = buf.ToString();
 					filename = System.IO.Path.Combine(dir, fn);
 				} catch(Exception) {
