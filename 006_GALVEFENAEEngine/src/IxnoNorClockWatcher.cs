@@ -134,16 +134,21 @@ namespace GALVEFEN.AEEngine {
 									// rest of the list.
 									if(!m_runEvent.WaitOne(0)) { break; }
 									if(!clock.IsRunning) {
-										clock.GetClockCommChannel();
-										if(clock.HaveWork) {
-											clock.DoWork();
+										try {
+											clock.GetClockCommChannel();
+											if(clock.HaveWork) {
+												clock.DoWork();
+											}
+										}
+										catch(Exception ex) {
+											System.Diagnostics.Trace.TraceError("IxnoNor ClockWatcher: clock service failed: " + ex);
 										}
 									}
 								}
 							}
 							DateTime t1 = DateTime.Now;
 							TimeSpan dt = t1 - t0;
-							if(dt.TotalMilliseconds < 1000.0) {
+							if(dt.TotalMilliseconds >= 0.0 && dt.TotalMilliseconds < 1000.0) {
 								System.Threading.Thread.Sleep(1000 - (int)dt.TotalMilliseconds);
 							}
 						}
