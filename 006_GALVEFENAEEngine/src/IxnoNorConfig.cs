@@ -123,13 +123,16 @@ namespace GALVEFEN.AEEngine
             try
             {
                 m_bReady = false;
-                // scripts directory (auto created)
-                string appdir = Path.Combine(IxnoNor.ATSAEAppDir, EngineName);
-                m_scriptPath = Path.Combine(appdir, DfltScriptDirName);
-                // download directory (auto created) - place auto downloaded files here
-                m_downloadPath = Path.Combine(appdir, DfltDownloadDirName);
-                // event directory (auto created) - place all event script files here.
-                m_eventPath = Path.Combine(appdir, DfltEventDirName);
+                if (EngineName != null)
+                {
+                    // scripts directory (auto created)
+                    string appdir = Path.Combine(IxnoNor.ATSAEAppDir, EngineName);
+                    m_scriptPath = Path.Combine(appdir, DfltScriptDirName);
+                    // download directory (auto created) - place auto downloaded files here
+                    m_downloadPath = Path.Combine(appdir, DfltDownloadDirName);
+                    // event directory (auto created) - place all event script files here.
+                    m_eventPath = Path.Combine(appdir, DfltEventDirName);
+                }
                 m_engineEnabled = true;
                 m_engineDesc = "";
                 m_engineConfigType = EngineConfigType.Unknown;
