@@ -38,6 +38,7 @@ namespace GALVEFEN.AEEngine
         public IxnoNorEnetConfig(string name, int port) 
             : base(name)
         {
+            m_listenPort = port;
         }
 
         protected override void SetDefaults()
@@ -116,14 +117,14 @@ namespace GALVEFEN.AEEngine
             {
                 int iRet;
                 string path = EngineRegistryPath;
-                // The port is written only when the base settings were stored (result 0 or above),
-                // yet this method still returns 1 when they were not.
+                // The port is written only when the base settings were stored (result 0 or above);
+                // otherwise the base result is returned.
                 iRet = base.WriteSettings();
                 if (iRet >= 0)
                 {
                     Registry.SetValue(path, "ListenPort", ListenPort, RegistryValueKind.DWord);
                 }
-                return 1;
+                return (iRet >= 0) ? 1 : iRet;
             }
             catch (Exception)
             {
