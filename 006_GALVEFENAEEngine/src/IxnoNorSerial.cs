@@ -971,8 +971,8 @@ namespace GALVEFEN.AEEngine
 
 						// The SR11 reply may arrive late or behind other records, so more records
 						// are read on the same port until the serial number tag is seen. Without a
-						// MAC reply no further read is issued, and the loop ends only when record
-						// becomes null or the data changes type.
+						// MAC reply no further read is issued and the loop ends; otherwise it ends
+						// when record becomes null or the data changes type.
 						while (record != null && !needSNTx && record.CommRecordType == ClockUCSDataRecord.RecordType.INCOMING_DATA)
 						{
 							byte[] data = (byte[])record.GetRecordData(2);
@@ -1000,6 +1000,10 @@ namespace GALVEFEN.AEEngine
 								if (gotMacRsp)
 								{
 									record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand(null, "SR11", hCancel, minTxWaitMS, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref gotSNRsp);
+								}
+								else
+								{
+									record = null;
 								}
 							}
 						}
