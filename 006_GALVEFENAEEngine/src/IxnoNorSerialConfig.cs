@@ -323,6 +323,7 @@ namespace GALVEFEN.AEEngine
                     Registry.SetValue(ERegPath, ModemScriptDirRegName, ModemScriptPath, RegistryValueKind.String);
                     Registry.SetValue(ERegPath, AutoAnsDirRegName, AutoAnsPath, RegistryValueKind.String);
                 }
+                else return -1;
             }
             catch (Exception )
             {
