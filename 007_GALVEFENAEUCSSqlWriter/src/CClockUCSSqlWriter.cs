@@ -36,6 +36,8 @@ namespace GALVEFEN.AEUCSSqlWriter
 
         protected UCSSqlMessageLogger m_msgLogger;
 
+        private static readonly object s_writeLock = new object();
+
 
         internal CClockUCSSqlWriter(CUCSSqlConfiguration config)
         {
@@ -172,6 +174,7 @@ namespace GALVEFEN.AEUCSSqlWriter
 
                 transList = GetMatchingTransactions(iClock, iDataRec);
                 // if we have found a matching transaction , we can now parse data 
+                lock (s_writeLock)
                 if (transList != null)
                 {
                     intersection = new List<CUCSSqlTableValueMap>();
@@ -180,8 +183,8 @@ namespace GALVEFEN.AEUCSSqlWriter
                     {
                         if (iClock != null)
                         {
-                            // This sets ClockName on a shared transaction object, so concurrent
-                            // writes for different clocks can overwrite each other's value.
+                            // This sets ClockName on a shared transaction object; the lock keeps
+                            // concurrent writes for different clocks from overwriting each other's value.
                             ucsSqlTransaction.ClockName = iClock.ClockName;
                         }
                         else
@@ -245,6 +248,7 @@ namespace GALVEFEN.AEUCSSqlWriter
                 // Find all possible matching transactions, that match our data record
                 lstTrans = m_clockStatusTransactions;
                 // if we have found a matching transaction , we can now parse data 
+                lock (s_writeLock)
                 if (lstTrans != null)
                 {
                     intersection = new List<CUCSSqlTableValueMap>();
