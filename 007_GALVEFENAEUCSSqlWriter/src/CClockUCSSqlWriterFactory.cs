@@ -142,11 +142,12 @@ namespace GALVEFEN.AEUCSSqlWriter
 
             try
             {
-                // m_msgLogger is null before Initialize, so this call throws and the catch then
-                // throws again on the null logger.
+                // m_msgLogger is null before Initialize, so the error is only logged once a
+                // logger exists.
                 if (!m_bInitSuccess)
                 {
-                    LastErrorMessage = m_msgLogger.LogError("ERR_INITIALIZE", NLog.LogLevel.Error, "CClockUCSSqlWriterFactory") ;
+                    if (m_msgLogger != null)
+                        LastErrorMessage = m_msgLogger.LogError("ERR_INITIALIZE", NLog.LogLevel.Error, "CClockUCSSqlWriterFactory") ;
                     return null; 
                 }
 
