@@ -539,8 +539,7 @@ namespace GALVEFEN.AEUCSSqlWriter
                             {
                                 return false;
                             }
-                            string appendStr = this.UCSAppended + "\0x1E";
-                            return (testStr.EndsWith(appendStr));
+                            return (testStr.EndsWith(this.UCSAppended));
                         }
                     }
 
@@ -745,8 +744,7 @@ namespace GALVEFEN.AEUCSSqlWriter
                             {
                                 return false;
                             }
-                            string appendStr = this.UCSAppended + "\0x1E";
-                            return (testStr.EndsWith(appendStr));
+                            return (testStr.EndsWith(this.UCSAppended));
                         }
                     }
 
@@ -835,6 +833,7 @@ namespace GALVEFEN.AEUCSSqlWriter
                             case FPTDRecordEnum.FPTD_FIRST_RECORD:
                                 m_FPTDRecords.Clear();
                                 m_FPTDRecords.Add(m_currentFPTD);
+                                bMatched = (m_recordCnt == m_expectedRecords);
                                 break;
 
                             case FPTDRecordEnum.FPTD_RECORD:

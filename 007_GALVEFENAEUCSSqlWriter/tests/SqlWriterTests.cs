@@ -82,6 +82,12 @@ public class SqlWriterTests : IDisposable
         clock.TimeZone = "Europe/Warsaw";
         Assert.Equal(1, Writer("CLK1").Write(clock, Record("PN00 250115083000\x1EIN001B12345\x1E")));
         Assert.Equal(new DateTime(2025, 1, 15, 7, 30, 0), Sql("SELECT PunchTime FROM Punches ORDER BY ID DESC LIMIT 1"));
+
+        // ucsappended: only a record whose last field ends with the value is written.
+        File.WriteAllText(m_cfg, File.ReadAllText(m_cfg).Replace("sqltable=\"Punches\"", "sqltable=\"Punches\" ucsappended=\"12345\""));
+        writer = Writer("CLK1");
+        Assert.Equal(0, writer.Write(clock, Record("PN00 250115083000\x1EIN001B54321\x1E")));
+        Assert.Equal(1, writer.Write(clock, Record("PN00 250115083000\x1EIN001B12345\x1E")));
     }
 
     [Fact]
