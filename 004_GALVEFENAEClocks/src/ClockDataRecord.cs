@@ -387,13 +387,9 @@ namespace GALVEFEN.AEClocks
             }
             if (bRecExtracted)
             {
-                if (strtInd > 0)
+                if (!SkipBytes(iComm, strtInd))
                 {
-                    byte[] skipArray = new byte[strtInd];
-                    if (iComm.ReadData(ref skipArray, strtInd, false) < 0)
-                    {
-                        return -1;
-                    }
+                    return -1;
                 }
                 byte[] destArray = new byte[recLen];
                 // The record is read into its own array before Extract parses it. A read failure
@@ -929,13 +925,9 @@ namespace GALVEFEN.AEClocks
             }
             if (bRecExtracted)
             {
-                if (strtInd > 0)
+                if (!SkipBytes(iComm, strtInd))
                 {
-                    byte[] skipArray = new byte[strtInd];
-                    if (iComm.ReadData(ref skipArray, strtInd, false) < 0)
-                    {
-                        return -1;
-                    }
+                    return -1;
                 }
                 byte[] destArray = new byte[recLen];
                 if (iComm.ReadData(ref destArray, recLen, false) < 0)

@@ -307,6 +307,13 @@ namespace GALVEFEN.AEClocks
         public abstract int Read(IAEClockCommChan iComm, System.Threading.WaitHandle hCancel, bool bWait);
         public abstract int Write(IAEClockCommChan iComm, System.Threading.WaitHandle hCancel);
 
+        // Reads and drops the bytes in front of a record's start; false when the read fails.
+        protected static bool SkipBytes(IAEClockCommChan iComm, int count)
+        {
+            byte[] skipArray = new byte[count];
+            return count <= 0 || iComm.ReadData(ref skipArray, count, false) >= 0;
+        }
+
         
         //Pulls indivdual records from the total received data buffer
         //Use the nRS separator byte (0x1E) */
