@@ -233,12 +233,12 @@ Partial Public Module General
         Dim rkey As RegistryKey
 
         Try
-            rkey = My.Computer.Registry.LocalMachine.OpenSubKey(regKeyPrefixSer + "\" + port, True)
+            rkey = My.Computer.Registry.LocalMachine.OpenSubKey(regKeyPrefixSer + "\" + port)
             If rkey Is Nothing Then
                 Return -1
             End If
             ' Fields are filled one by one, so if a later value is missing, comConfig holds a mix
-            ' of this port's data and the previous contents.
+            ' of this port's data and the previous contents, and -1 is returned.
             comConfig.name = port
             comConfig.autoans = rkey.GetValue(regValueAutoAns).ToString()
             comConfig.init1 = rkey.GetValue(regValueInit1).ToString()
@@ -250,6 +250,7 @@ Partial Public Module General
 
         Catch ex As Exception
             debugWTL(1, ex.ToString)
+            Return -1
         End Try
     End Function
 
@@ -280,6 +281,7 @@ Partial Public Module General
 
         Catch ex As Exception
             debugWTL(1, ex.ToString)
+            Return -1
         End Try
     End Function
 

@@ -226,7 +226,7 @@ Partial Public Module General
         clkS.DateFormat = defDateFormat
         clkS.DateFormat = defDateFormat
         clkS.Language = defLanguage
-        clkS.LunchKey = defDateFormat
+        clkS.LunchKey = defLunchKey
         clkS.TransfersKey = defTransfersKey
         clkS.TransfersDept = defTransfersDept
         clkS.TransfersJob = defTransfersJob

@@ -179,13 +179,13 @@ Partial Public Module General
             version = version.Substring(0, index)
         End If
 
-        'If the version string starts with P, S or F, the terminal is S700
+        'If the version string starts with PSF, the terminal is S700
         TerminalTypeFromTerminalInfo = TerminalType.Falcon
         If Char.IsLetter(version(0)) Then
-            ' IndexOfAny compares characters ordinally, so Option Compare Text does not apply
-            ' here. Only an uppercase P, S or F in first position means S700. Anything else means
+            ' The ordinal comparison ignores Option Compare Text. Only an uppercase PSF in first
+            ' position means S700; BCM and Falcon versions also start with P. Anything else means
             ' Falcon.
-            If version.IndexOfAny(New Char() {"P"c, "S"c, "F"c}) = 0 Then
+            If version.StartsWith("PSF", StringComparison.Ordinal) Then
                 TerminalTypeFromTerminalInfo = TerminalType.S700
             End If
         End If
@@ -344,7 +344,7 @@ Partial Public Module General
                 ' Turned off for Titan 5 and S700 units
                 ' If Enrollment requirement can be updated at the unit then leave the below outside key
                 ' change in place.
-                If tparams.Length >= REGISTER_CLOCK And useEnroll = True Then
+                If tparams.Length > REGISTER_CLOCK And useEnroll = True Then
                     If Not clock.Enrollment = 0 Then
                         ' Enrollment 2 maps to OneReqTwoOpt and 3 maps to TwoFingerReq. A value of
                         ' 0, or anything outside 1 to 3, leaves the field unchanged.
@@ -364,7 +364,7 @@ Partial Public Module General
             ' in this option now writes the enrollment requirement to the Display field of L05C00
             ' Required for S700 units. Only write the option for TCM and not terminal.
             If termType = TerminalType.S700 And useEnroll = True Then
-                If tparams.Length >= 4 Then
+                If tparams.Length > 4 Then
                     ' S700 enrollment is only written when field 3 is the "FINGER ENROLL" key.
                     ' This match is case-sensitive.
                     If tparams(3).IndexOf("FINGER ENROLL") >= 0 Then
@@ -384,7 +384,7 @@ Partial Public Module General
 
             ' For S700 terminals rewrite the L05C00 statement which includes PRIRORIO tip requirements...
             If termType = TerminalType.S700 And useTips = True Then
-                If tparams.Length >= 6 Then
+                If tparams.Length > 6 Then
                     If clock.TipsAndGR = 0 Then
                         tparams(5) = "C" & Chr(&H1C) & disbleIconStr
                         tparams(6) = noTips

@@ -341,9 +341,9 @@ Partial Public Module General
                     Throw New Exception("SendDownload failed on Initial script(Enet) to clock '" + clock.ClockName + "'.")
                 End If
             Else
-                If (clock.CommType = "D") And (auxScript IsNot Nothing) Then
+                If clock.CommType = "D" Then
                     ' Direct Connect   
-                    If updateTime And auxScript.IndexOf("FirmwareUpdate") = -1 Then
+                    If updateTime And If(auxScript, "").IndexOf("FirmwareUpdate") = -1 Then
                         commandString = "-m TS01" & utcTime.ToString("yyMMddHHmmss") & " 1" & vbCrLf
                         Call tempStream.Write(commandString)
                     End If
@@ -374,7 +374,7 @@ Partial Public Module General
                     ' and auxiliary commands sit between them.
                     Call tempStream.Write(commandString & vbCrLf)
 
-                    If updateTime And auxScript.IndexOf("FirmwareUpdate") = -1 Then
+                    If updateTime And If(auxScript, "").IndexOf("FirmwareUpdate") = -1 Then
                         commandString = "-m TS01" & utcTime.ToString("yyMMddHHmmss") & " 1" & vbCrLf
                         Call tempStream.Write(commandString)
                     End If
@@ -701,11 +701,11 @@ Partial Public Module General
 
 
         ' Runs on a thread pool thread when checkForFirmwareUpdate finishes. EndInvoke collects
-        ' its return value.
-        ctArgs.updateDlg.Close()
+        ' its return value, which is stored before the dialog is closed.
         returnCode = del.EndInvoke(ctArgs, ar)
         ctArgs.errMsg = LastErrorMessage
         ctArgs.retCode = returnCode
+        ctArgs.updateDlg.Close()
     End Sub
     Public Function RunCheckForFirmwareUpdate(ByVal clock As General.Clock, Optional ByVal bSetHostName As Boolean = False) As Integer
         Dim cba As IAsyncResult

@@ -376,6 +376,7 @@ Partial Public Module General
                 ' DontKnow.
                 If (taskEventLogId < 0) Then
                     retNeedsPatching = General.UpdateNeededType.DataSyncFail
+                    emailMsg = LastErrorMessage
                 End If
             End If
             Dim emailStr As String
@@ -471,10 +472,10 @@ Partial Public Module General
                 ' low-memory case was only let through to run the check.
                 retNeedsPatching = General.UpdateNeededType.Incompatible
             End If
-            ' retPreReqStatus keeps its default of Passed (0) when no newer version was found. Any
-            ' nonzero taskEventLogId, positive or negative, takes this error path.
-            If (bUpdateFailed Or retPreReqStatus <> UpgradePreRequisite.Passed Or taskEventLogId <> 0) Then
-                transferData = (taskEventLogId <> 0)
+            ' retPreReqStatus keeps its default of Passed (0) when no newer version was found. A
+            ' negative taskEventLogId takes this error path with the sync error.
+            If (bUpdateFailed Or retPreReqStatus <> UpgradePreRequisite.Passed Or taskEventLogId < 0) Then
+                transferData = (taskEventLogId < 0)
                 If transferData Then
                     SetError(-1, emailMsg)
                 Else

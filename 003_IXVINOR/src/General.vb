@@ -624,15 +624,15 @@ Partial Public Module General
             Return File.Exists(firmwareUpdateRunning)
         End Get
         Set(ByVal value As Boolean)
-            ' Setting True keeps the marker file open through writer. Setting False assumes writer
-            ' was opened by an earlier True in this same process, since that is the only place it
-            ' is assigned.
+            ' Setting True keeps the marker file open through writer. Setting False closes writer
+            ' when an earlier True in this same process opened it, and deletes a marker left
+            ' over from an earlier run too.
             If value Then
                 writer = File.CreateText(firmwareUpdateRunning)
             Else
                 ' The handle is closed before the delete because Windows will not delete a file
                 ' that is still open.
-                writer.Close()
+                writer?.Close()
                 File.Delete(firmwareUpdateRunning)
             End If
         End Set

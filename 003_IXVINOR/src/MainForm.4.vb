@@ -596,12 +596,17 @@ Partial Public Class MainForm
         lblBackRestoreCollectionSched.Visible = False
         lblBackRestoreTCSettings.Visible = False
 
-        ' Restore shows the boxes in place of the labels. This method only clears Checked and
-        ' Enabled, never sets them, so their starting state comes from the last Backup Settings
-        ' visit.
+        ' Restore shows the boxes in place of the labels. Each visit starts with all three ticked
+        ' and enabled; options missing from the backup are cleared below.
         cboTimeclockSetup.Visible = True
         cboCollectionSchedule.Visible = True
         cboPRIRORIOHostConfig.Visible = True
+        cboTimeclockSetup.Checked = True
+        cboCollectionSchedule.Checked = True
+        cboPRIRORIOHostConfig.Checked = True
+        cboTimeclockSetup.Enabled = True
+        cboCollectionSchedule.Enabled = True
+        cboPRIRORIOHostConfig.Enabled = True
 
         Dim fbdRestoreFolder As New FolderBrowserDialog()
 

@@ -385,7 +385,7 @@ ErrorHandler:
             pnlConfigurePorts.Visible = True
         End If
 
-        regKey = My.Computer.Registry.LocalMachine.OpenSubKey(regKeyPrefixSer, True)
+        regKey = My.Computer.Registry.LocalMachine.OpenSubKey(regKeyPrefixSer)
         ' Without the key or its value no port is ticked.
         comList = {}
         If Not (regKey Is Nothing) Then

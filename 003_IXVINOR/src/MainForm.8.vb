@@ -204,15 +204,15 @@ Partial Public Class MainForm
                                 dtpCollTime.Value = DateTime.Parse(mycoll.ScheduleTime)
                             End If
 
-                            ' These boxes are only ever set here, never cleared, so any box
-                            ' already checked stays checked.
-                            If mycoll.DowM <> False Then ckbMonday.Checked = True
-                            If mycoll.DowT <> False Then ckbTuesday.Checked = True
-                            If mycoll.DowW <> False Then ckbWednesday.Checked = True
-                            If mycoll.DowTh <> False Then ckbThursday.Checked = True
-                            If mycoll.DowF <> False Then ckbFriday.Checked = True
-                            If mycoll.DowSa <> False Then ckbSaturday.Checked = True
-                            If mycoll.DowSu <> False Then ckbSunday.Checked = True
+                            ' Each box is set from the record, so no box of an earlier schedule
+                            ' stays checked.
+                            ckbMonday.Checked = (mycoll.DowM <> False)
+                            ckbTuesday.Checked = (mycoll.DowT <> False)
+                            ckbWednesday.Checked = (mycoll.DowW <> False)
+                            ckbThursday.Checked = (mycoll.DowTh <> False)
+                            ckbFriday.Checked = (mycoll.DowF <> False)
+                            ckbSaturday.Checked = (mycoll.DowSa <> False)
+                            ckbSunday.Checked = (mycoll.DowSu <> False)
 
                             ' The record flags are applied in order, so a non-zero DayInterval
                             ' selects periodic days even when EveryDay or WeekDays is also set.

@@ -307,6 +307,8 @@ Partial Public Class MainForm
 
             For clockIDX = 0 To ClockDBName.Count - 1
                 GetClock(ClockDBName(clockIDX), "Name", curClock)
+                ' Only a clock checked below gets a firmware result of its own.
+                fwNeeded = UpdateNeededType.DontKnow
 
                 If curClock.CommType = "E" Then
                     ' The status message and engine start happen only when checkProcess(0) returns
@@ -554,7 +556,7 @@ Partial Public Class MainForm
 
                 For i = 0 To ClockDBComm.Count() - 1
                     If ClockDBComm(i) <> "E" Then
-                        serialFound = False
+                        serialFound = True
                     End If
                 Next
 

@@ -161,8 +161,8 @@ Public Class StatusFrm
             Return btnCancel.Enabled
         End Get
         Set(value As Boolean)
-            btnCancel.Enabled = True
-            btnCancel.Visible = True
+            btnCancel.Enabled = value
+            btnCancel.Visible = value
         End Set
     End Property
 

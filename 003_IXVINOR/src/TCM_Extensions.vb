@@ -22,7 +22,7 @@ Module TCM_Extensions
         Dim intUpperBound As Integer = inArray.GetUpperBound(0)
         Dim intLowerBound As Integer = inArray.GetLowerBound(0)
         Dim intNewSize As Integer = intUpperBound - intLowerBound
-        Dim tempArray(intNewSize - 1) As T
+        Dim tempArray(Math.Max(intNewSize, 0) - 1) As T
 
         ' find the entry in the array:
         Dim DeleteIndex As Integer = Array.IndexOf(inArray, delItem)

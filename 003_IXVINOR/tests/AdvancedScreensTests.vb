@@ -122,9 +122,13 @@ Public Class AdvancedScreensTests
             ' Change: picking the name fills the screen from its record; weekly on Monday and Friday.
             Click(Ctl(form, "btnCollScheduleChange"))
             Dim names = CType(Ctl(form, "cboCollScheduleName"), ComboBox)
+            Dim days = {"ckbSunday", "ckbMonday", "ckbTuesday", "ckbWednesday", "ckbThursday", "ckbFriday", "ckbSaturday"}.Select(Function(d) CType(Ctl(form, d), CheckBox))
+            ' Days ticked for an earlier schedule do not stay ticked for this one.
+            days.ToList.ForEach(Sub(d) d.Checked = True)
             names.SelectedIndex = names.Items.IndexOf("ADPTCM_Nightly")
             Application.DoEvents()
             Assert.True(CType(Ctl(form, "rdoEveryDay"), RadioButton).Checked And CType(Ctl(form, "rdoFrequencyDaily"), RadioButton).Checked)
+            Assert.DoesNotContain(days, Function(d) d.Checked)
             Click(Ctl(form, "rdoFrequencyWeekly"))
             For Each day In {"ckbSunday", "ckbTuesday", "ckbWednesday", "ckbThursday", "ckbSaturday"}
                 CType(Ctl(form, day), CheckBox).Checked = False
@@ -183,6 +187,10 @@ Public Class AdvancedScreensTests
                 Assert.Equal("TimeclockSettings,CollectionSchedule,PRIRORIOHostConfig,", File.ReadAllLines(Path.Combine(saveDir, "backup_data.tcmbak"))(0))
                 Assert.True(File.Exists(Path.Combine(saveDir, "IXVINOR.db3")) And File.Exists(Path.Combine(saveDir, "bkupSched.db3")))
 
+                ' A restore visit with a partial backup first; the full one then restores all three.
+                Dim partialDir = Directory.CreateDirectory(Path.Combine(backupDir, "partial")).FullName
+                File.WriteAllText(Path.Combine(partialDir, "backup_data.tcmbak"), "TimeclockSettings," & vbCrLf)
+                Answering(Sub() Menu(form, "Advanced Settings", "Restore Settings"), partialDir)
                 ' Lose all three, then restore them from the folder.
                 General.DeleteDBRecord(clk)
                 General.DeleteScheduleDBRecord(New General.Schedule With {.ScheduleName = "ADPTCM_Backup"})

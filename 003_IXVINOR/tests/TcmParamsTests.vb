@@ -66,4 +66,16 @@ Public Class TcmParamsTests
         Assert.Equal(-1, New TCMXmlDnldParams().WriteParams("", SampleClock()))
         Assert.Contains("Missing or invalid filename", General.LastErrorMessage)
     End Sub
+
+    <Fact>
+    Public Sub SetupLines_FollowTheClockType_AndTakeTheEnrollmentWhereTheFieldIs()
+        ' Falcon versions start with P too; only PSF marks an S700.
+        Assert.Equal(General.TerminalType.Falcon, General.TerminalTypeFromTerminalInfo("P8500CH_R_15-00-13-P_2.24.1/SYS-D_1.62.00-A_2.05.22T"))
+        Assert.Equal(General.TerminalType.S700, General.TerminalTypeFromTerminalInfo("PSFC707913_V4.80C"))
+        Dim clk = SampleClock()
+        clk.Enrollment = 1
+        Dim line = Function(n As Integer) String.Join(ChrW(&H1E), Enumerable.Range(0, n).Select(Function(i) "F" & i))
+        Assert.Equal(10, General.Build_L05C00_Cmd(clk, line(10)).TrimEnd(ChrW(&H1E)).Split(ChrW(&H1E)).Length)
+        Assert.Equal(General.OneFingerReq, General.Build_L05C00_Cmd(clk, line(11)).Split(ChrW(&H1E))(General.REGISTER_CLOCK))
+    End Sub
 End Class

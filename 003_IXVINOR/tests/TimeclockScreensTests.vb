@@ -330,6 +330,9 @@ Public Class TimeclockEngineTests
             Click(settings.Controls.Find("btnComPortOK", True).Single)
         End Using
         Assert.Equal("9600,e,1", serialKey.OpenSubKey(General.regKeyPrefixSer & "\" & TimeclockStage.SerialDevice).GetValue("Settings"))
+        ' A port key that lacks one of its values is not read as a port's settings.
+        serialKey.OpenSubKey(General.regKeyPrefixSer & "\" & TimeclockStage.SerialDevice, True).DeleteValue("Settings")
+        Assert.Equal(-1, General.getComReg(TimeclockStage.SerialDevice))
     End Sub
 
     <Fact>

@@ -215,14 +215,14 @@ namespace GALVEFEN.AEClocks
                 
                 // If there are any subscribers, fire the event to inform them of the task's new status
                 statusEvent = ClockTaskStatusEvent;
-                // The handler is copied to a local before the null test, so a subscriber removed
-                // between the test and the call cannot cause a null invocation.
-                if (statusEvent != null)
-                {
-                    // Subscribers run while m_propLock is held. A handler that blocks and waits
-                    // for another thread that reads these properties would stall both threads.
-                    statusEvent(this, statusEventArgs);
-                }
+            }
+            // The handler is copied to a local before the null test, so a subscriber removed
+            // between the test and the call cannot cause a null invocation.
+            if (statusEvent != null)
+            {
+                // Subscribers run after m_propLock is released, so a handler may wait for another
+                // thread that reads these properties.
+                statusEvent(this, statusEventArgs);
             }
         }
 

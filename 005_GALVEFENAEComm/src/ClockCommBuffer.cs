@@ -265,6 +265,8 @@ namespace GALVEFEN.AEComm
                         m_rdIndex = (m_rdIndex + n) % m_buffSize;
                         rettot += n;
                     }
+                    // Free up space that we just read off
+                    m_dataCount -= rettot;
                 }
                 finally
                 {
@@ -274,8 +276,6 @@ namespace GALVEFEN.AEComm
                     }
                 }
 
-                // Free up space that we just read off
-                m_dataCount -= rettot;
                 return rettot;
             }
             catch (Exception /*e*/)

@@ -419,8 +419,8 @@ namespace GALVEFEN.AEComm
             // Try to apply settings
             if (ApplySettings(args))
             {
-               // Connect applies m_chanParams again, not args, so the port ends up with the stored
-               // parameters rather than the ones passed here.
+               // Connect applies m_chanParams again, so the passed parameters are stored first.
+               m_chanParams = args;
                return Connect();
             }
             else

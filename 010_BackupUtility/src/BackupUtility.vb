@@ -39,8 +39,7 @@ Public Class BackupUtility
     Public purgePunch As Boolean = False    'flag to indicate if punch files should be purged
     Public purgeADP As Boolean = False  'Flag to indidcate if ADP files should be purged
     ''' <summary>
-    ''' Set only in dtpPurgeFiles_ValueChanged. If the picker is never changed, this stays
-    ''' DateTime.MinValue, no file compares earlier, and nothing is deleted.
+    ''' Starts at the picker's value and follows it in dtpPurgeFiles_ValueChanged.
     ''' </summary>
     Public purgeDate As DateTime 'Date used to purge files older than Date
     'Purge message dispayed to the user
@@ -55,6 +54,7 @@ Public Class BackupUtility
 
     Public Sub New()
         InitializeComponent()
+        purgeDate = dtpPurgeFiles.Value
         ' btnSelectFiles is wired here rather than with Handles. Adding a Handles clause to the
         ' same method would run it twice per click.
         AddHandler btnSelectFiles.Click, AddressOf btnSelectFiles_Click
@@ -131,6 +131,11 @@ Public Class BackupUtility
         Dim movefileFI As FileInfo
         Dim x As String
         Try
+            'Without a destination folder nothing is moved
+            If filesDest = "" Then
+                MessageBox.Show("Please select a destination folder.")
+                Exit Sub
+            End If
             For Each x In filesToMove
                 movefileFI = New FileInfo(x)
                 ' A failure ends the loop. Files moved before it stay in the destination, and the

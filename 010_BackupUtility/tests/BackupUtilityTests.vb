@@ -74,11 +74,14 @@ Public Class BackupUtilityTests
 
         Ctl(Of RadioButton)("rdoDataBaseFiles").Checked = True
         Click("btnSelectFiles", Sub(d) Choose(d, """a.db3"" ""b.db3""", "Open"))
+        ' OK before a destination is chosen asks for one and moves nothing.
+        Click("btnBackupOK", Sub(d) Press(d, "OK"))
+        Assert.True(IO.File.Exists(a))
         Click("btnSelectDest", Sub(d) Choose(d, Path.Combine(dest, "a.db3"), "Save"))
         Assert.Equal(dest & "\", form.filesDest)
         Click("btnBackupOK")
 
-        Assert.Equal({"Select Files:Cancel/Open", "Select Destination:Cancel/Save"}, seen)
+        Assert.Equal({"Select Files:Cancel/Open", ":OK", "Select Destination:Cancel/Save"}, seen)
         Assert.Equal({"a.db3", "b.db3"}, Directory.GetFiles(dest).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
         Assert.False(IO.File.Exists(a) OrElse IO.File.Exists(b))
         Assert.True(IO.File.Exists(c))
@@ -113,6 +116,14 @@ Public Class BackupUtilityTests
         Assert.Equal({"Purge:Yes/No"}, seen)
         Assert.False(IO.File.Exists(oldDb) OrElse IO.File.Exists(oldPunch))
         Assert.True(IO.File.Exists(newDb) AndAlso IO.File.Exists(oldAdp))
+    End Sub
+
+    <Fact>
+    Public Sub Purge_WithThePickerLeftAtToday_DeletesOlderFiles()
+        Dim old = Archive(form.adpPath, "old.adp", Date.Now.AddDays(-20))
+        Ctl(Of CheckBox)("ckbADP").Checked = True
+        Click("btnPurgeOK", Sub(d) Press(d, "Yes"))
+        Assert.False(IO.File.Exists(old))
     End Sub
 
     <Fact>
