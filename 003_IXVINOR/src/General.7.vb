@@ -138,15 +138,15 @@ Partial Public Module General
         Else
             'Example: P8500CH_R_15-00-13-P_2.24.1/SYS-D_1.62.00-A_2.05.22T
             falconTermVers = tokens(1) ' get the OS version of the baseAppFw: 2.24.1/SYS-D_1.62.00-A_2.05.22T
-            ' When the second token has exactly one '-', the text after it is kept. Otherwise the
-            ' text before the first '-' is used.
+            ' The text after the last '-' is kept: the -A value when the second token has more
+            ' than one '-'.
             tokens = falconTermVers.Split("-")
 
             If tokens.Length = 2 Then
                 falconTermVers = tokens(1) ' Remove System portion of the Terminal Version.
             Else
                 putMsg("Phrasing error on Non-Falcon Titan 5 Application. Setting Falcon Terminal Version to -A value", "PollSerial", False)
-                falconTermVers = tokens(0) ' There could be a development change where Titan 5 systems for other terminals could have unique B,C,or D-Applications
+                falconTermVers = tokens(tokens.Length - 1) ' There could be a development change where Titan 5 systems for other terminals could have unique B,C,or D-Applications
             End If
         End If
         Return falconTermVers
@@ -652,7 +652,7 @@ Partial Public Module General
 
                                         'Write head of detail rec & write msg
                                         newMssg = strLine.Substring(msgEnd, strLine.Length - msgEnd)
-                                        fingerStr = strLine.Substring(insert, msgEnd - insert - 1)
+                                        fingerStr = strLine.Substring(insert + 1, msgEnd - insert - 1)
 
                                         ' Only the tail of the old field beyond its first 60
                                         ' characters is kept as finger text after the welcome
@@ -694,9 +694,8 @@ Partial Public Module General
                                 ' The clock value is multiplied by 60, so 5 becomes "300".
                                 resetInterval = clock.RepunchInterval * 60
 
-                                ' Replace changes every occurrence of the old interval text on the
-                                ' line, not only this field.
-                                strLine = strLine.Replace(curResetInterval, resetInterval.ToString)
+                                ' Only this field is replaced.
+                                strLine = strLine.Substring(0, resetBreakReadersPos + 1) & resetInterval.ToString & strLine.Substring(resetPunchesPos)
 
 
                             Case Else

@@ -341,7 +341,7 @@ Partial Public Module General
                     Throw New Exception("SendDownload failed on Initial script(Enet) to clock '" + clock.ClockName + "'.")
                 End If
             Else
-                If clock.CommType = "D" Then
+                If clock.CommType <> "M" Then
                     ' Direct Connect   
                     If updateTime And If(auxScript, "").IndexOf("FirmwareUpdate") = -1 Then
                         commandString = "-m TS01" & utcTime.ToString("yyMMddHHmmss") & " 1" & vbCrLf
@@ -358,7 +358,7 @@ Partial Public Module General
                     Call tempStream.Write(commandString)
 
                     ' Add other scripts to this process.
-                    If auxScript <> "" Then AppendScript(tempStream, auxScript)
+                    If auxScript <> "" AndAlso Not AppendScript(tempStream, auxScript) Then Throw New Exception("SendDownload could not read script '" & auxScript & "'.")
                     tempStream.Close()
                     returnCode = WaitOnIxnoNor(fileName, clock)
                     If returnCode = -1 Then
@@ -387,7 +387,7 @@ Partial Public Module General
                     Call tempStream.Write(commandString)
 
                     ' Add other scripts, and at the end of script halt connection to clock
-                    If auxScript <> "" Then AppendScript(tempStream, auxScript)
+                    If auxScript <> "" AndAlso Not AppendScript(tempStream, auxScript) Then Throw New Exception("SendDownload could not read script '" & auxScript & "'.")
                     commandString = "-h "
                     Call tempStream.Write(commandString)
                     tempStream.WriteLine()

@@ -175,6 +175,26 @@ Public Class TimeclockScreensTests
             IXVINOR.Settings.Default.PRIRORIOCloudUpgradeURL = savedUrl
         End Try
     End Sub
+
+    <Fact>
+    Public Sub SendDownload_WithAnUnreadableAuxiliaryScript_SendsNothingAndFails()
+        Dim saved = IXVINOR.Settings.Default.AESDirConScripts
+        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "DirScripts_" & Guid.NewGuid.ToString("N"))).FullName
+        Directory.CreateDirectory(Path.Combine(dir, "Problem"))
+        IXVINOR.Settings.Default.AESDirConScripts = dir
+        Try
+            Dim clk = NewClock("Serial", "TS000009")
+            clk.CommType = "D"
+            Dim args As New General.ClockTaskArgs With {.clock = clk, .downloadFile = Path.Combine(dir, "setup.dld"), .auxFile = Path.Combine(dir, "missing.script")}
+            File.WriteAllText(args.downloadFile, "")
+            Dim send = Task.Run(Function() General.SendDownloadBkGnd(args))
+            Assert.True(send.Wait(10000) AndAlso send.Result = -1)
+            Assert.Empty(Directory.GetFiles(dir, "*.sld"))
+        Finally
+            IXVINOR.Settings.Default.AESDirConScripts = saved
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
 End Class
 
 ''' <summary>
@@ -340,6 +360,11 @@ Public Class TimeclockEngineTests
         Dim lobby = TimeclockScreensTests.NewClock("Lobby", "TC1")
         lobby.WelcomeMessage = Space(7) & "HELLO" & Space(8)
         General.AddNewClockDBRecord(lobby, True, False)
+        ' A template whose repunch interval, 1, also appears in the record's other fields.
+        Dim enc = Text.Encoding.GetEncoding(General.WindowsWesternEuropeEncoding)
+        For Each f In Directory.GetFiles(General.filesDir, "*.dld")
+            File.WriteAllText(f, File.ReadAllText(f, enc).Replace("L08C04 0100A" & ChrW(&H1E) & "60", "L08C04 0100A" & ChrW(&H1E) & "1"), enc)
+        Next
         Using form = Shown()
             Menu(form, "Timeclock Setup")
             Dim names = CType(Ctl(form, "cboTSClockName"), ComboBox)
@@ -352,7 +377,8 @@ Public Class TimeclockEngineTests
         End Using
         ' The setup download from the template, with the clock's settings, then the TCM parameters;
         ' the host search was unknown (-1), so it is switched off and the clock reset.
-        Assert.Contains("[clock] command L02C00 0100A|I|       HELLO        ", stage.Log)
+        Assert.Contains("[clock] command L02C00 0100A|I|       HELLO        $DATE     $TIME     " & Space(40) & "|", stage.Log)
+        Assert.Contains("[clock] command L08C04 0100A|60|0100A", stage.Log)
         Assert.Contains("[clock] command L03C00 6000B|US/Eastern ", stage.Log)
         Assert.Contains("[clock] command ZZDONE", stage.Log)
         Assert.True(AdvancedStage.WaitFor(Function() stage.Log.Contains("[clock] command NETCAT0"), 30), stage.Log)

@@ -558,13 +558,14 @@ namespace GALVEFEN.AEComm
       /// <returns> true if successfull, false otherwise </returns>
       public bool HangUp()
       {
+         if (!IsModem)
+            return true; // nothing to hang up
+
          // Pending input is drained and the modem is switched to command mode before "ATH0" can be
          // understood as a command.
          SendModemAtt();
          string responseStr = null;
-         WriteModem("ATH0\r", true, ref responseStr);
-         
-         return true;
+         return WriteModem("ATH0\r", true, ref responseStr) > 0;
       }
 
 

@@ -2921,7 +2921,8 @@ namespace GALVEFEN.AEEngine
                 Guid clockID;
                 if (String.IsNullOrEmpty(details.ClockID))
                 {
-                    clockID = Guid.NewGuid();
+                    AEClock named = FindClockByName(details.Name);
+                    clockID = (named != null) ? named.ClockID : Guid.Empty;
                 }
                 else
                 {

@@ -119,8 +119,8 @@ namespace GALVEFEN.AEEngine {
 		}
 		/// <summary>
 		/// Services each idle clock, then sleeps out the rest of the second. For example, a pass of
-		/// 300 ms is followed by 700 ms of sleep. The list lock is held for the whole pass, so
-		/// AddClock and RemoveClock wait for it.
+		/// 300 ms is followed by 700 ms of sleep. The list lock is held for the pass but not the sleep,
+		/// so AddClock and RemoveClock wait only for the pass.
 		/// </summary>
 		void ClockWatcher() {
 			try {
@@ -146,11 +146,11 @@ namespace GALVEFEN.AEEngine {
 									}
 								}
 							}
-							DateTime t1 = DateTime.Now;
-							TimeSpan dt = t1 - t0;
-							if(dt.TotalMilliseconds >= 0.0 && dt.TotalMilliseconds < 1000.0) {
-								System.Threading.Thread.Sleep(1000 - (int)dt.TotalMilliseconds);
-							}
+						}
+						DateTime t1 = DateTime.Now;
+						TimeSpan dt = t1 - t0;
+						if(dt.TotalMilliseconds >= 0.0 && dt.TotalMilliseconds < 1000.0) {
+							System.Threading.Thread.Sleep(1000 - (int)dt.TotalMilliseconds);
 						}
 					}
 				}

@@ -270,6 +270,13 @@ public class EngineTests : IDisposable
         Assert.True(e.SetEngineClockDetails(d));
         Assert.Equal("Main hall", e.GetEngineClockDetails(d.ClockID).Location);
         Assert.Equal("LOBBY|Main hall", Sql(AppDb, "SELECT Name||'|'||Location FROM Clocks WHERE ClockID='" + d.ClockID + "'"));
+        // Without its ID the clock is found by its name.
+        string id = d.ClockID;
+        d.ClockID = "";
+        d.Location = "Annex";
+        Assert.True(e.SetEngineClockDetails(d));
+        Assert.Equal("Annex", e.GetEngineClockDetails(id).Location);
+        d.ClockID = id;
 
         Assert.Equal(0, e.DoCommand("RemoveClock", d.ClockID));
         Assert.Null(e.GetEngineClockDetails(d.ClockID));

@@ -232,38 +232,42 @@ Public Class BackupUtility
         End If
 
         'Purge files if the files have been selected
-        If ckbDataBase.Checked = True Then
-            purgeDirectory = New DirectoryInfo(AppPath & dbPath)
-            ' Only files directly in the folder are listed, of every extension, not just the type
-            ' named in the matching filter.
-            filesToPurge = purgeDirectory.GetFiles("*.*")
-            For Each PurgeFileInfo In filesToPurge
-                ' DateTimePicker.Value includes the time of day, so with 3/10 14:30 picked, a file
-                ' written 3/10 09:00 is deleted and one written 3/10 16:00 is kept. The
-                ' confirmation shows only the picker text, not this time.
-                If PurgeFileInfo.LastWriteTime < purgeDate Then
-                    PurgeFileInfo.Delete()
-                End If
-            Next PurgeFileInfo
-        End If
-        If ckbPunch.Checked = True Then
-            purgeDirectory = New DirectoryInfo(AppPath & punchPath)
-            filesToPurge = purgeDirectory.GetFiles("*.*")
-            For Each fi In filesToPurge
-                If fi.LastWriteTime < purgeDate Then
-                    fi.Delete()
-                End If
-            Next
-        End If
-        If ckbADP.Checked = True Then
-            purgeDirectory = New DirectoryInfo(AppPath & adpPath)
-            filesToPurge = purgeDirectory.GetFiles("*.*")
-            For Each fi In filesToPurge
-                If fi.LastWriteTime < purgeDate Then
-                    fi.Delete()
-                End If
-            Next
-        End If
+        Try
+            If ckbDataBase.Checked = True Then
+                purgeDirectory = New DirectoryInfo(AppPath & dbPath)
+                ' Only files directly in the folder are listed, of every extension, not just the type
+                ' named in the matching filter.
+                filesToPurge = purgeDirectory.GetFiles("*.*")
+                For Each PurgeFileInfo In filesToPurge
+                    ' DateTimePicker.Value includes the time of day, so with 3/10 14:30 picked, a file
+                    ' written 3/10 09:00 is deleted and one written 3/10 16:00 is kept. The
+                    ' confirmation shows only the picker text, not this time.
+                    If PurgeFileInfo.LastWriteTime < purgeDate Then
+                        PurgeFileInfo.Delete()
+                    End If
+                Next PurgeFileInfo
+            End If
+            If ckbPunch.Checked = True Then
+                purgeDirectory = New DirectoryInfo(AppPath & punchPath)
+                filesToPurge = purgeDirectory.GetFiles("*.*")
+                For Each fi In filesToPurge
+                    If fi.LastWriteTime < purgeDate Then
+                        fi.Delete()
+                    End If
+                Next
+            End If
+            If ckbADP.Checked = True Then
+                purgeDirectory = New DirectoryInfo(AppPath & adpPath)
+                filesToPurge = purgeDirectory.GetFiles("*.*")
+                For Each fi In filesToPurge
+                    If fi.LastWriteTime < purgeDate Then
+                        fi.Delete()
+                    End If
+                Next
+            End If
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
+        End Try
 
     End Sub
     Private Sub dtpPurgeFiles_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles dtpPurgeFiles.ValueChanged

@@ -124,6 +124,13 @@ Public Class BackupUtilityTests
         Ctl(Of CheckBox)("ckbADP").Checked = True
         Click("btnPurgeOK", Sub(d) Press(d, "Yes"))
         Assert.False(IO.File.Exists(old))
+        ' A missing archive folder is reported, not thrown.
+        Directory.Delete(form.AppPath & form.adpPath)
+        Click("btnPurgeOK", Sub(d)
+                                WhenDialogOpens(Sub(m) Press(m, "OK"))
+                                Press(d, "Yes")
+                            End Sub)
+        Assert.Equal({"Purge:Yes/No", "Purge:Yes/No", ":OK"}, seen)
     End Sub
 
     <Fact>
