@@ -1,5 +1,5 @@
 // Stand-in for a time clock (a hardware device that cannot be had here). It plays one clock on
-// the protocol the engine (006 IxnoNorEnet / IxnoNorSerial) speaks, framing every message itself:
+// the protocol the engine (IxnoNorEnet / IxnoNorSerial) speaks, framing every message itself:
 //   enet   - connects to the engine's listen port (the clock dials in), sends its identifying
 //            record, answers TWA/SR11/SR1K/SR00/SR1A/DISPCFG/TZR00/TR00, acknowledges time sets
 //            and download lines, and sends punches (start app addr GS data RS; the
