@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Runtime.Serialization
 Imports System.ServiceModel
 
-' The client side of the GalveLor service (GalveLor, GalveLorImpl.2.cs): its two contracts,
+' The client side of the GalveLor service (GalveLor, GalveLorImplContracts.cs): its two contracts,
 ' the clients the code creates with New, and the data contracts and enums they carry. The names
 ' and namespaces match what the service's DataContractSerializer writes; the endpoints are in
 ' App.config under the configuration names below.
