@@ -129,18 +129,18 @@ Public Class BackupUtility
     End Sub
     Private Sub btnBackupOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBackupOK.Click
         Dim movefileFI As FileInfo
-        Dim x As String
+        Dim sourceFile As String
         Try
             'Without a destination folder nothing is moved
             If filesDest = "" Then
                 MessageBox.Show("Please select a destination folder.")
                 Exit Sub
             End If
-            For Each x In filesToMove
-                movefileFI = New FileInfo(x)
+            For Each sourceFile In filesToMove
+                movefileFI = New FileInfo(sourceFile)
                 ' A failure ends the loop. Files moved before it stay in the destination, and the
                 ' rest stay in place.
-                File.Move(x, filesDest & movefileFI.Name)
+                File.Move(sourceFile, filesDest & movefileFI.Name)
 
                 movefileFI = Nothing
             Next
@@ -192,7 +192,7 @@ Public Class BackupUtility
     Private Sub btnPurgeOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnPurgeOK.Click
         'Delete all files earlier than given date
         Dim purgeDirectory As DirectoryInfo
-        Dim response As String 'Purge confirmation message
+        Dim confirmMsg As String 'Purge confirmation message
         Dim drPurge As DialogResult 'response from Purge confirmation
         Dim PurgeFileInfo As FileInfo
         Dim fi As FileInfo 'Loop code file information viariable
@@ -208,25 +208,25 @@ Public Class BackupUtility
         'Do you really want to purge (DB, Punch, ADP) file (s) prior to: XX/XX/XXXX?
         'purge message will be in one of these formats depending on the number of archive dirs selected.
         ' Do you really want to purge X file (s) prior to: XX/XX/XXXX?
-        'Use a response string to concatenate the purge message
+        'Use a confirmMsg string to concatenate the purge message
 
-        response = purgeMsg1 & " ("
+        confirmMsg = purgeMsg1 & " ("
         ' Built from the checkboxes, which the purge flags mirror. With Database and ADP checked
         ' this reads "Do you really want to purge  (Database ADP ) files prior to: " followed by
         ' the date text and "?".
         If ckbDataBase.Checked = True Then
-            response = response & purgeMsgDatabase & " "
+            confirmMsg = confirmMsg & purgeMsgDatabase & " "
         End If
         If ckbPunch.Checked = True Then
-            response = response & purgeMsgPunch & " "
+            confirmMsg = confirmMsg & purgeMsgPunch & " "
         End If
         If ckbADP.Checked = True Then
-            response = response & purgeMsgADP & " "
+            confirmMsg = confirmMsg & purgeMsgADP & " "
         End If
 
 
-        response = response & ") " & purgeMsg2 & dtpPurgeFiles.Text & "?"
-        drPurge = MessageBox.Show(response, "Purge", MessageBoxButtons.YesNo)
+        confirmMsg = confirmMsg & ") " & purgeMsg2 & dtpPurgeFiles.Text & "?"
+        drPurge = MessageBox.Show(confirmMsg, "Purge", MessageBoxButtons.YesNo)
         If drPurge <> System.Windows.Forms.DialogResult.Yes Then
             Exit Sub
         End If

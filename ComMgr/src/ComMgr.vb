@@ -5,16 +5,13 @@ Module ComMgr
     Sub Main()
 
         Dim bConfFound As Boolean = False
-        Dim nReturn As Integer
-        Dim bUpdating As Boolean
 
-        debugWTL(1, "   Com Mgr Started for Scheduled Collect/Send")
+        debugWTL(DebugLevels.Critical, "   Com Mgr Started for Scheduled Collect/Send")
 
         ' During a firmware update the run ends here, so the running flag and the comm-error flag
         ' keep whatever state they had.
-        bUpdating = UpdatingFirmware()
-        If bUpdating Then
-            debugWTL(1, "Collection called during firmware update. Exiting with no action.")
+        If UpdatingFirmware() Then
+            debugWTL(DebugLevels.Critical, "Collection called during firmware update. Exiting with no action.")
         Else
             ' Set before any collection work and cleared only after the send result has been
             ' logged and the error flag updated.
@@ -22,20 +19,18 @@ Module ComMgr
             selectedClocks = Nothing
             InitMySettings()
 
-            nReturn = SendADP(bConfFound) ' send all GotClocks to ADP
-
             ' Only a zero return counts as success; any other value raises the error flag.
-            If (nReturn = 0) Then
+            If (SendADP(bConfFound) = 0) Then ' send all GotClocks to ADP
                 ' A run that finds no punches still clears the error flag.
                 SetCommErrorFlag(False)
                 If bConfFound = True Then
-                    debugWTL(1, "Punch transmit successful. Confirmation number = " & myConf)
+                    debugWTL(DebugLevels.Critical, "Punch transmit successful. Confirmation number = " & myConf)
                 Else
-                    debugWTL(1, "Collection complete. No punches found.")
+                    debugWTL(DebugLevels.Critical, "Collection complete. No punches found.")
                 End If
             Else
-                debugWTL(1, ("...Found comm error. Creating file " & schedCommErrNotifyFlagFile))
-                debugWTL(1, "Error on Punch Transmit, check log.")
+                debugWTL(DebugLevels.Critical, ("...Found comm error. Creating file " & schedCommErrNotifyFlagFile))
+                debugWTL(DebugLevels.Critical, "Error on Punch Transmit, check log.")
                 SetCommErrorFlag(True)
             End If
             ComMgrRunning = False

@@ -2142,7 +2142,6 @@ namespace GALVEFEN.AEClocks
             try
             {
                 String fileStr = null;
-                String appStr;
                 Boolean bHandled;
                 string tmpStr;
                 // Requires an engine. Without one, this throws and the method returns null with
@@ -2157,11 +2156,10 @@ namespace GALVEFEN.AEClocks
                     {
                         // format the line with the format characters
                         // first break up the format spec into format strings
-                        appStr = cfg.DataFormatString;
                         // The format is split on '%' and empty pieces are dropped, so the '%'
                         // characters never reach the output. For example, "%T %I,%{ab}" splits
                         // into "T ", "I," and "{ab}".
-                        string[] strArr = appStr.Split(new char[] { '%' }, StringSplitOptions.RemoveEmptyEntries);
+                        string[] strArr = cfg.DataFormatString.Split(new char[] { '%' }, StringSplitOptions.RemoveEmptyEntries);
 
                         for (int j = 0; j < strArr.Length; j++)
                         {
@@ -2181,8 +2179,7 @@ namespace GALVEFEN.AEClocks
                                         tmpStr = "";	// nothing after the T in the string
 
                                     // add the time item on the format string
-                                    string s = DateTime.Now.ToString(cfg.DataTimeFormat);
-                                    sb.Append(s);
+                                    sb.Append(DateTime.Now.ToString(cfg.DataTimeFormat));
                                     sb.Append(tmpStr);
                                     bHandled = true;
                                 }
@@ -2359,7 +2356,7 @@ namespace GALVEFEN.AEClocks
             {
                 ClockUCSDataRecord dataRecord;
                 bool bDone;
-                DateTime timevar, currtime;
+                DateTime deadline, currtime;
                 IAEClockCommChan iComm = GetClockCommChannel();
                 if (iComm == null)
                 {
@@ -2367,12 +2364,12 @@ namespace GALVEFEN.AEClocks
                     return (null);
                 }
 
-                timevar = DateTime.Now;
+                deadline = DateTime.Now;
                 // With a positive timeout, the deadline is now plus timeout milliseconds. For
                 // example, 3000 gives a deadline three seconds out.
                 if (timeout > 0)
                 {
-                    timevar = DateTime.Now.AddMilliseconds((double)timeout);
+                    deadline = DateTime.Now.AddMilliseconds((double)timeout);
                 }
 
                 bDone = false;
@@ -2399,7 +2396,7 @@ namespace GALVEFEN.AEClocks
                     if (timeout > 0)
                     {
                         currtime = DateTime.Now;
-                        if ((dataRecord == null) && (timevar.CompareTo(currtime) > 0))
+                        if ((dataRecord == null) && (deadline.CompareTo(currtime) > 0))
                         {
                             bDone = false; // need this only when the timeout is > 0, otherwise we wait until we get a reply or get cancelled
                         }

@@ -89,8 +89,7 @@ namespace GALVEFEN.AEClocks
             {
                 if (!IsValidScriptCommand(cmd))
                     return null;                
-                ClockTaskBase task = base.CreateClockTask(cmd, cmdArgs);
-                return task;
+                return base.CreateClockTask(cmd, cmdArgs);
             }
             catch (Exception)
             {
@@ -341,18 +340,16 @@ namespace GALVEFEN.AEClocks
         {
             try
             {
-                int iret = -1;
                 ClockUCSEnetDataRecord rec = new ClockUCSEnetDataRecord(TerminalAppID,TerminalAddress, TerminalCtrlAddress, 0);
-                int m_encodeflg;
-                m_encodeflg = 0;
+                int encodeFlags;
+                encodeFlags = 0;
                 // Flag 64 always accompanies AppendEOT. Bit 2 is then OR-ed in, so with AppendEOT
                 // the flags are 66, and without it they are 2.
                 if (AppendEOT)
-                    m_encodeflg = 64;
-                m_encodeflg |= 2;
-                rec.EncodeFlags = m_encodeflg;
-                iret = SendDataRecord(rec, hCancel);
-                return iret;
+                    encodeFlags = ClockUCSDataRecord.AppendEOT;
+                encodeFlags |= ClockUCSDataRecord.TWAOnly;
+                rec.EncodeFlags = encodeFlags;
+                return SendDataRecord(rec, hCancel);
             }
             catch (Exception)
             {
@@ -364,18 +361,16 @@ namespace GALVEFEN.AEClocks
         {
             try
             {
-                int iret;
                 ClockUCSEnetDataRecord rec = new ClockUCSEnetDataRecord(TerminalAppID,TerminalAddress, TerminalCtrlAddress, 0);
-                int m_encodeflg;
-                m_encodeflg = 0;
+                int encodeFlags;
+                encodeFlags = 0;
                 if (AppendEOT)
-                    m_encodeflg = 64;
+                    encodeFlags = ClockUCSDataRecord.AppendEOT;
                 // Same as SendTWA but with bit 1, so with AppendEOT the flags are 65. The record
                 // carries no data.
-                m_encodeflg |= 1;
-                rec.EncodeFlags = m_encodeflg;
-                iret = SendDataRecord(rec, hCancel);
-                return iret;
+                encodeFlags |= ClockUCSDataRecord.AckOnly;
+                rec.EncodeFlags = encodeFlags;
+                return SendDataRecord(rec, hCancel);
 
             }
             catch (Exception)
@@ -404,7 +399,7 @@ namespace GALVEFEN.AEClocks
                 
                 ClockUCSEnetDataRecord rec = new ClockUCSEnetDataRecord(appID, termAddr, ctrlAddr, 0);
                 if (AppendEOT)
-                    rec.EncodeFlags = 64;
+                    rec.EncodeFlags = ClockUCSDataRecord.AppendEOT;
                 rec.SetData(str);
                 if (SendDataRecord(rec, hCancel) > 0)
                 {
@@ -436,12 +431,12 @@ namespace GALVEFEN.AEClocks
                     if (rtype == ClockUCSDataRecord.RecordType.Ack)
                         return 1;
                     else
-                        return -2;
+                        return AEClock.ERROR_RCV_DATA;
                 }
                 else
                 {
                     Console.WriteLine("Unable to send clock data:" + str);
-                    return -1;
+                    return AEClock.ERROR_SEND_DATA;
                 }
 
 
@@ -472,7 +467,7 @@ namespace GALVEFEN.AEClocks
                 
                 ClockUCSEnetDataRecord rec = new ClockUCSEnetDataRecord(appID, termAddr, ctrlAddr, 0);
                 if (AppendEOT)
-                    rec.EncodeFlags = 64;
+                    rec.EncodeFlags = ClockUCSDataRecord.AppendEOT;
                 rec.SetData(str);
                 if (SendDataRecord(rec, hCancel) > 0)
                 {
@@ -481,7 +476,7 @@ namespace GALVEFEN.AEClocks
                 else
                 {
                     Console.WriteLine("Unable to send clock data:" + str);
-                    return -1;
+                    return AEClock.ERROR_SEND_DATA;
                 }                                                    
             }
             catch (Exception)
@@ -522,7 +517,7 @@ namespace GALVEFEN.AEClocks
                     // Create Record
                     ClockUCSEnetDataRecord urec = new ClockUCSEnetDataRecord(TerminalAppID, TerminalAddress, TerminalCtrlAddress, 0);
                     if (AppendEOT)
-                        urec.EncodeFlags = 64;
+                        urec.EncodeFlags = ClockUCSDataRecord.AppendEOT;
                     urec.SetData(cmd);                    
                     if (SendDataRecord(urec, hCancel) <= 0)
                     {

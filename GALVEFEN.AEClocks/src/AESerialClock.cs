@@ -539,14 +539,12 @@ namespace GALVEFEN.AEClocks
         {
             try
             {
-                int status = -1;
                 ClockUCSSerialDataRecord dataRecord = new ClockUCSSerialDataRecord(TerminalAppID, TerminalAddress,
                     TerminalCtrlAddress, (int)ClockUCSDataRecord.MessageCodes.ACK);
                 // ACKs are sent with ENCODE_NO_EXTENDED. They are addressed with the terminal's
                 // own IDs, not the IDs of the record being acknowledged.
                 dataRecord.EncodeFlags = (int)ClockUCSDataRecord.EncodeMasks.ENCODE_NO_EXTENDED;
-                status = SendDataRecord(dataRecord, hCancel);
-                return status;
+                return SendDataRecord(dataRecord, hCancel);
             }
             catch (Exception)
             {
@@ -660,8 +658,8 @@ namespace GALVEFEN.AEClocks
                     // Ok, data has been sent - wait for an ACK back ...
                     bool bdone = false;
  					ClockUCSDataRecord.RecordType rtype = ClockUCSDataRecord.RecordType.Unknown;
-                    DateTime thens = DateTime.Now;
-                    thens = thens.AddSeconds(45);
+                    DateTime deadline = DateTime.Now;
+                    deadline = deadline.AddSeconds(45);
                     // The 45-second deadline is checked only after a Data or KeepAlive reply, and
                     // each ReceiveClockReply can itself wait 45 seconds. The total wait can
                     // therefore reach about 90 seconds. Data replies received here are stored and
@@ -672,7 +670,7 @@ namespace GALVEFEN.AEClocks
                         if (rtype == ClockUCSDataRecord.RecordType.Data ||
                              rtype == ClockUCSDataRecord.RecordType.KeepAlive)
                         {
-                            if (DateTime.Now > thens)
+                            if (DateTime.Now > deadline)
                             {
                                 bdone = true;
                                 rtype = ClockUCSDataRecord.RecordType.None;
@@ -687,9 +685,9 @@ namespace GALVEFEN.AEClocks
                     // send data- wait for ACK.  If we get some sort of response other than
                     // an ACK then return an error.
                     //
-                    return (rtype == ClockUCSDataRecord.RecordType.Ack ? 1 : -2);
+                    return (rtype == ClockUCSDataRecord.RecordType.Ack ? 1 : AEClock.ERROR_RCV_DATA);
                 }
-                return -1;
+                return AEClock.ERROR_SEND_DATA;
             }
             catch (Exception)
             {
@@ -746,7 +744,7 @@ namespace GALVEFEN.AEClocks
                 {
                     return 1;
                 }
-                return -1;
+                return AEClock.ERROR_SEND_DATA;
             }
             catch (Exception)
             {
@@ -834,13 +832,13 @@ namespace GALVEFEN.AEClocks
                 ClockUCSSerialDataRecord recResponse = new ClockUCSSerialDataRecord();
                 
                 int resStatus;
-                DateTime thens = DateTime.Now;
+                DateTime startTime = DateTime.Now;
                 TimeSpan tmax = new TimeSpan(0, 0, 0, 0, maxResponseWait);
                 // The time limit is checked only before each poll, so the last poll can run past
                 // maxResponseWait. With maxResponseWait <= 0 no poll is made and null is returned.
-                while (DateTime.Now - thens < tmax && !bdone)
+                while (DateTime.Now - startTime < tmax && !bdone)
                 {
-                    bool binformation = false;
+                    bool bProcessRecord = false;
                     recResponse.Clear();
                     resStatus = SendCode((int)ClockUCSDataRecord.MessageCodes.POLL, hCancel, ref recResponse);
                     if ( resStatus < 0 )
@@ -852,7 +850,7 @@ namespace GALVEFEN.AEClocks
                     // with no payload still goes to the writer path.
                     if (recResponse.CommRecordType == ClockUCSDataRecord.RecordType.Data )
                     {
-                        binformation = true;
+                        bProcessRecord = true;
                         byte[] data = recResponse.GetRecordData(1);        // skip the first char - 'tran'
                         if ( data != null )
                         {
@@ -863,12 +861,12 @@ namespace GALVEFEN.AEClocks
                             if (s.IndexOf(respPattern,0,StringComparison.InvariantCultureIgnoreCase ) >= 0)
                             {
                                 bdone = true;
-                                binformation = false;
+                                bProcessRecord = false;
                                 SendAck(hCancel);
                             }
                         }
                     }
-                    if ( binformation )
+                    if ( bProcessRecord )
                     {
                         if ( writer == null )
                         {
@@ -927,12 +925,12 @@ namespace GALVEFEN.AEClocks
         public override int Connect( WaitHandle hCancel, int timeout )
         {
             int status;
-            IAEClockCommChan m_iComm = GetClockCommChannel();
+            IAEClockCommChan iComm = GetClockCommChannel();
             status = -1;
             try
             {
                 // A missing channel returns -1 without changing the clock status.
-                if (m_iComm == null)
+                if (iComm == null)
                 {
                     return status;
                 }
@@ -942,18 +940,18 @@ namespace GALVEFEN.AEClocks
                 if (ConnectMode == ClockConnectMode.HOST)
                 {
                     SetClockStatus(ClockStatus.OFFLINE, "Attemping to connecting");
-                    if (!m_iComm.IsConnected)
+                    if (!iComm.IsConnected)
                     {
-                        m_iComm.Connect();
+                        iComm.Connect();
                     }
-                    m_iComm.ClearBuffer();
+                    iComm.ClearBuffer();
                 }
-                if ( !m_iComm.IsConnected )
+                if ( !iComm.IsConnected )
                 {
                     SetClockStatus(ClockStatus.DISCONNECTED, "Unable to open communication channel");
                     return status;
                 }
-                if (m_iComm.IsConnected)
+                if (iComm.IsConnected)
                 {
                     SetClockStatus(ClockStatus.ONLINE);
                     status = 1;

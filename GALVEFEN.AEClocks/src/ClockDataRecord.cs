@@ -71,7 +71,7 @@ namespace GALVEFEN.AEClocks
             {
                 int endInd, msgLen;
                 string msgSubStr;
-                bool lastCharRS = false;
+                bool bValid = false;
 
                 IsAdminData = false;
                 CommRecordType = RecordType.Unknown;
@@ -97,7 +97,7 @@ namespace GALVEFEN.AEClocks
                     return false;
                 }
                 TerminalAppID = recData[1];
-                if (recData[2] < 33 || recData[2] > 64)
+                if (recData[2] < (int)ClockMsgFields.RA_BASE_FIRST || recData[2] > 64)
                 {
                     return false;
                 }
@@ -135,68 +135,68 @@ namespace GALVEFEN.AEClocks
                     {
                         CommRecordType = ClockUCSDataRecord.RecordType.KeepAlive;
                         IsAdminData = true;
-                        lastCharRS = true;
+                        bValid = true;
                     }
                     else if (msgSubStr.IndexOf("TwoWay", 4, msgLen, StringComparison.OrdinalIgnoreCase) >= 0)
                     {
                         CommRecordType = ClockUCSDataRecord.RecordType.TwoWay;
                         IsAdminData = true;
-                        lastCharRS = true;
+                        bValid = true;
                     }
                     else if (msgSubStr.IndexOf("GALVEFEN TWY", 4, msgLen, StringComparison.OrdinalIgnoreCase) >= 0)
                     {
                         CommRecordType = ClockUCSDataRecord.RecordType.TwoWay;
                         IsAdminData = true;
-                        lastCharRS = true;
+                        bValid = true;
                     }
                     else if (msgSubStr.IndexOf("OneWay", 4, msgLen, StringComparison.OrdinalIgnoreCase) >= 0)
                     {
                         CommRecordType = ClockUCSDataRecord.RecordType.OneWay;
                         IsAdminData = true;
-                        lastCharRS = true;
+                        bValid = true;
                     }
                     else if (msgSubStr.IndexOf("None", 4, msgLen, StringComparison.OrdinalIgnoreCase) >= 0)
                     {
                         CommRecordType = ClockUCSDataRecord.RecordType.None;
                         IsAdminData = true;
-                        lastCharRS = true;
+                        bValid = true;
                     }
                     else if (msgSubStr.IndexOf("GALVEFEN ACK", 4, msgLen, StringComparison.OrdinalIgnoreCase) >= 0)
                     {
                         CommRecordType = ClockUCSDataRecord.RecordType.Ack;
                         IsAdminData = true;
-                        lastCharRS = true;
+                        bValid = true;
                     }
                     else if (msgSubStr.IndexOf("GALVEFEN NAK", 4, msgLen, StringComparison.OrdinalIgnoreCase) >= 0)
                     {
                         CommRecordType = ClockUCSDataRecord.RecordType.Nak;
                         IsAdminData = true;
-                        lastCharRS = true;
+                        bValid = true;
                     }
                     else if (msgSubStr.IndexOf("WEM", 4, msgLen, StringComparison.OrdinalIgnoreCase) >= 0)
                     {
                         CommRecordType = ClockUCSDataRecord.RecordType.WEM;
                         IsAdminData = true;
-                        lastCharRS = true;
+                        bValid = true;
                     }
                     else
                     {
                         CommRecordType = ClockUCSDataRecord.RecordType.KeepAlive;
                         IsAdminData = true;
-                        lastCharRS = true;
+                        bValid = true;
                     }
                 }
                 else  // data is valid data record
                 {
                     // Any correctly framed record without a leading space is accepted as data,
                     // because its content is not inspected.
-                    lastCharRS = true;
+                    bValid = true;
                     // there is to way to really tell whether the string is data or admin
                     CommRecordType = ClockUCSDataRecord.RecordType.Data;
                     IsAdminData = false;
                 }
-                IsValidData = lastCharRS;
-                return lastCharRS;
+                IsValidData = bValid;
+                return bValid;
             }
             catch (Exception)
             {
@@ -218,11 +218,11 @@ namespace GALVEFEN.AEClocks
         public override int Encode()
         {
             // -255 means the value was never set.
-            if (TerminalAddress == -255)
+            if (TerminalAddress == AEClock.UNDEFINED_TERMINAL_ADDR)
             {
                 throw new Exception("Error encoding clock comm data. Clock terminal address not set");
             }
-            if (TerminalAppID == -255)
+            if (TerminalAppID == AEClock.UNDEFINED_TERMINAL_APPID)
             {
                 throw new Exception("Error encoding clock comm data. Clock application address not set");
             }
@@ -234,19 +234,19 @@ namespace GALVEFEN.AEClocks
             headerBytes = CreateDataHeader();
 
             // construct the datastring
-            if ((m_encodeFlags & 1) == 1)
+            if ((m_encodeFlags & AckOnly) == AckOnly)
             {
                 dataBytes = AckData;
             }
-            else if ((m_encodeFlags & 2) == 2)
+            else if ((m_encodeFlags & TWAOnly) == TWAOnly)
             {
                 dataBytes = TWAAckData;
             }
-            else if ((m_encodeFlags & 4) == 4)
+            else if ((m_encodeFlags & NakOnly) == NakOnly)
             {
                 dataBytes = NakData;
             }
-            else if ((m_encodeFlags & 32) == 32)
+            else if ((m_encodeFlags & EOTOnly) == EOTOnly)
             {
                 dataBytes = new byte[] { ClockUCSDataRecord.nEOT };
             }
@@ -266,7 +266,7 @@ namespace GALVEFEN.AEClocks
                 }
             }
             dataLen = headerBytes.Length;
-            if ((m_encodeFlags & 64) == 64)
+            if ((m_encodeFlags & AppendEOT) == AppendEOT)
             {
                 dataLen++;  // add the crc/eof character
             }
@@ -285,7 +285,7 @@ namespace GALVEFEN.AEClocks
             {
                 m_recordData[ind] = ClockUCSDataRecord.nRS;
             }
-            if ((m_encodeFlags & 64) == 64)
+            if ((m_encodeFlags & AppendEOT) == AppendEOT)
             {
                 // When an RS was generated, the EOT goes after it.
                 m_recordData[bgenRS ? ind + 1 : ind] = ClockUCSDataRecord.nEOT;
@@ -567,35 +567,35 @@ namespace GALVEFEN.AEClocks
             dataBytes = new byte[0];
             dataLen = 0;
 
-            if (TerminalAddress == -255)
+            if (TerminalAddress == AEClock.UNDEFINED_TERMINAL_ADDR)
             {
                 throw new Exception("Error encoding clock comm data. Clock terminal address not set");
             }
-            if (TerminalAppID == -255)
+            if (TerminalAppID == AEClock.UNDEFINED_TERMINAL_APPID)
             {
                 throw new Exception("Error encoding clock comm data. Clock application address not set");
             }
 
             // construct the datastring
-            if ((m_encodeFlags & 1) == 1)
+            if ((m_encodeFlags & AckOnly) == AckOnly)
             {
                 // Precedence is 1 (ACK), 4 (NAK), 8 (SEL), 16 (POL), 32 (EOT), then the data
                 // string. With no flag and an empty string, the record is zero bytes long.
                 dataBytes = CreateAckNakHeader(true);
             }
-            else if ((m_encodeFlags & 4) == 4)
+            else if ((m_encodeFlags & NakOnly) == NakOnly)
             {
                 dataBytes = CreateAckNakHeader(false);
             }
-            else if ((m_encodeFlags & 8) == 8)
+            else if ((m_encodeFlags & SelOnly) == SelOnly)
             {
                 dataBytes = CreateSELHeader();
             }
-            else if ((m_encodeFlags & 16) == 16)
+            else if ((m_encodeFlags & PolOnly) == PolOnly)
             {
                 dataBytes = CreatePolHeader();
             }
-            else if ((m_encodeFlags & 32) == 32)
+            else if ((m_encodeFlags & EOTOnly) == EOTOnly)
             {
                 dataBytes = new byte[] { ClockUCSDataRecord.nEOT };
             }
@@ -697,13 +697,13 @@ namespace GALVEFEN.AEClocks
                 }
                 strtInd = 1;
                 // SOH followed by controller address(32 bytes) then address of the terminal (32 bytes); 4 bytes min
-                if (recData[strtInd] < 33 || recData[strtInd] > 64)
+                if (recData[strtInd] < (int)ClockMsgFields.RA_BASE_FIRST || recData[strtInd] > 64)
                 {
                     return false;
                 }
                 TerminalCtrlAddress = recData[strtInd];
                 strtInd = 2;
-                if (recData[strtInd] < 33 || recData[strtInd] > 64)
+                if (recData[strtInd] < (int)ClockMsgFields.RA_BASE_FIRST || recData[strtInd] > 64)
                 {
                     return false;
                 }

@@ -130,8 +130,8 @@ namespace GALVEFEN.AEClocks
 
                 // The controller arguments and the channel cast both throw InvalidCastException
                 // when the types do not match, which is reported as TASK_FAIL.
-                ClockTaskCtrl.ClockTaskCtrlArgs cmdLnArgs = (ClockTaskCtrl.ClockTaskCtrlArgs)oRunArgs;
-                if (cmdLnArgs.clock == null)
+                ClockTaskCtrl.ClockTaskCtrlArgs runArgs = (ClockTaskCtrl.ClockTaskCtrlArgs)oRunArgs;
+                if (runArgs.clock == null)
                 {
                     throw new ArgumentException("No clock specified for dial modem task");
                 }
@@ -141,7 +141,7 @@ namespace GALVEFEN.AEClocks
                 }
 
                 IAEClockSerialComm clockComm = 
-                    (IAEClockSerialComm)cmdLnArgs.clock.GetClockCommChannel();
+                    (IAEClockSerialComm)runArgs.clock.GetClockCommChannel();
                 if (clockComm == null)
                 {
                     throw new Exception("Error: Clock communication channel has not been set");

@@ -73,8 +73,8 @@ namespace GALVEFEN.AEClocks
                     throw new ArgumentException("Task control arguments not set for hang up modem task");
                 }
 
-                ClockTaskCtrl.ClockTaskCtrlArgs cmdLnArgs = (ClockTaskCtrl.ClockTaskCtrlArgs)oRunArgs;
-                if (cmdLnArgs.clock == null)
+                ClockTaskCtrl.ClockTaskCtrlArgs runArgs = (ClockTaskCtrl.ClockTaskCtrlArgs)oRunArgs;
+                if (runArgs.clock == null)
                 {
                     throw new ArgumentException("No clock specified for hang up modem task");
                 }
@@ -82,7 +82,7 @@ namespace GALVEFEN.AEClocks
                 // A channel that is not serial throws InvalidCastException, which is reported as
                 // TASK_FAIL.
                 IAEClockSerialComm clockComm =
-                    (IAEClockSerialComm)cmdLnArgs.clock.GetClockCommChannel();
+                    (IAEClockSerialComm)runArgs.clock.GetClockCommChannel();
 
                 if (clockComm == null)
                 {

@@ -47,8 +47,8 @@ namespace GALVEFEN.AEClocks
                 if (String.IsNullOrEmpty(cmdArgs))
                 {
                     m_message = null;
-                    this.TerminalAddr = 33;
-                    this.TerminalAppID = 65;
+                    this.TerminalAddr = AEClock.DEFAULT_TERMINAL_ADDR;
+                    this.TerminalAppID = AEClock.DEFAULT_TERMINAL_APPID;
                     throw new Exception("Missing message command arguments");
                 }
 

@@ -53,8 +53,8 @@ namespace GALVEFEN.AEClocks
 
                 // The cast throws InvalidCastException for any other argument type, which the
                 // outer catch turns into TASK_FAIL.
-                ClockTaskCtrl.ClockTaskCtrlArgs cmdLnArgs = (ClockTaskCtrl.ClockTaskCtrlArgs)oRunArgs;
-                if (cmdLnArgs.clock == null)
+                ClockTaskCtrl.ClockTaskCtrlArgs runArgs = (ClockTaskCtrl.ClockTaskCtrlArgs)oRunArgs;
+                if (runArgs.clock == null)
                 {
                     throw new ArgumentException("No clock specified for process input data task");
                 }
@@ -74,18 +74,18 @@ namespace GALVEFEN.AEClocks
                 while (!bDone)
                 {
                     // Check for STOP TASK event
-                    if ((cmdLnArgs.cancelEvent != null) && cmdLnArgs.cancelEvent.WaitOne(0))
+                    if ((runArgs.cancelEvent != null) && runArgs.cancelEvent.WaitOne(0))
                     {
                         bDone = true;
                         SetStatusDone(ClockTaskResult.TASK_CANCELED, null);
                         return;
                     }
                     // Check if we're paused
-                    if ((cmdLnArgs.pauseEvent != null) && cmdLnArgs.pauseEvent.WaitOne(0))
+                    if ((runArgs.pauseEvent != null) && runArgs.pauseEvent.WaitOne(0))
                     {
                         // This waits up to 5000 ms for the pause event. The result decides whether
                         // this pass reads. When the event is not signalled, the pass reads.
-                        if (!cmdLnArgs.pauseEvent.WaitOne((int)5000))
+                        if (!runArgs.pauseEvent.WaitOne(5000))
                         {
                             bProceed = false;
                         }
@@ -102,14 +102,14 @@ namespace GALVEFEN.AEClocks
                     if (bProceed && !bDone)
                     {
                         // Process receipt of clock data
-                        iNewChars = cmdLnArgs.clock.ProcessReceivedClockData(cmdLnArgs.cancelEvent);
+                        iNewChars = runArgs.clock.ProcessReceivedClockData(runArgs.cancelEvent);
 
                         // A negative count means the read failed, and the clock's last error text
                         // becomes the failure message.
                         if (iNewChars < 0)
                         {
                             bDone = true;
-                            SetStatusDone(ClockTaskResult.TASK_FAIL, cmdLnArgs.clock.LastErrorMessage);
+                            SetStatusDone(ClockTaskResult.TASK_FAIL, runArgs.clock.LastErrorMessage);
                         }
                         else
                         {

@@ -212,8 +212,8 @@ namespace GALVEFEN.AEClocks
                     throw new ArgumentException("Task control arguments not set for reset comm task");
                 }
 
-                ClockTaskCtrl.ClockTaskCtrlArgs cmdLnArgs = (ClockTaskCtrl.ClockTaskCtrlArgs)oRunArgs;
-                if (cmdLnArgs.clock == null)
+                ClockTaskCtrl.ClockTaskCtrlArgs runArgs = (ClockTaskCtrl.ClockTaskCtrlArgs)oRunArgs;
+                if (runArgs.clock == null)
                 {
                     throw new ArgumentException("No clock specified for reset comm task");
                 }
@@ -224,7 +224,7 @@ namespace GALVEFEN.AEClocks
 
                 // The channel must be serial. A different implementation makes the cast throw, and
                 // the task fails through the outer catch.
-                IAEClockCommChan clockCommIfc = cmdLnArgs.clock.GetClockCommChannel();
+                IAEClockCommChan clockCommIfc = runArgs.clock.GetClockCommChannel();
                 if (clockCommIfc != null)
                 {
                     IAEClockSerialComm clkSerialComm = (IAEClockSerialComm)clockCommIfc;

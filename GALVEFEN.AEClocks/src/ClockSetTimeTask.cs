@@ -134,27 +134,27 @@ namespace GALVEFEN.AEClocks
         private string GetClockSyncToHostTimeString(AEClock clock)
         {
             
-            DateTimeZone currTimeZone;
+            DateTimeZone destTimeZone;
             DateTimeZone systemTimeZone = DateTimeZoneProviders.Tzdb.GetSystemDefault();
             LocalDateTime currentTime = LocalDateTime.FromDateTime(System.DateTime.Now);
 
             // Set the destination time zone to the current time zone
             if(String.IsNullOrEmpty(clock.TimeZone))
             {
-                currTimeZone = DateTimeZoneProviders.Tzdb.GetSystemDefault();
+                destTimeZone = DateTimeZoneProviders.Tzdb.GetSystemDefault();
             }
             else
             {
                 // An unknown zone ID gives a null zone here. WithZone then throws, and DoTask
                 // reports that as a failure. DoTask also checks the zone itself before calling
                 // this method.
-                currTimeZone = DateTimeZoneProviders.Tzdb.GetZoneOrNull(clock.TimeZone);
+                destTimeZone = DateTimeZoneProviders.Tzdb.GetZoneOrNull(clock.TimeZone);
             }
 
             // AtLeniently maps a host time that is skipped or repeated by a DST change to a single
             // instant instead of throwing.
             ZonedDateTime currentZonedDate = systemTimeZone.AtLeniently(currentTime);
-            ZonedDateTime destZonedDate = currentZonedDate.WithZone(currTimeZone);
+            ZonedDateTime destZonedDate = currentZonedDate.WithZone(destTimeZone);
 
             // Format the time string
             StringBuilder sb = new StringBuilder(20);
@@ -166,8 +166,7 @@ namespace GALVEFEN.AEClocks
                     destZonedDate.Minute,
                     destZonedDate.Second);
 
-            string syncTime = sb.ToString();
-            return (syncTime);
+            return sb.ToString();
 
         }
         protected override void DoTask(object oRunArgs)
@@ -215,14 +214,14 @@ namespace GALVEFEN.AEClocks
                     // Request the divide time from the clock
                     if(String.IsNullOrEmpty(clockTimeStr))
                     { 
-                        bool nCancelled = false;
+                        bool bDataSent = false;
 
                           // Sends TR00 and expects a reply record that also carries TR00, waiting
                           // up to 5000 ms, and cancellable through the task's cancel event.
                           ClockUCSDataRecord cRcvRec = clock.SendRcvClockCommand("TR00",
                                                                                        "TR00",
                                                                         runArgs.cancelEvent, 5000, null, null, 
-                                                                        ref nCancelled);
+                                                                        ref bDataSent);
                         if(cRcvRec == null)
                         {
                             throw new Exception("Error: No response to time request during clock time sync");

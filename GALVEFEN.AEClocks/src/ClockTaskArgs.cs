@@ -229,8 +229,7 @@ namespace GALVEFEN.AEClocks
                 // strip out any directory spec from the filename
                 try
                 {
-                    string s = System.IO.Path.GetFileName(value);
-                    m_fileName = s;
+                    m_fileName = System.IO.Path.GetFileName(value);
                 }
                 catch (Exception)
                 {
@@ -249,8 +248,7 @@ namespace GALVEFEN.AEClocks
                 // strip out any file name component from the path
                 try
                 {
-                    string s = System.IO.Path.GetDirectoryName(value);
-                    m_filePath = s;
+                    m_filePath = System.IO.Path.GetDirectoryName(value);
                 }
                 catch (Exception)
                 {

@@ -38,7 +38,7 @@ namespace GALVEFEN.AEClocks
         public event EventHandler<ClockTaskCtrlEventArgs>     ClockTaskCtrlEvent;
 
         // intialize member variables
-        private void Initiaize()
+        private void Initialize()
         {
             // The pause and cancel events start cleared. The run event starts set, and pause works
             // by setting the pause event and clearing the run event.
@@ -55,13 +55,13 @@ namespace GALVEFEN.AEClocks
 
         public ClockTaskCtrl()
         {
-            Initiaize();
+            Initialize();
         }
 
         public ClockTaskCtrl( AEClock oClock )
         {
             m_parentClock = oClock;
-            Initiaize();
+            Initialize();
         }
         protected object GetLockObject() { return m_propLock; }
         
@@ -121,8 +121,7 @@ namespace GALVEFEN.AEClocks
                 // into this object does not hold it up.
                 lock (this.GetLockObject())
                 {
-                    ClockTaskSequence seq = this.ActiveSequence;
-                    args.ActiveSequence = seq;
+                    args.ActiveSequence = this.ActiveSequence;
                     args.TaskControllerStatus = Status;
                     args.TaskControllerMessage = StatusMessage;
                 } 
@@ -266,12 +265,12 @@ namespace GALVEFEN.AEClocks
             ClockTaskSequence seq = null;
             ClockTaskCtrlArgs cArgs = null;
             int sTime;
-            bool bContinue = false;
+            bool bDone = false;
             bool bOwnsLock = false;
  
             try 
             {
-                bContinue = false;
+                bDone = false;
                 cArgs = (ClockTaskCtrlArgs)oArgs;
                 seq = cArgs.taskSeq;
                 if( seq == null) return;
@@ -286,14 +285,14 @@ namespace GALVEFEN.AEClocks
                     cArgs.clock.ClockDataRecordEvent += new EventHandler<ClockDataRecordEventArgs>(OnClockDataRecordEvent);
                 }
 
-                // Each pass is one attempt at the whole sequence. bContinue is cleared only when a
+                // Each pass is one attempt at the whole sequence. bDone is cleared only when a
                 // retry is scheduled.
-                while (!bContinue)
+                while (!bDone)
                 {
                     this.StatusMessage = "Processing task " + seq.Name;
                     this.Status   = ClockTaskCtrlStatus.TASK_CTRL_RUNNING;
                     FireUpdateEvent();
-                    bContinue = true;
+                    bDone = true;
                     seq.DataRecordCount = 0;
                     seq.KeepAliveCount = 0;
                     // Counters start from zero on every attempt, so the final totals cover only
@@ -310,7 +309,7 @@ namespace GALVEFEN.AEClocks
                         // in all.
                         if ( seq.MaxRetry > 0 && (seq.RetryCount  < seq.MaxRetry) )
                         {
-                            bContinue = false;
+                            bDone = false;
                             bool bWaiting = true;
                             seq.RetryCount ++;
                             // This resets the tasks but keeps the retry count that was just
@@ -454,8 +453,7 @@ namespace GALVEFEN.AEClocks
             // raised after the finally block clears it would fail here.
             lock (this.GetLockObject())
             {
-                ClockTaskSequence seq = this.ActiveSequence;
-                seq.StatusMessage =  args.StatusMessage;
+                this.ActiveSequence.StatusMessage =  args.StatusMessage;
             }
             FireUpdateEvent();
         }
@@ -463,25 +461,24 @@ namespace GALVEFEN.AEClocks
         // process a sequence
         private ClockSequencesStatus ProcessSequenceTasks( object oArgs )
         {
-            bool    bContinue;
+            bool    bDone;
             bool    bTaskMissing;
             int     nTotalTasks;
             int     nCurTask;
             int     nWhichEvent;
-            int     nWhichTask;
+            int     nWhichResumeEvent;
             Task    oTask;
             ClockTaskBase    oCurrTask;
-            WaitHandle oTaskHandle;
             // Slot order sets WaitAny priority: pause is 0, cancel 1, current task 2. When several
             // are signalled at once, the lowest index wins.
-            WaitHandle[] oWHArrayA = new WaitHandle[3]; 
-            WaitHandle[] oWHArrayB = new WaitHandle[2]; 
+            WaitHandle[] oRunningWaitHandles = new WaitHandle[3]; 
+            WaitHandle[] oPausedWaitHandles = new WaitHandle[2]; 
 
             ClockTaskCtrlArgs cArgs  = (ClockTaskCtrlArgs)oArgs;
             ClockTaskSequence taskSeq = cArgs.taskSeq;
             CancellationTokenSource cancelSource  = new CancellationTokenSource();
 
-            bContinue = false;
+            bDone = false;
             bTaskMissing  = true;
             oCurrTask = null;
             oTask   = null;
@@ -497,15 +494,15 @@ namespace GALVEFEN.AEClocks
                     return taskSeq.Status;
                 }
                 
-                oWHArrayA[0] = cArgs.pauseEvent;
-                oWHArrayA[1] = cArgs.cancelEvent;
+                oRunningWaitHandles[0] = cArgs.pauseEvent;
+                oRunningWaitHandles[1] = cArgs.cancelEvent;
 
-                oWHArrayB[0]  = cArgs.runEvent;
-                oWHArrayB[1]  = cArgs.cancelEvent;
+                oPausedWaitHandles[0]  = cArgs.runEvent;
+                oPausedWaitHandles[1]  = cArgs.cancelEvent;
 
                 taskSeq.Status = ClockSequencesStatus.TASK_SEQUENCE_RUNNING;
 
-                while (!bContinue)
+                while (!bDone)
                 {
                     // if no task has been started ( one was not passed), start it
                     if  (bTaskMissing )
@@ -520,8 +517,7 @@ namespace GALVEFEN.AEClocks
                         // task has to watch the same events it was given through oArgs.
                         oTask = new Task( oCurrTask.RunTask, oArgs, cancelSource.Token );
                         bTaskMissing = false;
-                        oTaskHandle = ((IAsyncResult)oTask).AsyncWaitHandle;
-                        oWHArrayA[2] = oTaskHandle;
+                        oRunningWaitHandles[2] = ((IAsyncResult)oTask).AsyncWaitHandle;
                         oTask.Start();
 
                         taskSeq.Status = ClockSequencesStatus.TASK_SEQUENCE_RUNNING;
@@ -529,7 +525,7 @@ namespace GALVEFEN.AEClocks
                         FireUpdateEvent();
                     }
 
-                    nWhichEvent = WaitHandle.WaitAny( oWHArrayA );
+                    nWhichEvent = WaitHandle.WaitAny( oRunningWaitHandles );
 
                     switch ( nWhichEvent )
                     {
@@ -541,9 +537,9 @@ namespace GALVEFEN.AEClocks
                                 FireUpdateEvent();
 
                                 // wait for the next event - cancel or continue
-                                nWhichTask = WaitHandle.WaitAny( oWHArrayB );
+                                nWhichResumeEvent = WaitHandle.WaitAny( oPausedWaitHandles );
 
-                                switch ( nWhichTask )
+                                switch ( nWhichResumeEvent )
                                 {
                                     case 0 : // the run event was signaled,  continue processing
                                         this.StatusMessage = "Processing Sequence " + taskSeq.Name;
@@ -551,7 +547,7 @@ namespace GALVEFEN.AEClocks
                                         FireUpdateEvent();
                                         break;
                                     case 1 : // the cancel event was signaled,  stop processing
-                                        bContinue = true;
+                                        bDone = true;
                                         taskSeq.Status = ClockSequencesStatus.TASK_SEQUENCE_CANCELED;
                                         // Cancel during a pause ends the sequence without waiting
                                         // for the running task to finish.
@@ -564,7 +560,7 @@ namespace GALVEFEN.AEClocks
                         case 1 : // cancel received, stop the thread
                             m_lastRunTaskIndex = nCurTask - 1;
 
-                            bContinue = true;
+                            bDone = true;
                             taskSeq.Status = ClockSequencesStatus.TASK_SEQUENCE_CANCELED;
                             System.Diagnostics.Debug.WriteLine("Sequence Cancelled\n");
                             cancelSource.Cancel();
@@ -585,7 +581,7 @@ namespace GALVEFEN.AEClocks
                                 }
                                 else 
                                 {
-                                    bContinue = true;
+                                    bDone = true;
                                     taskSeq.Status = ClockSequencesStatus.TASK_SEQUENCE_SUCCESS;
                                     taskSeq.StatusMessage = taskSeq.Name + " Completed";
                                     System.Diagnostics.Debug.WriteLine("Sequence complete\n");
@@ -612,13 +608,13 @@ namespace GALVEFEN.AEClocks
                                     taskSeq.StatusMessage = "Error";
                                 }
                                 
-                                bContinue = true;
+                                bDone = true;
                             }
                             break;
                     } 
 
 
-                } // while (!bContinue)
+                } // while (!bDone)
                 
             }
             // if running the task was cancelled

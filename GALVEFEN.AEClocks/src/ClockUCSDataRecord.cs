@@ -222,9 +222,9 @@ namespace GALVEFEN.AEClocks
         //Default constructor
         public ClockUCSDataRecord()
         {
-            m_termAppID = 0x41;
-            m_termAddr = 0x21;
-            m_termCtrlAddr = 0x21;
+            m_termAppID = AEClock.DEFAULT_TERMINAL_APPID;
+            m_termAddr = AEClock.DEFAULT_TERMINAL_ADDR;
+            m_termCtrlAddr = AEClock.DEFAULT_TERMINAL_CTRL_ADDR;
             m_bValidData = false;
             m_recordType = ClockUCSDataRecord.RecordType.Unknown;
             m_bAdminRecord = false;
@@ -321,44 +321,44 @@ namespace GALVEFEN.AEClocks
 
         public virtual byte[] GetRecordData(int recnum)
         {
-            int k, p, q,r;
+            int rsCount, fieldStart, fieldEnd,gsIndex;
             byte[] ret = null;
 
             if (RecordData == null) return null;
             try
             {
-                k = 0; p = -1; q = -1; r = -1;
+                rsCount = 0; fieldStart = -1; fieldEnd = -1; gsIndex = -1;
                 //Find index of GS
-                r = Array.FindIndex(m_recordData, x => x == nGS);
+                gsIndex = Array.FindIndex(m_recordData, x => x == nGS);
                 
                 //First byte after GS
-                if (r == -1) return null;
-                p = r + 1;
+                if (gsIndex == -1) return null;
+                fieldStart = gsIndex + 1;
                 
                 //Find index of nRS
-                for (int i = r+1; i < m_recordData.Length; i++)
+                for (int i = gsIndex+1; i < m_recordData.Length; i++)
                 {       
                     if (m_recordData[i] == nRS)
                     {
-                        k++;
-                        if (k == recnum)
+                        rsCount++;
+                        if (rsCount == recnum)
                         {
-                            q = i - 1;
+                            fieldEnd = i - 1;
                             break;
                         }
                         else
                         {
-                            p = i + 1;
+                            fieldStart = i + 1;
                         }
                     }
                 }
                 //We found the data we wanted
-                if ((p <= q) && (q < m_recordData.Length))
+                if ((fieldStart <= fieldEnd) && (fieldEnd < m_recordData.Length))
                 {
                     int len;
-                    len = q - p + 1;
+                    len = fieldEnd - fieldStart + 1;
                     ret = new byte[len];
-                    Array.Copy(m_recordData, p, ret, 0, len);
+                    Array.Copy(m_recordData, fieldStart, ret, 0, len);
                  }
                 return ret;
             }

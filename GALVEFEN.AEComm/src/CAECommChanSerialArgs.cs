@@ -21,7 +21,7 @@ namespace GALVEFEN.AEComm
         protected string m_modemInitStr;
         protected bool m_dtrEnable;
         protected bool m_rtsEnable;
-        protected bool m_autoAnsweer;
+        protected bool m_autoAnswer;
 
         /// <summary>
         /// Defaults are COM1, 57600 baud, 7 data bits, 2 stop bits and odd parity.
@@ -31,13 +31,13 @@ namespace GALVEFEN.AEComm
             m_deviceName = "COM1";
             m_baudRate = SerialBaud._57600;
             m_dataBits = 7;
-            m_stopBits = 2;
+            m_stopBits = (int) System.IO.Ports.StopBits.Two;
             m_parity = (int) System.IO.Ports.Parity.Odd;
             m_handShake = "None";
             m_modemInitStr = "";
             m_dtrEnable = true;
             m_rtsEnable = true;
-            m_autoAnsweer = false;
+            m_autoAnswer = false;
             m_commType = CommType.RS232;
         }
 
@@ -48,7 +48,7 @@ namespace GALVEFEN.AEComm
         // convenience construtor
         //
         public CAECommChanSerialArgs( string devName, SerialBaud baud = SerialBaud._57600,
-                                       int databits = 7, int stopbits = 2, int parity = (int) System.IO.Ports.Parity.Odd )
+                                       int databits = 7, int stopbits = (int) System.IO.Ports.StopBits.Two, int parity = (int) System.IO.Ports.Parity.Odd )
         {
             // Defaults are set first, so any argument rejected by its setter leaves the default
             // value in place.
@@ -78,7 +78,7 @@ namespace GALVEFEN.AEComm
             m_stopBits = src.m_stopBits;
             m_dtrEnable = src.m_dtrEnable;
             m_rtsEnable = src.m_rtsEnable;
-            m_autoAnsweer = src.m_autoAnsweer;
+            m_autoAnswer = src.m_autoAnswer;
         }
 
         public override string DeviceName
@@ -231,11 +231,11 @@ namespace GALVEFEN.AEComm
         {
             get
             {
-                return m_autoAnsweer;
+                return m_autoAnswer;
             }
             set
             {
-                m_autoAnsweer = value;
+                m_autoAnswer = value;
             }
         }
 

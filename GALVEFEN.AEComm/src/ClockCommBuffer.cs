@@ -66,15 +66,12 @@ namespace GALVEFEN.AEComm
         }
         public int FreeSpace()
         {
-            int nFree;
             bool acquire = false;
             try
             {
                 Monitor.Enter(this, ref acquire);
 
-                nFree = m_buffSize - m_dataCount;
-
-                return nFree;
+                return m_buffSize - m_dataCount;
             }
             finally
             {
@@ -164,7 +161,7 @@ namespace GALVEFEN.AEComm
             try
             {
                 Monitor.Enter(this, ref acquire);
-                int pos, rpos, i;
+                int rpos, i;
                 // The position is relative to the read index. For example, with m_rdIndex 2040, a
                 // size of 2048 and a start of 10, the search begins at buffer slot 2.
                 if (start >= 0 && start < this.DataCount)
@@ -175,8 +172,7 @@ namespace GALVEFEN.AEComm
                     {
                         if (m_buffer[rpos] == d)
                         {
-                            pos = i;
-                            return pos;
+                            return i;
                         }
                         if (++rpos >= m_buffSize)
                         {
@@ -207,9 +203,7 @@ namespace GALVEFEN.AEComm
 
                 if (pos >= 0 && pos < this.DataCount)
                 {
-                    int rpos;
-                    rpos = (m_rdIndex + pos) % m_buffSize;
-                    return (m_buffer[rpos]);
+                    return (m_buffer[(m_rdIndex + pos) % m_buffSize]);
                 }
                 return 0;
             }

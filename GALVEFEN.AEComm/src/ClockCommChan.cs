@@ -52,8 +52,7 @@ namespace GALVEFEN.AEComm
         {
             try
             {
-                bool bval = m_acquireLock.WaitOne(timeOut);
-                return bval;
+                return m_acquireLock.WaitOne(timeOut);
             }
             catch (AbandonedMutexException /*e*/)
             {

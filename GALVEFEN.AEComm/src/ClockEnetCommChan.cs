@@ -209,7 +209,7 @@ namespace GALVEFEN.AEComm
             {
                 // Returns the number of bytes received, 0 on a timeout or when nothing is waiting,
                 // and -1 on any other error.
-                int readable, readlen = 0, freespace, fs;
+                int readable, readlen = 0, freespace, readSize;
                 int nBuffered;
 
                 Socket s;
@@ -224,21 +224,20 @@ namespace GALVEFEN.AEComm
                         freespace = m_dataBuffer.FreeSpace();
                         // The read is limited to the smaller of the bytes waiting and the free
                         // space, so the buffer write cannot be refused.
-                        fs = (freespace >= readable) ? readable : freespace;
-                        // When the buffer is full, fs is 0 and Receive reads nothing.
-                        byte[] dataBuf = new byte[fs];
+                        readSize = (freespace >= readable) ? readable : freespace;
+                        // When the buffer is full, readSize is 0 and Receive reads nothing.
+                        byte[] dataBuf = new byte[readSize];
                         readlen = s.Receive(dataBuf);
 
                         if (readlen > 0)
                         {
                             if (this.HaveDataListeners)
                             {
-                                // Listeners get the whole array, which is sized to fs. It can be
-                                // larger than readlen if Receive returns fewer bytes.
+                                // Listeners get the whole array, which is sized to readSize. It can
+                                // be larger than readlen if Receive returns fewer bytes.
                                 this.FireCommDataEvent(new CommChanDataEventArgs(dataBuf, false));
                             }
-                            string tmp = Encoding.ASCII.GetString(dataBuf);
-                            Console.WriteLine("Received: {0}", tmp);
+                            Console.WriteLine("Received: {0}", Encoding.ASCII.GetString(dataBuf));
                             if (readlen != (nBuffered = m_dataBuffer.Write(dataBuf, readlen)))
                             {
                                 throw new Exception("Error occured attempting to buffer clock data");
@@ -249,11 +248,11 @@ namespace GALVEFEN.AEComm
                     {
                         // no data ready, but we want to wait for some.
                         freespace = m_dataBuffer.FreeSpace();
-                        fs = (TMP_RDBUFF_SIZE >= freespace) ? freespace : TMP_RDBUFF_SIZE;
+                        readSize = (TMP_RDBUFF_SIZE >= freespace) ? freespace : TMP_RDBUFF_SIZE;
 
                         // This blocks until data arrives or ReceiveTimeout expires. A timeout
                         // throws and comes back as 0 from the catch below.
-                        readlen = s.Receive(m_tmpRdBuff, fs, SocketFlags.None);
+                        readlen = s.Receive(m_tmpRdBuff, readSize, SocketFlags.None);
 
 
                         if (readlen > 0)
@@ -262,8 +261,7 @@ namespace GALVEFEN.AEComm
                             {
                                 this.FireCommDataEvent(new CommChanDataEventArgs(m_tmpRdBuff, 0, readlen, false));
                             }
-                            string tmp = Encoding.ASCII.GetString(m_tmpRdBuff, 0, readlen);
-                            Console.WriteLine("Received: {0}", tmp);
+                            Console.WriteLine("Received: {0}", Encoding.ASCII.GetString(m_tmpRdBuff, 0, readlen));
                             if (readlen != (nBuffered = m_dataBuffer.Write(m_tmpRdBuff, readlen)))
                             {
                                 throw new Exception("Error occured attempting to buffer clock data");
@@ -401,8 +399,7 @@ namespace GALVEFEN.AEComm
                 }
                 
 				/* Code for debugging purposes only */
-				string tmp = Encoding.ASCII.GetString(dataBuf);
-				Console.WriteLine("Sent: {0}", tmp);
+				Console.WriteLine("Sent: {0}", Encoding.ASCII.GetString(dataBuf));
                                 
                 return bytesSent;
 

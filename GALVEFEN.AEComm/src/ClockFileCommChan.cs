@@ -245,8 +245,7 @@ namespace GALVEFEN.AEComm
                      FireCommDataEvent(new CommChanDataEventArgs(tmpdataBuf, false));
                   }
 
-                  string tmpStr = System.Text.Encoding.ASCII.GetString(tmpdataBuf);
-                  Console.WriteLine("Received: {0}", tmpStr);
+                  Console.WriteLine("Received: {0}", System.Text.Encoding.ASCII.GetString(tmpdataBuf));
 
                   int bytesWritten = m_dataBuffer.Write(tmpdataBuf, received);
                   if (received != bytesWritten)
@@ -346,8 +345,7 @@ namespace GALVEFEN.AEComm
                FireCommDataEvent(new CommChanDataEventArgs(dataBuf, true));
             }
 
-            string tmpStr = System.Text.Encoding.ASCII.GetString(dataBuf);
-            Console.WriteLine("Sent: {0}", tmpStr);
+            Console.WriteLine("Sent: {0}", System.Text.Encoding.ASCII.GetString(dataBuf));
 
             return dataBuf.Length;
          }

@@ -643,9 +643,7 @@ namespace GALVEFEN.AEComm
                   // response.
                   while(!bDone && ReadData(ref dataBuf, -1, true) > 0)
                   {
-                     string dataStr = null;
-                     dataStr = System.Text.Encoding.ASCII.GetString(dataBuf);
-                     string[] dataStrArr = dataStr.Split(splitChars);
+                     string[] dataStrArr = System.Text.Encoding.ASCII.GetString(dataBuf).Split(splitChars);
 
                      foreach(string str in dataStrArr)
                      {
@@ -710,8 +708,7 @@ namespace GALVEFEN.AEComm
                FireCommDataEvent(new CommChanDataEventArgs(dataBuf,true));
             }
 
-            string tmpStr = System.Text.Encoding.ASCII.GetString(dataBuf);
-            Console.WriteLine("Sent: {0}", tmpStr);
+            Console.WriteLine("Sent: {0}", System.Text.Encoding.ASCII.GetString(dataBuf));
 
             return dataBuf.Length;
          }
@@ -801,8 +798,7 @@ namespace GALVEFEN.AEComm
                         FireCommDataEvent(new CommChanDataEventArgs(tmpdataBuf, 0, received, false));
                      }
 
-                     string tmpStr = System.Text.Encoding.ASCII.GetString(tmpdataBuf);
-                     Console.WriteLine("Received: {0}", tmpStr);
+                     Console.WriteLine("Received: {0}", System.Text.Encoding.ASCII.GetString(tmpdataBuf));
 
                      int bytesWritten = m_dataBuffer.Write(tmpdataBuf, received);
                      if (received != bytesWritten)
@@ -860,8 +856,7 @@ namespace GALVEFEN.AEComm
                         FireCommDataEvent(new CommChanDataEventArgs(m_tmpRdBuff, 0, received, false));
                      }
 
-                     string tmpStr = System.Text.Encoding.ASCII.GetString(m_tmpRdBuff, 0, received);
-                     Console.WriteLine("Received: {0}", tmpStr);
+                     Console.WriteLine("Received: {0}", System.Text.Encoding.ASCII.GetString(m_tmpRdBuff, 0, received));
 
                      // A short write into the channel buffer is treated as an error, so GetData
                      // returns -1 instead of silently losing bytes.

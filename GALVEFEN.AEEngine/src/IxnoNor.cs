@@ -97,8 +97,7 @@ namespace GALVEFEN.AEEngine
         {
             if (_IxnoNorEvent != null)
             {
-                IxnoNorEventArg newEventArg = new IxnoNorEventArg(e, this);
-                _IxnoNorEvent(this, newEventArg);
+                _IxnoNorEvent(this, new IxnoNorEventArg(e, this));
             }
         }
         
@@ -392,7 +391,7 @@ namespace GALVEFEN.AEEngine
 
                 // The pattern matches any file that starts with the clock name. For a clock named
                 // "T1", this also picks up pending scripts of "T10".
-                return Directory.GetFiles(scriptDir, clockName + "*.stmp");
+                return Directory.GetFiles(scriptDir, clockName + "*" + ScriptFilePendingExtension);
             }
 
             public static void DeleteClockPendingScripts(string scriptDir, string clockName)
@@ -449,9 +448,7 @@ namespace GALVEFEN.AEEngine
                 string dirName = Path.GetDirectoryName(srcScript);
 
                 string pendingFileName = fileName + ScriptFilePendingExtension;
-                string pendingFilePath = Path.Combine(dirName, pendingFileName);
-
-                return pendingFilePath;
+                return Path.Combine(dirName, pendingFileName);
 
             }
 
@@ -459,9 +456,7 @@ namespace GALVEFEN.AEEngine
             {
                 try
                 {
-                    string pendingFileName = GetScriptPendingFileName(srcScript);
-
-                    return File.Exists(pendingFileName);
+                    return File.Exists(GetScriptPendingFileName(srcScript));
                 }
                 catch (Exception e)
                 {
@@ -872,9 +867,7 @@ namespace GALVEFEN.AEEngine
 
         public void WriteLog(AELogLevel n, string msg)
         {
-            NLog.LogLevel nLvl = GetNLogLevel(n);
-
-            WriteLog(nLvl, msg);
+            WriteLog(GetNLogLevel(n), msg);
         }
 
         private void WriteLog(NLog.LogLevel n, string msg, Exception ex = null)
@@ -974,9 +967,7 @@ namespace GALVEFEN.AEEngine
                         writer.Close();
                         writeBuffer = mStream.ToArray();
                     }
-                    string xmlData = Encoding.UTF8.GetString(writeBuffer);
-
-                    return xmlData;
+                    return Encoding.UTF8.GetString(writeBuffer);
                 }
                 catch (Exception /*e*/)
                 {
@@ -1457,11 +1448,9 @@ namespace GALVEFEN.AEEngine
         {
             if (args != null)
             {
-                IxnoNorClockEventArg eventArgs = new IxnoNorClockEventArg(this, EngineEventType.ClockUpdate, args);
-
                 // relay clock event type specifc information to engine
                 // this is a wrapper to send all clock events through the engine event
-                FireEngineClockEvent(eventArgs);
+                FireEngineClockEvent(new IxnoNorClockEventArg(this, EngineEventType.ClockUpdate, args));
             }
         }
 
@@ -1479,8 +1468,7 @@ namespace GALVEFEN.AEEngine
                     if (File.Exists(src))
                     {
                         // an use FileStream to block any deletion
-                        FileStream fStream = new FileStream(src, FileMode.Open, FileAccess.Read, FileShare.Read);
-                        return fStream;
+                        return new FileStream(src, FileMode.Open, FileAccess.Read, FileShare.Read);
                     }
                 }
                 else
@@ -1491,8 +1479,7 @@ namespace GALVEFEN.AEEngine
                     string fullName = Path.Combine(m_engineConfig.ScriptPath, src);
 
                     // opend file to prevent deletion
-                    FileStream openStream = System.IO.File.Open(fullName, FileMode.Open, FileAccess.Read, FileShare.Read);
-                    return openStream;
+                    return System.IO.File.Open(fullName, FileMode.Open, FileAccess.Read, FileShare.Read);
                 }
 
                 return null;
@@ -1534,8 +1521,7 @@ namespace GALVEFEN.AEEngine
                     if (File.Exists(src))
                     {
                         // an use FileStream to block any deletion
-                        FileStream fStream = new FileStream(src, FileMode.Open, FileAccess.Read, FileShare.Read);
-                        return fStream;
+                        return new FileStream(src, FileMode.Open, FileAccess.Read, FileShare.Read);
                     }
                 }
                 else
@@ -1546,8 +1532,7 @@ namespace GALVEFEN.AEEngine
                     string fullName = Path.Combine(m_engineConfig.DownloadPath, src);
 
                     // opend file to prevent deletion
-                    FileStream openStream = System.IO.File.Open(fullName, FileMode.Open, FileAccess.Read, FileShare.Read);
-                    return openStream;
+                    return System.IO.File.Open(fullName, FileMode.Open, FileAccess.Read, FileShare.Read);
                 }
                 return null;
             }
@@ -1635,20 +1620,20 @@ namespace GALVEFEN.AEEngine
         {
 
             // find the clock
-            EngineClockInfo clkStg = this.GetEngineClockInfo(clockname);
-            if (clkStg == null)
+            EngineClockInfo clkInfo = this.GetEngineClockInfo(clockname);
+            if (clkInfo == null)
             {
                 return null;
             }
 
             // A clock with no storage of its own uses the engine-wide storage.
-            if (clkStg.ClockStorage == null)
+            if (clkInfo.ClockStorage == null)
             {
                 return this.GetEngineClockStorage();
             }
             else
             {
-                return clkStg.ClockStorage;
+                return clkInfo.ClockStorage;
             }
         }
 
@@ -1923,8 +1908,8 @@ namespace GALVEFEN.AEEngine
                         return -1;
                     }
 
-                    string clockName = options[0] as string;
-                    return RemoveClock(clockName) == true ? 0 : -1;
+                    string clockID = options[0] as string;
+                    return RemoveClock(clockID) == true ? 0 : -1;
                 }
                 else if (string.Compare(command, "DisconnectClock", true) == 0)
                 {
@@ -2379,13 +2364,11 @@ namespace GALVEFEN.AEEngine
             }
             else
             {
-                fileName = "Connect_" + clk.ClockName.ToString() + System.DateTime.Now.ToString("_MMMyydd_HHmmss") + ".dat";
+                fileName = "Connect_" + clk.ClockName + System.DateTime.Now.ToString("_MMMyydd_HHmmss") + ".dat";
             }
 
             // get the data file for this file
-            string fullName = Path.Combine(this.GetEngineClockStorage().DataDirectory, fileName);
-
-            return fullName;
+            return Path.Combine(this.GetEngineClockStorage().DataDirectory, fileName);
         }
 
         //Note:  assumes a ClockFile data storage
@@ -2783,38 +2766,38 @@ namespace GALVEFEN.AEEngine
                         // issue a stop work only first time
                         if (numStopMarks == 0)
                         {
-                            foreach (KeyValuePair<string, EngineClockInfo> wloop in m_clocks)
+                            foreach (KeyValuePair<string, EngineClockInfo> clockEntry in m_clocks)
                             {
-                                if ((wloop.Value != null) && (wloop.Value.Clock != null))
+                                if ((clockEntry.Value != null) && (clockEntry.Value.Clock != null))
                                 {
-                                    if (wloop.Value.Clock.IsPaused || wloop.Value.Clock.IsRunning)
+                                    if (clockEntry.Value.Clock.IsPaused || clockEntry.Value.Clock.IsRunning)
                                     {
                                         needToWait = true;   // mark that we should wait
-                                        wloop.Value.Clock.StopWork();
+                                        clockEntry.Value.Clock.StopWork();
                                     }
                                 }
                             }
                         }
 
                         // check for everyone to stop
-                        foreach (KeyValuePair<string, EngineClockInfo> wloop in m_clocks)
+                        foreach (KeyValuePair<string, EngineClockInfo> clockEntry in m_clocks)
                         {
-                            if ((wloop.Value != null) && (wloop.Value.Clock != null))
+                            if ((clockEntry.Value != null) && (clockEntry.Value.Clock != null))
                             {
-                                if (wloop.Value.Clock.IsPaused || wloop.Value.Clock.IsRunning)
+                                if (clockEntry.Value.Clock.IsPaused || clockEntry.Value.Clock.IsRunning)
                                 {
                                     needToWait = true;
                                 }
                                 else
                                 {
                                     // before break out disconnect if needed
-                                    IAEClockCommChan clkChan = wloop.Value.Clock.GetClockCommChannel();
+                                    IAEClockCommChan clkChan = clockEntry.Value.Clock.GetClockCommChannel();
                                     if (clkChan != null)
                                     {
                                         clkChan.Disconnect();
-                                        wloop.Value.Clock.SetClockCommChannel(null);
+                                        clockEntry.Value.Clock.SetClockCommChannel(null);
                                     }
-                                    wloop.Value.Clock.RemoveAllDataWriters();
+                                    clockEntry.Value.Clock.RemoveAllDataWriters();
                                 }
                             }
                         }
@@ -2893,8 +2876,7 @@ namespace GALVEFEN.AEEngine
                 AEClock clk = FindClock(NameOrID);
                 if (clk != null)
                 {
-                    ClockDetails retDetails = clk.GetClockDetails();
-                    return retDetails;
+                    return clk.GetClockDetails();
                 }
                 return null;
             }

@@ -14,7 +14,7 @@ namespace GALVEFEN.AEEngine {
 	/// </summary>
 	[DataContract]
 	public class IxnoNorClockFileStorage : IAEClockDataStorage {
-		protected static String DefaultFileDataFormat = "ddMMMyy";
+		protected static String DefaultFileDateFormat = "ddMMMyy";
 		protected bool m_bDataFileCommon;
 		protected bool m_bAppenDatetoDataFile;
 		protected String m_commonDataFileName;
@@ -106,7 +106,7 @@ namespace GALVEFEN.AEEngine {
 				}
 			}
 			public int Write(byte[] data) {
-				return Write(data, 0, (int)data.Length);
+				return Write(data, 0, data.Length);
 			}
 		}
 		private Dictionary<String, ClockFileStorageItem> m_ClockFileStorageInfo;
@@ -155,8 +155,7 @@ namespace GALVEFEN.AEEngine {
 		protected
 		String SettingsUrl {
 			get {
-				String url = IxnoNor.ATSAERegRoot + "\\" + IxnoNor.ATSAERegKey + "\\" + this.EngineName + "\\" + IxnoNorClockFileStorage.FileStorageKeyName;
-				return url;
+				return IxnoNor.ATSAERegRoot + "\\" + IxnoNor.ATSAERegKey + "\\" + this.EngineName + "\\" + IxnoNorClockFileStorage.FileStorageKeyName;
 			}
 		}
 		[OnDeserializing]
@@ -218,23 +217,23 @@ namespace GALVEFEN.AEEngine {
 					}
 					// The default of -1 marks a value that is absent, since a stored DWord is only
 					// ever 0 or 1 here.
-					val = (Int32)Registry.GetValue(key, "EnableCommonDataFile", (Int32)(-1));
+					val = (Int32)Registry.GetValue(key, "EnableCommonDataFile", -1);
 					if(val == -1) {
-						Registry.SetValue(key, "EnableCommonDataFile", (Int32)0, RegistryValueKind.DWord);
+						Registry.SetValue(key, "EnableCommonDataFile", 0, RegistryValueKind.DWord);
 						m_bDataFileCommon = false;
 					} else {
 						m_bDataFileCommon = (val != 0) ? true : false;
 					}
-					val = (Int32)Registry.GetValue(key, "AppendDate", (Int32)(-1));
+					val = (Int32)Registry.GetValue(key, "AppendDate", -1);
 					if(val == -1) {
-						Registry.SetValue(key, "AppendDate", (Int32)(1), RegistryValueKind.DWord);
+						Registry.SetValue(key, "AppendDate", 1, RegistryValueKind.DWord);
 						m_bAppenDatetoDataFile = true;
 					} else {
 						m_bAppenDatetoDataFile = (val != 0) ? true : false;
 					}
-					tmpstr = (String)Registry.GetValue(key, "DateFormat", IxnoNorClockFileStorage.DefaultFileDataFormat);
+					tmpstr = (String)Registry.GetValue(key, "DateFormat", IxnoNorClockFileStorage.DefaultFileDateFormat);
 					if(string.IsNullOrEmpty(tmpstr)) {
-						tmpstr = IxnoNorClockFileStorage.DefaultFileDataFormat;
+						tmpstr = IxnoNorClockFileStorage.DefaultFileDateFormat;
 						Registry.SetValue(key, "DateFormat", tmpstr, RegistryValueKind.String);
 					}
 					this.m_dateFormat = tmpstr;
@@ -311,8 +310,7 @@ namespace GALVEFEN.AEEngine {
 		public int Release(String clockname) {
 			try {
 				if(this.m_ClockFileStorageInfo.ContainsKey(clockname)) {
-					ClockFileStorageItem cfsi = m_ClockFileStorageInfo[clockname];
-					cfsi.Close();
+					m_ClockFileStorageInfo[clockname].Close();
 					return 1;
 				}
 				return 0;
@@ -437,7 +435,7 @@ namespace GALVEFEN.AEEngine {
 		private String DateFormat {
 			get {
 				if(String.IsNullOrEmpty(this.m_dateFormat)) {
-					this.m_dateFormat = IxnoNorClockFileStorage.DefaultFileDataFormat;
+					this.m_dateFormat = IxnoNorClockFileStorage.DefaultFileDateFormat;
 				}
 				return this.m_dateFormat;
 			}
@@ -522,14 +520,12 @@ namespace GALVEFEN.AEEngine {
 					DateTime now = DateTime.Now;
 					StringBuilder buf = new StringBuilder(basename);
 					buf.AppendFormat("_{0}{1}", now.ToString(this.DateFormat), ext);
-					String fn = buf.ToString();
-					filename = System.IO.Path.Combine(dir, fn);
+					filename = System.IO.Path.Combine(dir, buf.ToString());
 				} catch(Exception) {
 					return null;
 				}
 			} else {
-				String fn = basename + ext;
-				filename = System.IO.Path.Combine(dir, fn);
+				filename = System.IO.Path.Combine(dir, basename + ext);
 			}
 			return filename;
 		}

@@ -11,7 +11,7 @@ namespace GALVEFEN.AEEngine {
 		Object m_lock;
 		bool m_stopping;
 		ManualResetEvent m_runEvent;
-		ManualResetEvent m_clockAddedEvent;
+		ManualResetEvent m_hasClocksEvent;
 
 		public IxnoNorClockWatcher() {
 			m_clocks = new List<AEClock>();
@@ -19,7 +19,7 @@ namespace GALVEFEN.AEEngine {
 			m_runEvent = new ManualResetEvent(true);
 			// Signalled only while at least one clock is registered, so the loop idles in
 			// one-second waits when there are none.
-			m_clockAddedEvent = new ManualResetEvent(false);
+			m_hasClocksEvent = new ManualResetEvent(false);
 			m_lock = new Object();
 		}
 		~IxnoNorClockWatcher() {
@@ -99,21 +99,21 @@ namespace GALVEFEN.AEEngine {
 					m_clocks.Add(c);
 				}
 				if(this.m_clocks.Count == 1) {
-					m_clockAddedEvent.Set();
+					m_hasClocksEvent.Set();
 				}
 			}
 		}
 		public void RemoveAllClocks() {
 			lock(m_clocks) {
 				m_clocks.Clear();
-				this.m_clockAddedEvent.Reset();
+				this.m_hasClocksEvent.Reset();
 			}
 		}
 		public void RemoveClock(AEClock c) {
 			lock(m_clocks) {
 				m_clocks.Remove(c);
 				if(this.m_clocks.Count == 0) {
-					m_clockAddedEvent.Reset();
+					m_hasClocksEvent.Reset();
 				}
 			}
 		}
@@ -125,7 +125,7 @@ namespace GALVEFEN.AEEngine {
 		void ClockWatcher() {
 			try {
 				while(m_runEvent.WaitOne(0)) {
-					if(this.m_clockAddedEvent.WaitOne(1000)) {
+					if(this.m_hasClocksEvent.WaitOne(1000)) {
 						DateTime t0 = DateTime.Now;
 						lock(m_clocks) {
 							if(m_clocks.Count > 0) {

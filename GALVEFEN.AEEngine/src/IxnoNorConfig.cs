@@ -233,8 +233,7 @@ namespace GALVEFEN.AEEngine
             {
                 // The per-engine database sits in the engine folder and is named after the engine,
                 // e.g. engine "Serial" gives <appdir>\Serial\Serial.db3.
-                string dbfile = Path.Combine(EnginePath, EngineName) + ".db3";
-                return dbfile;
+                return Path.Combine(EnginePath, EngineName) + ".db3";
             }
         }
 
@@ -243,8 +242,7 @@ namespace GALVEFEN.AEEngine
             get
             {
                 // Shared by all engines: <appdir>\IxnoNor.db3.
-                string dbfile = Path.Combine(IxnoNor.ATSAEAppDir, "IxnoNor") + ".db3";
-                return dbfile;
+                return Path.Combine(IxnoNor.ATSAEAppDir, "IxnoNor") + ".db3";
             }
         }
 

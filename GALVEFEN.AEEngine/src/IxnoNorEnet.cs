@@ -122,7 +122,7 @@ namespace GALVEFEN.AEEngine
 						// The clock base AEEthernetClock base
 						if (c is GALVEFEN.AEClocks.AEEthernetClock)
 						{
-							c.SetClockEngine( (IAEEngine) this);
+							c.SetClockEngine(this);
 
 							//Add clock to list of clocks
 							AddClock (c);
@@ -267,7 +267,7 @@ namespace GALVEFEN.AEEngine
 				// Delete any pending scripts.
 				DeletePendingScripts();
 				
-				IAsyncResult async1 = null;
+				IAsyncResult pendingAccept = null;
 
 				this.m_connectSocket = new Socket (AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp);
 				IPEndPoint listen_point = new IPEndPoint(IPAddress.Any, ((GALVEFEN.AEEngine.IxnoNorEnetConfig)m_engineConfig).ListenPort);
@@ -311,14 +311,14 @@ namespace GALVEFEN.AEEngine
 
 					// Only one accept is outstanding at a time. A new one is started only after
 					// the previous one completes.
-					if (async1 == null || async1.IsCompleted)
+					if (pendingAccept == null || pendingAccept.IsCompleted)
 					{
 						ClockConnectRequestInfo connectRequest = new ClockConnectRequestInfo();
 						
 						// The disconnect clock is done when the async call completes.
 						// There are no references left to the clock so it will be 
 						// Garbage collected.
-						async1 = m_connectSocket.BeginAccept(new AsyncCallback(ConnectClockCallback), connectRequest );
+						pendingAccept = m_connectSocket.BeginAccept(new AsyncCallback(ConnectClockCallback), connectRequest );
 					}
 					
 					// Check for clock scripts to execute
@@ -376,8 +376,8 @@ namespace GALVEFEN.AEEngine
 			string clockname = null;
 			string macaddress = null;
 			bool connectSuccess = false;
-			bool cancel = false;
-			bool gotRS = false, gotOSVer = false, gotAppID = false, gotMAC = false, gotTWAA = false, gotProdId = false, gotTimeZone = false;
+			bool cmdAcked = false;
+			bool gotSerialNum = false, gotOSVer = false, gotAppID = false, gotMAC = false, gotTWAA = false, gotProdId = false, gotTimeZone = false;
 			IAEClockCommChan comm = clock.GetClockCommChannel();
 			ClockUCSEnetDataRecord data;
 			ClockUCSEnetDataRecord data2;
@@ -398,13 +398,13 @@ namespace GALVEFEN.AEEngine
 
 				// Assume we failed until we connect sucessfully
 				connectSuccess = false;
-				// gotRS starts false, so the SR11 serial-number request below is always sent.
-				gotRS = false;
+				// gotSerialNum starts false, so the SR11 serial-number request below is always sent.
+				gotSerialNum = false;
 				gotOSVer = false;
 				gotAppID = false;
 				gotProdId = false;
 				gotMAC = false;
-				cancel = false;
+				cmdAcked = false;
 				gotTimeZone = false;
 
 				// next recorded returned should be RS data.
@@ -564,9 +564,9 @@ namespace GALVEFEN.AEEngine
 					}
 
 					// Get the serial number if we don't have it
-					if (gotRS == false && !IxnoNor.IsCanceled(hCancel))
+					if (gotSerialNum == false && !IxnoNor.IsCanceled(hCancel))
 					{
-						data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand("SR11", "SR11", hCancel, timeout_value, WriteConnectData, tempDataFileName, ref cancel);
+						data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand("SR11", "SR11", hCancel, timeout_value, WriteConnectData, tempDataFileName, ref cmdAcked);
 						if (data != null)
 						{
 							byte[] raw2 = data.GetRecordData(2);
@@ -588,7 +588,7 @@ namespace GALVEFEN.AEEngine
                                         // Got the serial number so save it to the clock.
                                         clock.SerialNumber = serialNumStr;
 										Console.WriteLine("Clock Serial Number: " + serialNumStr + " Found.");
-										gotRS = true;
+										gotSerialNum = true;
 									}
 								}
 							}
@@ -597,7 +597,7 @@ namespace GALVEFEN.AEEngine
 					// Get the OS version
 					if (gotOSVer == false && !IxnoNor.IsCanceled(hCancel))
 					{
-						data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand("SR1K", "SR1K", hCancel, timeout_value, WriteConnectData, tempDataFileName, ref cancel);
+						data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand("SR1K", "SR1K", hCancel, timeout_value, WriteConnectData, tempDataFileName, ref cmdAcked);
 						if (data != null)
 						{
 							byte[] raw2 = data.GetRecordData(3);
@@ -643,7 +643,7 @@ namespace GALVEFEN.AEEngine
 					// Get the clock product ID
 					if (gotProdId == false && IxnoNor.IsCanceled(hCancel) == false)
 					{
-						data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand("SR00", "SR00", hCancel, timeout_value, WriteConnectData, tempDataFileName, ref cancel);
+						data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand("SR00", "SR00", hCancel, timeout_value, WriteConnectData, tempDataFileName, ref cmdAcked);
 						if (data != null)
 						{
 							byte[] raw2 = data.GetRecordData(3);
@@ -663,12 +663,12 @@ namespace GALVEFEN.AEEngine
 					if (gotAppID == false && IxnoNor.IsCanceled(hCancel) == false)
 					{
 						// Uses a 20 s timeout, twice the 10 s used by the other requests.
-						data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand("SR1A", "SR1A", hCancel, 20000, WriteConnectData, tempDataFileName, ref cancel);
+						data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand("SR1A", "SR1A", hCancel, 20000, WriteConnectData, tempDataFileName, ref cmdAcked);
 						
 						// If we get back nothing or an RS record try again
 						if (data == null || data.CommRecordType == ClockUCSEnetDataRecord.RecordType.RS)
 						{
-							data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand(null, "SR1A", hCancel, 20000, WriteConnectData, tempDataFileName, ref cancel);
+							data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand(null, "SR1A", hCancel, 20000, WriteConnectData, tempDataFileName, ref cmdAcked);
 						}
 						
 						if (data != null)
@@ -690,7 +690,7 @@ namespace GALVEFEN.AEEngine
 					// Get local mac address
 					if (gotMAC == false && !IxnoNor.IsCanceled(hCancel))
 					{
-						data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand("DISPCFG", "ENETCFG", hCancel, timeout_value, WriteConnectData, tempDataFileName, ref cancel);
+						data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand("DISPCFG", "ENETCFG", hCancel, timeout_value, WriteConnectData, tempDataFileName, ref cmdAcked);
 						if (data != null && data.CommRecordType == ClockUCSEnetDataRecord.RecordType.DATA)
 						{
 							byte[] raw2 = data.DataBytes;
@@ -722,7 +722,7 @@ namespace GALVEFEN.AEEngine
 					{
 						// just want to send the command! don't care about the response.
 						gotTimeZone = true;
-						data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand("TZR00", "TZR00", hCancel, 5000, WriteConnectData, tempDataFileName, ref cancel);
+						data = (ClockUCSEnetDataRecord) clock.SendRcvClockCommand("TZR00", "TZR00", hCancel, 5000, WriteConnectData, tempDataFileName, ref cmdAcked);
 						if (data != null)
 						{
 							// check if the clock supports tz suspoort
@@ -738,7 +738,7 @@ namespace GALVEFEN.AEEngine
 						}
 					}
 					// Check for success
-					if (gotRS)
+					if (gotSerialNum)
 					{
 						if (gotOSVer)
 						{
@@ -885,15 +885,15 @@ namespace GALVEFEN.AEEngine
 						if (clock.Status == ClockStatus.RUNNING)
 						{
 							// Request the work / clock to stop
-							int timeout1 = 0;
-							int timeout2 = 10;
+							int secondsWaited = 0;
+							int maxWaitSeconds = 10;
 							
 							clock.StopWork();
 							
 							// Wait until it stops
-							while (clock.Status == ClockStatus.RUNNING && timeout1 < timeout2)
+							while (clock.Status == ClockStatus.RUNNING && secondsWaited < maxWaitSeconds)
 							{
-								timeout1++;
+								secondsWaited++;
 								Thread.Sleep(1000);
 							}
 						}
@@ -965,10 +965,7 @@ namespace GALVEFEN.AEEngine
 		/// <returns></returns>
 		public override GALVEFEN.AEClocks.AEClock MapScriptFiletoClock (string scriptPath)
 		{
-			AEClock clock = null;
-			clock = base.MapScriptFiletoClock(scriptPath);
-			
-			return clock;
+			return base.MapScriptFiletoClock(scriptPath);
 		}
 		
 		/// <summary>
@@ -979,7 +976,7 @@ namespace GALVEFEN.AEEngine
 			try
 			{
 				string logText;
-				string searchPattern = "*.sld";
+				string searchPattern = "*" + IxnoNor.ScriptFileExtension;
 				string [] scriptFiles = Directory.GetFiles(this.Configuration.ScriptPath, searchPattern);
 							
 				// Get list of files
@@ -1017,9 +1014,9 @@ namespace GALVEFEN.AEEngine
 								try
 								{
 									// Check for orphaned pending scripts
-									string newfilename = helper.GetScriptPendingFileName(scriptFiles[i]);
-									File.Delete(newfilename);
-									WriteLog(AELogLevel.INFO, "Orphaned script file removed - " + newfilename);
+									string pendingFileName = helper.GetScriptPendingFileName(scriptFiles[i]);
+									File.Delete(pendingFileName);
+									WriteLog(AELogLevel.INFO, "Orphaned script file removed - " + pendingFileName);
 									pendingscript = false;
 								}
 								catch (System.Exception) {}

@@ -97,8 +97,7 @@ namespace GALVEFEN.AEEngine
                         // Registry.GetValue returns the default 2500 only when the value name is
                         // absent; it returns null when the key itself is missing, so this cast
                         // throws instead of falling back.
-                        int l = (int)Registry.GetValue(path, "ListenPort", AE_DEFAULT_PORT);
-                        m_listenPort = l;
+                        m_listenPort = (int)Registry.GetValue(path, "ListenPort", AE_DEFAULT_PORT);
                         iRet = 1;
                         break;
                     default:

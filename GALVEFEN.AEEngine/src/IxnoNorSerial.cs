@@ -44,7 +44,7 @@ namespace GALVEFEN.AEEngine
 		/// Constructor used for remote creation
 		/// </summary>
 		/// <param name="cfg"></param>
-		public IxnoNorSerial(IxnoNorSerialConfig cfg) : base((IxnoNorConfig)cfg)
+		public IxnoNorSerial(IxnoNorSerialConfig cfg) : base(cfg)
 		{
 			EngineName = cfg.EngineName;
 			m_commPortList = new List<ClockSerialCommChan>();
@@ -78,14 +78,14 @@ namespace GALVEFEN.AEEngine
 			int totalClocks = 0;
 			try
 			{
-				using (AESQLiteClockDB clklist = new AESQLiteClockDB())
+				using (AESQLiteClockDB appDB = new AESQLiteClockDB())
 				{
-					if (!clklist.OpenDBConnection(Configuration.ApplicationDBFile))
+					if (!appDB.OpenDBConnection(Configuration.ApplicationDBFile))
 					{
 						throw new Exception("Error opening IxnoNor database file:" + Configuration.EngineDBFile);
 					}
-					AEClock[] clocks = clklist.GetEngineClocksInfo(EngineName);
-					clklist.CloseDBConnection();
+					AEClock[] clocks = appDB.GetEngineClocksInfo(EngineName);
+					appDB.CloseDBConnection();
 					if (clocks == null)
 					{
 						return 0;
@@ -341,14 +341,14 @@ namespace GALVEFEN.AEEngine
 		{
 			try
 			{
-				using (AESQLiteClockDB clklist = new AESQLiteClockDB())
+				using (AESQLiteClockDB appDB = new AESQLiteClockDB())
 				{
-					if (!clklist.OpenDBConnection(Configuration.ApplicationDBFile))
+					if (!appDB.OpenDBConnection(Configuration.ApplicationDBFile))
 					{
 						throw new Exception("Error OpenDefinedPorts failed to open IxnoNor database file:" + Configuration.EngineDBFile);
 					}
 					string sql = "Select * from CommInterface WHERE CommType IN (2,3)";
-					m_userPortSettings = (CAECommChanSerialArgs[])clklist.GetCommChannelArgs(sql);
+					m_userPortSettings = (CAECommChanSerialArgs[])appDB.GetCommChannelArgs(sql);
 				}
 			}
 			catch (Exception ex)
@@ -572,7 +572,7 @@ namespace GALVEFEN.AEEngine
 		protected int CheckClockConnections(Object o)
 		{
 			ClockUCSSerialDataRecord record = null;
-			ClockUCSSerialDataRecord errorRecord;
+			ClockUCSSerialDataRecord replyRecord;
 			bool gotRecord = false;
 			bool checkPollingData = true;
 
@@ -620,11 +620,11 @@ namespace GALVEFEN.AEEngine
                                     //see if we can send to the clock
                                     Console.WriteLine("Pinging clock: " + clock.ClockName);
                                     //synch the clock anyway to synch and wake him up...
-                                    clock.SendNoReplyCode(32, null);
+                                    clock.SendNoReplyCode((int)ClockUCSDataRecord.MessageCodes.EOT, null);
                                     // A failed send, or no record afterwards, marks the clock
                                     // offline and drops its channel, so the next scan can find it
                                     // again.
-                                    if (clock.SendCode(8, null, ref record) < 0)
+                                    if (clock.SendCode((int)ClockUCSDataRecord.MessageCodes.SELECT, null, ref record) < 0)
                                     {
                                          DateTime now = DateTime.Now;
 
@@ -636,8 +636,8 @@ namespace GALVEFEN.AEEngine
                                     {
                                         //get the record but disgard it. This will clear the buffer of data and protect the channel lock in case of next write
                                         // (note this does not effect the data card reader in separate thread which will import this data anyway...) 
-                                        errorRecord = (ClockUCSSerialDataRecord)clock.GetNextDataRecord(null, true);
-                                        if (errorRecord == null)
+                                        replyRecord = (ClockUCSSerialDataRecord)clock.GetNextDataRecord(null, true);
+                                        if (replyRecord == null)
                                         {
                                             DateTime now = DateTime.Now;
 
@@ -717,9 +717,7 @@ namespace GALVEFEN.AEEngine
 		#region scriptMonitor
 		protected bool CheckForScripts()
 		{
-			string pattern = "*.sld";
-            string sPath = Configuration.ScriptPath;
-            string[] scriptFiles = System.IO.Directory.GetFiles(sPath, pattern);
+            string[] scriptFiles = System.IO.Directory.GetFiles(Configuration.ScriptPath, "*" + IxnoNor.ScriptFileExtension);
 			for (int i = 0; i < scriptFiles.Length; i++)
 			{
 				IxnoNorClockEventArg clkEvent;
@@ -877,15 +875,15 @@ namespace GALVEFEN.AEEngine
 		{
 			int retVal;
 			bool foundIt;
-			bool needSNTx, needVersionTx, needMacTx, needOSTx, needProdIDTx, needAUXTx,gotMacRsp, gotSNRsp;
-			int minTxWaitMS = 60000;
+			bool gotSerialNum, timeZoneRequested, gotMac, gotOSVersion, gotProductID, gotAuxDevice,cmdAcked, repollAcked;
+			int maxResponseWaitMS = 60000;
 			int origReadTimeout, origWriteTimeout;
 			IAEClockCommChan commPort = clock.GetClockCommChannel();
 			foundIt = false;
 			ClockUCSSerialDataRecord record;
 			string responseString;
 			System.DateTime now, tstart;
-			System.TimeSpan DT_pingMax, DT_delaybefore;
+			System.TimeSpan elapsed, identifyTimeout;
 
 
 			//create a temp file for connection writing
@@ -900,13 +898,13 @@ namespace GALVEFEN.AEEngine
 				}
 				now = System.DateTime.Now;
 				tstart = now;
-				DT_delaybefore = new System.TimeSpan(0, 0, timeout);
+				identifyTimeout = new System.TimeSpan(0, 0, timeout);
 
-				DT_pingMax = new TimeSpan(0, 0, 0, 0);
+				elapsed = new TimeSpan(0, 0, 0, 0);
 
 				System.TimeSpan DT_maxtime_allowed = new System.TimeSpan(0, 1, 0);
-				needSNTx = needMacTx = needVersionTx = needOSTx = needProdIDTx = needAUXTx= false;
-				gotMacRsp = gotSNRsp = false;
+				gotSerialNum = gotMac = timeZoneRequested = gotOSVersion = gotProductID = gotAuxDevice= false;
+				cmdAcked = repollAcked = false;
 
 
 				origReadTimeout = commPort.ReadTimeOut;
@@ -915,11 +913,11 @@ namespace GALVEFEN.AEEngine
                 // Loops until the timeout in seconds passes or every field is found. Each
                 // successful reply resets tstart, so a terminal that keeps answering extends the
                 // window, and the one-minute check below caps that.
-                while (((now = DateTime.Now) - tstart) < DT_delaybefore && !foundIt)
+                while (((now = DateTime.Now) - tstart) < identifyTimeout && !foundIt)
 				{
-					DT_pingMax = now - tstart;
+					elapsed = now - tstart;
 					//max time spent on this comport - go to next port
-					if (DT_pingMax > DT_maxtime_allowed)
+					if (elapsed > DT_maxtime_allowed)
 					{
 						foundIt = true;
 						break;
@@ -933,9 +931,9 @@ namespace GALVEFEN.AEEngine
 					commPort.WriteTimeOut = 5000;
 					record = null;
 					//determine this is terminal 
-					if (!needMacTx && !IxnoNor.IsCanceled(hCancel))
+					if (!gotMac && !IxnoNor.IsCanceled(hCancel))
 					{
-						record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand("DISPCFG", "ENETCFG", hCancel, minTxWaitMS, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref gotMacRsp);
+						record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand("DISPCFG", "ENETCFG", hCancel, maxResponseWaitMS, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref cmdAcked);
 						if (record != null && record.CommRecordType == ClockUCSDataRecord.RecordType.INCOMING_DATA)
 						{
 							byte[] data = record.DataBytes;
@@ -958,24 +956,24 @@ namespace GALVEFEN.AEEngine
 									clock.ClockName = "GALVEFEN" + clockName.ToUpper();
 									clock.MAC = macString.Substring(0, 2) + ":" + macString.Substring(2, 2) + ":" + macString.Substring(4, 2) + ":" + macString.Substring(6, 2) + ":" + macString.Substring(8, 2) + ":" + macString.Substring(10, 2);
 									Console.WriteLine("Clock: " + clock.ClockName + " Found.");
-									needMacTx = true;
+									gotMac = true;
 								}
 							}
 						}
 					}
 
 					//get CPU SN
-					if (!needSNTx && !IxnoNor.IsCanceled(hCancel))
+					if (!gotSerialNum && !IxnoNor.IsCanceled(hCancel))
 					{
-						record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand("SR11", "SR11", hCancel, minTxWaitMS, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref gotMacRsp);
+						record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand("SR11", "SR11", hCancel, maxResponseWaitMS, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref cmdAcked);
 
 						// The SR11 reply may arrive late or behind other records, so more records
-						// are read on the same port until the serial number tag is seen. Without a
-						// MAC reply no further read is issued and the loop ends; otherwise it ends
+						// are read on the same port until the serial number tag is seen. Without an
+						// SR11 ack (cmdAcked) no further read is issued and the loop ends; otherwise it ends
 						// when record becomes null or the data changes type.
-						while (record != null && !needSNTx && record.CommRecordType == ClockUCSDataRecord.RecordType.INCOMING_DATA)
+						while (record != null && !gotSerialNum && record.CommRecordType == ClockUCSDataRecord.RecordType.INCOMING_DATA)
 						{
-							byte[] data = (byte[])record.GetRecordData(2);
+							byte[] data = record.GetRecordData(2);
 							if (data != null)
 							{
 								tstart = System.DateTime.Now;
@@ -984,22 +982,22 @@ namespace GALVEFEN.AEEngine
 								snx = responseString.IndexOf("Serial#", 0, StringComparison.InvariantCultureIgnoreCase);
 								if (snx >= 0)
 								{
-									data = (byte[])record.GetRecordData(3);
+									data = record.GetRecordData(3);
 									if (data != null)
 									{
 										responseString = ASCIIEncoding.ASCII.GetString(data, 0, data.Length);
 										clock.SerialNumber = responseString.Trim();
 										Console.WriteLine("Clock Serial Number: " + responseString + " Found.");
-										needSNTx = true;
+										gotSerialNum = true;
 									}
 								}
 							}
 							//we didn't get the serial number - wait to see if the sr11 is delayed - wait for another record on this comm port
-							if (!needSNTx)
+							if (!gotSerialNum)
 							{
-								if (gotMacRsp)
+								if (cmdAcked)
 								{
-									record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand(null, "SR11", hCancel, minTxWaitMS, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref gotSNRsp);
+									record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand(null, "SR11", hCancel, maxResponseWaitMS, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref repollAcked);
 								}
 								else
 								{
@@ -1010,15 +1008,15 @@ namespace GALVEFEN.AEEngine
 					}
 
 					//get timezone
-					if (!needVersionTx && !IxnoNor.IsCanceled(hCancel))
+					if (!timeZoneRequested && !IxnoNor.IsCanceled(hCancel))
 					{
 						// Set before sending, so the time zone is asked for only once per
 						// identification, whether or not it answers.
-						needVersionTx = true;
-						record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand("TZR00", "TZR00", hCancel, 5000, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref gotMacRsp);
+						timeZoneRequested = true;
+						record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand("TZR00", "TZR00", hCancel, 5000, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref cmdAcked);
 						if (record != null)
 						{
-							byte[] data = (byte[])record.GetRecordData(2);
+							byte[] data = record.GetRecordData(2);
 							if (data != null)
 							{
 								responseString = ASCIIEncoding.ASCII.GetString(data, 0, data.Length);
@@ -1029,12 +1027,12 @@ namespace GALVEFEN.AEEngine
 					}
 
 					//get OS version
-					if (!needOSTx && !IxnoNor.IsCanceled(hCancel))
+					if (!gotOSVersion && !IxnoNor.IsCanceled(hCancel))
 					{
-						record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand("SR1K", "SR1K", hCancel, minTxWaitMS, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref gotMacRsp);
+						record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand("SR1K", "SR1K", hCancel, maxResponseWaitMS, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref cmdAcked);
 						if (record != null)
 						{
-							byte[] data = (byte[])record.GetRecordData(3);
+							byte[] data = record.GetRecordData(3);
 							if (data != null)
 							{
 								tstart = System.DateTime.Now;
@@ -1056,39 +1054,39 @@ namespace GALVEFEN.AEEngine
 								{
 									clock.OSVersion = responseString.Substring(i, j - i);
 								}
-								needOSTx = true;
+								gotOSVersion = true;
 							}
 						}
 					}
 
 					//get Clock identifier
-					if (!needProdIDTx && !IxnoNor.IsCanceled(hCancel))
+					if (!gotProductID && !IxnoNor.IsCanceled(hCancel))
 					{
-						record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand("SR00", "SR00", hCancel, 30000, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref gotMacRsp);
+						record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand("SR00", "SR00", hCancel, 30000, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref cmdAcked);
 						if (record != null)
 						{
-							byte[] data = (byte[])record.GetRecordData(3);
+							byte[] data = record.GetRecordData(3);
 							if (data != null)
 							{
 								responseString = ASCIIEncoding.ASCII.GetString(data, 0, data.Length);
-								needProdIDTx = true;
+								gotProductID = true;
 								clock.ClockProductID = responseString;
 
 							}
 						}
 					}
 					//get AUX device
-					if (!needAUXTx && !IxnoNor.IsCanceled(hCancel))
+					if (!gotAuxDevice && !IxnoNor.IsCanceled(hCancel))
 					{
-						record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand("SR1A", "SR1A", hCancel, minTxWaitMS, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref gotMacRsp);
+						record = (ClockUCSSerialDataRecord)clock.SendRcvClockCommand("SR1A", "SR1A", hCancel, maxResponseWaitMS, new WriteClockDataDelegate(WriteConnectData), tempDataFileName, ref cmdAcked);
 						if (record != null)
 						{
 							tstart = System.DateTime.Now;
-							byte[] data = (byte[])record.GetRecordData(2);
+							byte[] data = record.GetRecordData(2);
 							if (data != null)
 							{
 								responseString = ASCIIEncoding.ASCII.GetString(data, 0, data.Length);
-								needAUXTx = true;
+								gotAuxDevice = true;
 								clock.AuxDevice = responseString;
 
 							}
@@ -1096,13 +1094,13 @@ namespace GALVEFEN.AEEngine
 					}
 
 					//check for complete set
-					if (needSNTx)
+					if (gotSerialNum)
 					{
-						if (needMacTx)
+						if (gotMac)
 						{
-							if (needOSTx)
+							if (gotOSVersion)
 							{
-								if (needAUXTx)
+								if (gotAuxDevice)
 								{
 									retVal = 1;
 									foundIt = true;
@@ -1234,15 +1232,15 @@ namespace GALVEFEN.AEEngine
 			}
 			finally
 			{
-				int i = 0;
-				int iMS = 30000;
+				int waitedMS = 0;
+				int maxWaitMS = 30000;
 				// Waits up to 30 s, in 5 s steps, for a running scan to finish before the end is
 				// signalled. A connection check in progress is not waited for.
 				while (this.m_clockScanRunning == 1)
 				{
 					Thread.Sleep(5000);
-					i = i + 5000;
-					if (i >= iMS)
+					waitedMS = waitedMS + 5000;
+					if (waitedMS >= maxWaitMS)
 					{
 						break;
 					}

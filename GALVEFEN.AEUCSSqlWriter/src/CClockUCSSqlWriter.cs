@@ -160,7 +160,7 @@ namespace GALVEFEN.AEUCSSqlWriter
 
             int nTransactionsDone; 
             List<CUCSSqlBaseTransaction> transList;
-            List<CUCSSqlTableValueMap> intersection;
+            List<CUCSSqlTableValueMap> tableValueMaps;
 
             CUCSSqlTableValueMap newMap;
             CUCSMSSqlDB sqlDB;
@@ -177,7 +177,7 @@ namespace GALVEFEN.AEUCSSqlWriter
                 lock (s_writeLock)
                 if (transList != null)
                 {
-                    intersection = new List<CUCSSqlTableValueMap>();
+                    tableValueMaps = new List<CUCSSqlTableValueMap>();
                     // Create a table value map for each matching transaction here
                     foreach (var ucsSqlTransaction in transList)
                     {
@@ -197,7 +197,7 @@ namespace GALVEFEN.AEUCSSqlWriter
                         newMap = ucsSqlTransaction.GetSqlTableValues(iClock, iDataRec);
                         if (newMap != null)
                         {
-                            intersection.Add(newMap);
+                            tableValueMaps.Add(newMap);
                             }
                     }
                     // Now insert/update here 
@@ -235,7 +235,7 @@ namespace GALVEFEN.AEUCSSqlWriter
             int nTransactionsDone;
             List<CUCSSqlClockStatusTransaction> lstTrans;
 
-            List<CUCSSqlTableValueMap> intersection;
+            List<CUCSSqlTableValueMap> tableValueMaps;
 
             CUCSSqlTableValueMap newMap;
             CUCSMSSqlDB sqlDB;
@@ -251,7 +251,7 @@ namespace GALVEFEN.AEUCSSqlWriter
                 lock (s_writeLock)
                 if (lstTrans != null)
                 {
-                    intersection = new List<CUCSSqlTableValueMap>();
+                    tableValueMaps = new List<CUCSSqlTableValueMap>();
                     // Create a table value map for each matching transaction here
                           
                     foreach (var ucsSqlTransaction in lstTrans)
@@ -262,7 +262,7 @@ namespace GALVEFEN.AEUCSSqlWriter
                         newMap = ucsSqlTransaction.GetSqlTableValues(iClock,null);
                         if (newMap != null)
                         {
-                            intersection.Add(newMap);
+                            tableValueMaps.Add(newMap);
                         }
                     }
                     // Now insert/update here 

@@ -62,7 +62,7 @@ namespace GALVEFEN.AEUCSSqlWriter
         Dictionary<string, object> keyParams = new Dictionary<string, object>();
         // The table name is concatenated unquoted while key columns are quoted; with no key fields
         // the text ends in a bare WHERE and the command fails.
-        StringBuilder aSqlSelect = new StringBuilder("DELETE FROM " + t.SqlTable + " WHERE");
+        StringBuilder aSqlDelete = new StringBuilder("DELETE FROM " + t.SqlTable + " WHERE");
         foreach (CUCSSqlTransactionField field in t.UCSFields)
         {
           if (field.IsUpdateKey)
@@ -72,16 +72,15 @@ namespace GALVEFEN.AEUCSSqlWriter
             object keyValue = t.SqlTableValueMap.ColumnValMap[field.ColumnName];
             keyParams.Add(paramName, keyValue);
             if (!bFirst)
-              aSqlSelect.AppendFormat(" AND {0} = {1}", sqlBuilder.QuoteIdentifier(field.ColumnName), paramName);
+              aSqlDelete.AppendFormat(" AND {0} = {1}", sqlBuilder.QuoteIdentifier(field.ColumnName), paramName);
             else
             {
-              aSqlSelect.AppendFormat(" {0} = {1}", sqlBuilder.QuoteIdentifier(field.ColumnName), paramName);
+              aSqlDelete.AppendFormat(" {0} = {1}", sqlBuilder.QuoteIdentifier(field.ColumnName), paramName);
               bFirst = false;
             }
           }
         }
-        string sqlSelect = aSqlSelect.ToString();
-        SqlCommand dCommand = new SqlCommand(sqlSelect, dConn);
+        SqlCommand dCommand = new SqlCommand(aSqlDelete.ToString(), dConn);
         foreach (KeyValuePair<string, object> kp in keyParams)
         {
           // A null key value is sent as DBNull, but "column = NULL" matches no row, so such a key
@@ -228,9 +227,8 @@ namespace GALVEFEN.AEUCSSqlWriter
       using (SqlConnection dConn = new SqlConnection(connectionString))
       {
         SqlCommandBuilder sqlBuilder = new SqlCommandBuilder();
-        string tableName = table;
-        string sqlSelect = "DELETE FROM " + tableName;
-        SqlCommand dCommand = new SqlCommand(sqlSelect, dConn);
+        string sqlDelete = "DELETE FROM " + table;
+        SqlCommand dCommand = new SqlCommand(sqlDelete, dConn);
         dCommand.Connection.Open();
         dCommand.ExecuteNonQuery();
         dCommand.Connection.Close();

@@ -43,14 +43,11 @@ namespace GALVEFEN.AEUCSSqlWriter
       m_bIsDelete = false;
 
       {
-        CUCSSqlTransactionField clockIDField;
-
         CUCSSqlTransactionField uf1 = new CUCSSqlTransactionField();
         uf1.Name = "{CLOCKID}";
         uf1.SystemDefined = true;
         uf1.SetFieldData = new UCSTransactionFieldDelegate(TransactionClockID);
-        clockIDField = uf1;
-        m_systemFields.Add(clockIDField);
+        m_systemFields.Add(uf1);
 
         CUCSSqlTransactionField uf2 = new CUCSSqlTransactionField();
         uf2.Name = "{SYSTEMTIME}";
@@ -58,8 +55,7 @@ namespace GALVEFEN.AEUCSSqlWriter
         uf2.SetFieldData = new UCSTransactionFieldDelegate(TransactionUpdateTime);
         // Typed as DateTime so the value is treated as a date instead of the default type.
         uf2.FieldType = typeof(DateTime);
-        clockIDField = uf2;
-        m_systemFields.Add(clockIDField);
+        m_systemFields.Add(uf2);
       }
     }
     #endregion

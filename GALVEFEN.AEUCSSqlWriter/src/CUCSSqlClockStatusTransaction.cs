@@ -13,29 +13,25 @@ namespace GALVEFEN.AEUCSSqlWriter
     public CUCSSqlClockStatusTransaction()
     {
       {
-        CUCSSqlTransactionField clockIDField;
         CUCSSqlTransactionField uf1 = new CUCSSqlTransactionField();
 
         uf1.Name = "{CLOCKSTATUS}";
         uf1.SystemDefined = true;
         uf1.SetFieldData = new UCSTransactionFieldDelegate(ClockStatusString);
-        clockIDField = uf1;
-        m_systemFields.Add(clockIDField);
+        m_systemFields.Add(uf1);
 
         CUCSSqlTransactionField uf2 = new CUCSSqlTransactionField();
         uf2.Name = "{ENGINENAME}";
         uf2.SystemDefined = true;
         uf2.SetFieldData = new UCSTransactionFieldDelegate(ClockEngineName);
-        clockIDField = uf2;
-        m_systemFields.Add(clockIDField);
+        m_systemFields.Add(uf2);
 
         CUCSSqlTransactionField uf3 = new CUCSSqlTransactionField();
         uf3.Name = "{LASTCOMMTIME}";
         uf3.SystemDefined = true;
         uf3.SetFieldData = new UCSTransactionFieldDelegate(LastClockCommTime);
         uf3.FieldType = typeof(DateTime);
-        clockIDField = uf3;
-        m_systemFields.Add(clockIDField);
+        m_systemFields.Add(uf3);
       }
     }
     #endregion
@@ -67,9 +63,9 @@ namespace GALVEFEN.AEUCSSqlWriter
     {
       try
       {
-        String oname = iClock.GetClockEngine().EngineName;
-        f.FieldString = oname;
-        return oname;
+        String engineName = iClock.GetClockEngine().EngineName;
+        f.FieldString = engineName;
+        return engineName;
       }
       catch (Exception)
       {
@@ -80,8 +76,7 @@ namespace GALVEFEN.AEUCSSqlWriter
 
     public static Object LastClockCommTime(CUCSSqlBaseTransaction t, CUCSSqlTransactionField f, IAEClock iClock, IAEClockUCSDataRecord iDataRec)
     {
-      DateTime lastTime = iClock.LastDataReceived;
-      String lt = lastTime.ToString();
+      String lt = iClock.LastDataReceived.ToString();
       f.FieldString = lt;
       return lt;
     }

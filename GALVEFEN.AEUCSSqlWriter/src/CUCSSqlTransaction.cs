@@ -291,14 +291,11 @@ namespace GALVEFEN.AEUCSSqlWriter
         public CUCSSqlTransaction()
         {
             // Set transaction system-defined fields
-            CUCSSqlTransactionField sysField;
-                        
             CUCSSqlTransactionField allDataField = new CUCSSqlTransactionField();
             allDataField.Name = "{UCSALLDATA}";
             allDataField.SystemDefined = true;
             allDataField.SetFieldData = UCSDataRecordString;
-            sysField = allDataField;
-            m_systemFields.Add(sysField);
+            m_systemFields.Add(allDataField);
 
             // The Transaction ID will be used to match the incoming UCS protocol transaction to a given table transaction
             // This field has no corresponding SQL table column (system-defined)
@@ -306,8 +303,7 @@ namespace GALVEFEN.AEUCSSqlWriter
             idField.Name = "{UCSID}";
             idField.SystemDefined = true;
             idField.SetFieldData = TransactionID;
-            sysField = idField;
-            m_systemFields.Add(sysField);
+            m_systemFields.Add(idField);
 
         }
 
@@ -656,8 +652,6 @@ namespace GALVEFEN.AEUCSSqlWriter
         {
 
             // Set transaction system-defined fields
-            CUCSSqlTransactionField timeField;
-            
             CUCSSqlTransactionField fixedtimeField = new CUCSSqlTransactionField();
             // The date and time are the 12 characters "YYMMDDhhmmss" starting at index 5 of record
             // 1.
@@ -668,8 +662,7 @@ namespace GALVEFEN.AEUCSSqlWriter
             fixedtimeField.UCSDataLength = 12;
             fixedtimeField.SetFieldData = CUCSSqlTransaction.UCSTimetoDateTime;
             fixedtimeField.FieldType = typeof(System.DateTime);
-            timeField = fixedtimeField;
-            m_systemFields.Add(timeField);
+            m_systemFields.Add(fixedtimeField);
 
             CUCSSqlTransactionField idField = new CUCSSqlTransactionField();
             // The badge ID runs from index 6 of record 2 to its end; it overlaps neither the
@@ -678,8 +671,7 @@ namespace GALVEFEN.AEUCSSqlWriter
             idField.SystemDefined = true;
             idField.UCSRecordNumber = 2;
             idField.UCSStartIndex = 6;
-            timeField = idField;
-            m_systemFields.Add(timeField);
+            m_systemFields.Add(idField);
 
             CUCSSqlTransactionField mediaField = new CUCSSqlTransactionField();
             mediaField.Name = "{UCSMEDIA}";
@@ -687,8 +679,7 @@ namespace GALVEFEN.AEUCSSqlWriter
             mediaField.UCSRecordNumber = 2;
             mediaField.UCSStartIndex = 5;
             mediaField.UCSDataLength = 1;
-            timeField = mediaField;
-            m_systemFields.Add(timeField);
+            m_systemFields.Add(mediaField);
 
 
             CUCSSqlTransactionField promptField = new CUCSSqlTransactionField();
@@ -697,8 +688,7 @@ namespace GALVEFEN.AEUCSSqlWriter
             promptField.UCSRecordNumber = 2;
             promptField.UCSStartIndex = 0;
             promptField.UCSDataLength = 5;
-            timeField = promptField;
-            m_systemFields.Add(timeField);
+            m_systemFields.Add(promptField);
 
             this.IsUpdate = false;
         }
@@ -785,28 +775,23 @@ namespace GALVEFEN.AEUCSSqlWriter
         private CUCSFPTDSqlTransaction()
         {                
             // Set transaction system-defined fields
-            CUCSSqlTransactionField fptdField;
-                        
             CUCSSqlTransactionField idField = new CUCSSqlTransactionField();
             idField.Name = "{FPTDID}";
             idField.SystemDefined = true;
             idField.SetFieldData = GetFPTDData;
-            fptdField = idField;
-            m_systemFields.Add(fptdField);
+            m_systemFields.Add(idField);
 
             CUCSSqlTransactionField indexField = new CUCSSqlTransactionField();
             indexField.Name = "{FPTDINDEX}";
             indexField.SystemDefined = true;
             indexField.SetFieldData = GetFPTDData;
-            fptdField = indexField;
-            m_systemFields.Add(fptdField);
+            m_systemFields.Add(indexField);
 
             CUCSSqlTransactionField dataField = new CUCSSqlTransactionField();
             dataField.Name = "{FPTDDATA}";
             dataField.SystemDefined = true;
             dataField.SetFieldData = GetFPTDData;
-            fptdField = dataField;
-            m_systemFields.Add(fptdField);
+            m_systemFields.Add(dataField);
 
             m_FPTDRecords = new List<string>();
             m_badgeID = "";
@@ -922,8 +907,8 @@ namespace GALVEFEN.AEUCSSqlWriter
                 if (String.Compare(f.FormatString, "BASE64", true) == 0)
                 {
                     // Store the FPTD as a BASE64 string
-                    byte[] testData = System.Text.Encoding.ASCII.GetBytes(TemplateData);
-                    f.FieldString = Convert.ToBase64String(testData);
+                    byte[] templateBytes = System.Text.Encoding.ASCII.GetBytes(TemplateData);
+                    f.FieldString = Convert.ToBase64String(templateBytes);
                 }
                 else
                 {
@@ -943,12 +928,12 @@ namespace GALVEFEN.AEUCSSqlWriter
 
         protected FPTDRecordEnum ExtractFPTDInfo(CUCSSqlTransaction t, CUCSSqlTransactionField f, IAEClockUCSDataRecord iDataRec)
         {
-            CUCSFPTDSqlTransaction F = t as CUCSFPTDSqlTransaction;
-            if (F == null)
+            CUCSFPTDSqlTransaction fptdTrans = t as CUCSFPTDSqlTransaction;
+            if (fptdTrans == null)
             {
                 return FPTDRecordEnum.FPTD_NOTFOUND;
             }
-            string readerType = F.ReaderType;
+            string readerType = fptdTrans.ReaderType;
 
             // All FPTD records have the following format:
             // FPTD £SSEEa...a!
@@ -1036,7 +1021,7 @@ namespace GALVEFEN.AEUCSSqlWriter
                     intVal -= 30;
                     sb.Append(intVal.ToString());
                 }
-                F.BadgeID = sb.ToString();
+                fptdTrans.BadgeID = sb.ToString();
 
                 // Get the Template Index
                 // Receiver not provided with index, so we look for returned badge ID that started the finger scan
@@ -1065,8 +1050,8 @@ namespace GALVEFEN.AEUCSSqlWriter
                 // The decimal pairs are read again as one hexadecimal number; an all-zero first
                 // pair gives an empty string, and parsing it throws.
                 string hexStr = sb.ToString();
-                int uintVal = Int32.Parse(hexStr, System.Globalization.NumberStyles.HexNumber);
-                F.BadgeID = uintVal.ToString();
+                int badgeNumber = Int32.Parse(hexStr, System.Globalization.NumberStyles.HexNumber);
+                fptdTrans.BadgeID = badgeNumber.ToString();
 
                 // Get the Template Index
                 // Receiver not provided with index, so we look for returned badge ID that started the finger scan

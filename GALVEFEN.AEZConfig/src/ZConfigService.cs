@@ -143,11 +143,11 @@ namespace GALVEFEN.AEZConfig
                 {
                     // Takes a local copy and clears the field before ExitThread, so the worker's
                     // own clearing after Application.Run does not race this call.
-                    ZConfigApplicationContext m_zconfigAppContext = this.m_zconfigAppContext;
+                    ZConfigApplicationContext appContext = this.m_zconfigAppContext;
                     this.m_zconfigAppContext = null;
                     // Ends Application.Run on the worker thread. The worker then runs DoUnregister
                     // there.
-                    m_zconfigAppContext.ExitThread();
+                    appContext.ExitThread();
                 }
                 this.m_zconfigThread = null;
             }

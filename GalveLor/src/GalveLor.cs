@@ -23,7 +23,7 @@ namespace GalveLor
 
         // The form that is run to notify the application of
         // power state changes
-        protected Form EngineEventsForm = null;
+        protected Form m_SystemEventsForm = null;
         private const string ServiceCfgFile = "GalveLor.xml";
         protected Process m_ServiceWatcherProcess = null;
         public NotificationMgr NotifyMgr;
@@ -150,25 +150,25 @@ namespace GalveLor
         /// </summary>
         public void RunSystemEventsForm()
         {
-            if (EngineEventsForm == null)
+            if (m_SystemEventsForm == null)
             {
-                EngineEventsForm = new SystemEventsForm();
+                m_SystemEventsForm = new SystemEventsForm();
                 // Application.Run blocks this thread until the form closes. The null check means a
                 // second call made while the form exists returns at once instead of starting
                 // another loop.
-                Application.Run(EngineEventsForm);
+                Application.Run(m_SystemEventsForm);
             }
         }
 
         /// <summary>
         /// Destroys the winform running to keep the service alive
         /// </summary>
-        protected void DoCloseEngineEventsForm()
+        protected void DoCloseSystemEventsForm()
         {
-            if (EngineEventsForm != null)
+            if (m_SystemEventsForm != null)
             {
-                EngineEventsForm.Close();
-                EngineEventsForm = null;
+                m_SystemEventsForm.Close();
+                m_SystemEventsForm = null;
             }
         }
 
@@ -178,12 +178,12 @@ namespace GalveLor
         public void StopSystemEventsForm()
         {
             // Close the Winform.  
-            if (EngineEventsForm != null)
+            if (m_SystemEventsForm != null)
             {
                 // BeginInvoke runs the close on the thread that owns the form, the one blocked in
                 // Application.Run. Calling Close directly from another thread would be a
                 // cross-thread call.
-                EngineEventsForm.BeginInvoke(new CloseFormDelegate(DoCloseEngineEventsForm));
+                m_SystemEventsForm.BeginInvoke(new CloseFormDelegate(DoCloseSystemEventsForm));
             }
         }
         #endregion
@@ -211,8 +211,7 @@ namespace GalveLor
             {
                 // Every get reads the file from disk again, and the setter ignores null. Each
                 // access to this property is a separate read or write.
-                GalveLorConfig config = GalveLorConfig.ReadConfiguration(this.ConfigFilePath);
-                return config;
+                return GalveLorConfig.ReadConfiguration(this.ConfigFilePath);
             }
             set
             {
@@ -263,17 +262,17 @@ namespace GalveLor
         /// Write to the service log
         /// </summary>
         /// <param name="msg"></param>
-        public static void WriteLog(LogLevel n, string msg, Exception ex = null)
+        public static void WriteLog(LogLevel level, string msg, Exception ex = null)
         {
             if (ex == null)
             {
-                GLogger.Log(n, msg);
+                GLogger.Log(level, msg);
             }
             else
             {
                 // Passing the exception separately lets NLog record its type and stack trace along
                 // with the message.
-                GLogger.Log(n, ex, msg);
+                GLogger.Log(level, ex, msg);
             }
         }
 
@@ -292,8 +291,7 @@ namespace GalveLor
                     Assembly asm = Assembly.GetExecutingAssembly();
                     // The path is resolved next to the assembly rather than the working directory,
                     // since a service's working directory is not its install folder.
-                    string cfgPath = Path.Combine(Path.GetDirectoryName(asm.Location), ServiceCfgFile);
-                    return cfgPath;
+                    return Path.Combine(Path.GetDirectoryName(asm.Location), ServiceCfgFile);
                 }
                 catch (Exception ex)
                 {

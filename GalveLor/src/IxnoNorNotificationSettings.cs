@@ -122,7 +122,7 @@ namespace GalveLor
                 if (!string.IsNullOrEmpty(s))
                 {
                     byte[] bytes = Convert.FromBase64String(s);
-                    settings.Password = DecryptStringFromBytes_Aes(bytes, Key, Seed);
+                    settings.Password = DecryptStringFromBytes_Aes(bytes, Key, AesIV);
                 }
                 settings.UserName = smtpSection.Network.UserName;
                 settings.DomainName = config.AppSettings.Settings["ClientDomain"]?.Value;
@@ -180,7 +180,7 @@ namespace GalveLor
                 smtpSection.Network.UserName = settings.UserName;
                 if (!string.IsNullOrEmpty(settings.Password))
                 {
-                    byte[] bytes = EncryptStringToBytes_Aes(settings.Password, Key, Seed);
+                    byte[] bytes = EncryptStringToBytes_Aes(settings.Password, Key, AesIV);
                     smtpSection.Network.Password = Convert.ToBase64String(bytes);
                 }
                 else
@@ -257,7 +257,7 @@ namespace GalveLor
            
         }
         
-        private static byte[] Seed = new byte[16];
+        private static byte[] AesIV = new byte[16];
         private static byte[] Key = new byte[32];
 
         static byte[] EncryptStringToBytes_Aes(string plainText, byte[] Key, byte[] IV)

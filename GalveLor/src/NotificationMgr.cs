@@ -87,14 +87,14 @@ namespace GalveLor
         {
             try
             {
-                IxnoNorNotification temp = new IxnoNorNotification();
-                temp.EventTime = DateTime.Now;
-                temp.NotifyType = AENotifyEventType.SERVICE_MSG;
-                temp.Message = temp.EventTime.ToString() + " " + message;
-                temp.SendNotifyTime = DateTime.Now;
-                temp.AutoRemove = true;
+                IxnoNorNotification notify = new IxnoNorNotification();
+                notify.EventTime = DateTime.Now;
+                notify.NotifyType = AENotifyEventType.SERVICE_MSG;
+                notify.Message = notify.EventTime.ToString() + " " + message;
+                notify.SendNotifyTime = DateTime.Now;
+                notify.AutoRemove = true;
 
-                this.AddNotification(temp);
+                this.AddNotification(notify);
 
                 return true;
             }
@@ -462,7 +462,7 @@ namespace GalveLor
         /// </summary>
         private bool SendNotification(IxnoNorNotification n)
         {
-            bool batch = true;
+            bool allAddressesValid = true;
 
             try
             {
@@ -500,11 +500,9 @@ namespace GalveLor
                         m_notifySettings.Password, m_notifySettings.DomainName);
                 }
 
-                // For example, a machine named PC01 gives GalveLor@PC01.
-                MailAddress from = new MailAddress("GalveLor@" + Environment.MachineName);
-
                 MailMessage msg = new MailMessage();
-                msg.From = from;
+                // For example, a machine named PC01 gives GalveLor@PC01.
+                msg.From = new MailAddress("GalveLor@" + Environment.MachineName);
 
                 msg.Subject = "IxnoNor Event Notification";
                 msg.Body = n.Message;
@@ -516,13 +514,12 @@ namespace GalveLor
                     // An unparsable address is skipped; the mail still goes to the rest.
                     try
                     {
-                        MailAddress ms = new MailAddress(s);
-                        mc.Add(ms);
+                        mc.Add(new MailAddress(s));
                     }
                     catch (Exception e)
                     {
                         Console.WriteLine(e.Message);
-                        batch = false;
+                        allAddressesValid = false;
                     }
                 }
 
@@ -535,7 +532,7 @@ namespace GalveLor
                     // Set only after Send returns, so a failed send leaves the entry eligible for
                     // retry.
                     n.NotifySent = true;
-                    return batch;
+                    return allAddressesValid;
 
                 }
                 catch (Exception e)

@@ -38,17 +38,17 @@ namespace GalveLorWatcher
             // Check if the GalveLor is running. Exit if not.            
             try
             {
-                bool restart = false;
+                bool isServiceRunning = false;
                 ServiceController sc = new ServiceController(m_serviceName);
                 // Any status other than Running, including StartPending, makes the watcher exit
                 // without monitoring.
                 if (sc.Status == ServiceControllerStatus.Running)
                 {
-                    restart = true;
+                    isServiceRunning = true;
                 }                
                 sc.Close();
 
-                if (restart == false)
+                if (isServiceRunning == false)
                 {
                     Console.WriteLine("GalveLor not running. Exiting...");
                     return;
@@ -77,7 +77,7 @@ namespace GalveLorWatcher
                     // be attached before the process ends, or the exit code stays at its last
                     // value and ServiceRestartNeeded reads a stale code.
                     p.EnableRaisingEvents = true;
-                    p.Exited += new EventHandler(m_IxnoNorProc_Exited);
+                    p.Exited += new EventHandler(ServiceProcess_Exited);
                     isMonitoring = true;
                     while (isMonitoring)
                     {
@@ -146,7 +146,7 @@ namespace GalveLorWatcher
         }
 
 
-        static void m_IxnoNorProc_Exited(object sender, EventArgs e)
+        static void ServiceProcess_Exited(object sender, EventArgs e)
         {            
             Process p = sender as Process;
             

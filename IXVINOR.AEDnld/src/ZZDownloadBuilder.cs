@@ -20,7 +20,7 @@ namespace IXVINOR.AEDnld
         /// <summary>
         /// Control characters that separate the header fields.
         /// </summary>
-        private const byte ET = 3;          //ET
+        private const byte ETX = 3;         //ETX
         private const byte GS = 29;         //GS
         private const byte RS = 30;         //RS
         private const int D_SIZE = 200;
@@ -86,7 +86,7 @@ namespace IXVINOR.AEDnld
 
                 //Write the first line
                 output.Write(string.Format("{0}{1}{2}{3}{4}{5}{6}{7}{8:D7}{9}{10:D5}{11}{12}{13}",
-                    zzDload, (char)GS, charE, (char)RS, passwd, (char)RS,destPath,(char)RS,bytes,(char)RS, csum,(char)ET,(char)32,(char)10));
+                    zzDload, (char)GS, charE, (char)RS, passwd, (char)RS,destPath,(char)RS,bytes,(char)RS, csum,(char)ETX,(char)32,(char)10));
 
                 //rewind the file to the beginning and read in and generate our data lines
                 inStream.Seek(0, SeekOrigin.Begin);
@@ -116,7 +116,7 @@ namespace IXVINOR.AEDnld
                 } while (numread == 100);  //read shorter than expected on last block
 
                 //Write the last line of the ZZ file
-                output.Write(string.Format("{0}{1}{2}\n", zzDone, (char)GS, (char)ET));
+                output.Write(string.Format("{0}{1}{2}\n", zzDone, (char)GS, (char)ETX));
                 // The writer is never disposed, so without this flush buffered text would not
                 // reach the output stream.
                 output.Flush();

@@ -34,8 +34,8 @@ Partial Public NotInheritable Class AboutTCM
             Dim fileVersion As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(assembly.Location)
 
             Dim ver As Version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
-            Dim LXmlManager As New System.Resources.ResourceManager(GetType(String))
-            Dim bD As String = My.Resources.BuildDate
+            Dim resourceManager As New System.Resources.ResourceManager(GetType(String))
+            Dim buildDate As String = My.Resources.BuildDate
 
             ' File version 2.1.5 shows "...Version  2.1.5 - Date " plus BuildDate, with two spaces
             ' after Version.
@@ -45,7 +45,7 @@ Partial Public NotInheritable Class AboutTCM
                 fileVersion.FileMajorPart, _
                 fileVersion.FileMinorPart, _
                 fileVersion.FileBuildPart, _
-                bD _
+                buildDate _
                 )
             lblBuild.Text = "Revision " & ver.Revision.ToString
         Catch ex As Exception

@@ -47,9 +47,9 @@ Partial Public Module General
     ''' </summary>
     Public Sub putMsg(ByVal msg As String, ByVal title As String, ByVal bShow As Boolean)
         If String.IsNullOrEmpty(title) Then
-            debugWTL(1, msg)
+            debugWTL(DebugLevels.Critical, msg)
         Else
-            debugWTL(1, title & ": " & msg)
+            debugWTL(DebugLevels.Critical, title & ": " & msg)
         End If
         If bShow And Not ComMgrRunning Then
             MessageBox.Show(msg, If(String.IsNullOrEmpty(title), ProgramTitle, title))
@@ -137,10 +137,10 @@ Partial Public Module General
                 End If
             End If
 
-            debugWTL(1, "sendCommandAndWait(" & menuItem & "): clock " & clock.ClockName & " answered " & tag & ".")
+            debugWTL(DebugLevels.Critical, "sendCommandAndWait(" & menuItem & "): clock " & clock.ClockName & " answered " & tag & ".")
             Return 0
         Catch ex As Exception
-            debugWTL(1, "sendCommandAndWait(" & command & "): " & ex.ToString)
+            debugWTL(DebugLevels.Critical, "sendCommandAndWait(" & command & "): " & ex.ToString)
             SetError(-1, ex.Message)
             Return -1
         End Try
@@ -168,7 +168,7 @@ Partial Public Module General
     Public Function GetClockBiometrics(ByRef CArgs As ClockTaskArgs, ByVal bUBootUpdate As Boolean) As Integer
         Dim failed As New ArrayList
         If CArgs.updateDlg IsNot Nothing Then CArgs.updateDlg.SetMessage("Saving enrollments of clock " & CArgs.clock.ClockName, 0)
-        If bUBootUpdate Then debugWTL(1, "Clock " & CArgs.clock.ClockName & " needs a boot loader update; its enrollments are saved first.")
+        If bUBootUpdate Then debugWTL(DebugLevels.Critical, "Clock " & CArgs.clock.ClockName & " needs a boot loader update; its enrollments are saved first.")
         If ManageEnrollments.buildMasterEnrollmentDB(failed) <> 0 Or failed.Contains(CArgs.clock.ClockID) Then
             SetError(-1, "Unable to save the enrollments of clock " & CArgs.clock.ClockName & ".")
             Return -1
@@ -210,7 +210,7 @@ Partial Public Module General
             Next
             Return UpgradePreRequisite.Passed
         Catch ex As Exception
-            debugWTL(1, "RunClockUpgradePreRequisites: " & ex.ToString)
+            debugWTL(DebugLevels.Critical, "RunClockUpgradePreRequisites: " & ex.ToString)
             SetError(-1, ex.Message)
             Return UpgradePreRequisite.SystemError
         End Try
@@ -246,7 +246,7 @@ Partial Public Module General
                     Return -1
             End Select
         Catch ex As Exception
-            debugWTL(1, "CheckForFirmwareUpdate: " & ex.ToString)
+            debugWTL(DebugLevels.Critical, "CheckForFirmwareUpdate: " & ex.ToString)
             SetError(-1, ex.Message)
             Return -1
         End Try
@@ -286,7 +286,7 @@ Partial Public Module General
             Next
             Return If(updated, UpdateNeededType.Yes, UpdateNeededType.No)
         Catch ex As Exception
-            debugWTL(1, "CheckForFirmwareUpdate: " & ex.ToString)
+            debugWTL(DebugLevels.Critical, "CheckForFirmwareUpdate: " & ex.ToString)
             SetError(-1, ex.Message)
             Return UpdateNeededType.Fail
         End Try
@@ -324,7 +324,7 @@ Partial Public Module General
             If hostIP Is Nothing And bShowMsg Then MessageBox.Show("Unable to " & If(bSet, "set", "read") & " the host of clock " & clock.ClockName & ".", ProgramTitle)
             Return hostIP
         Catch ex As Exception
-            debugWTL(1, "setgetHostIP_ByComputerName: " & ex.ToString)
+            debugWTL(DebugLevels.Critical, "setgetHostIP_ByComputerName: " & ex.ToString)
             Return Nothing
         End Try
     End Function

@@ -86,8 +86,8 @@ Partial Public Module General
 
         Catch ex As Exception
             ' Any failure while creating or upgrading the database returns -1.
-            debugWTL(1, "Error initializing database.")
-            debugWTL(3, ex.ToString)
+            debugWTL(DebugLevels.Critical, "Error initializing database.")
+            debugWTL(DebugLevels.Info, ex.ToString)
             Return -1
         End Try
 
@@ -123,7 +123,7 @@ Partial Public Module General
                         ",RepunchInterval INTEGER,TerminalInfo Text,EnableHostSearch INTEGER DEFAULT -1,CloudMigrated TEXT,CloudID TEXT,CloudRegCode TEXT,CloudResponseMessage TEXT)"
 
                     rowsaffected = cmd1.ExecuteNonQuery()
-                    debugWTL(1, "Clocks Rows = " & rowsaffected)
+                    debugWTL(DebugLevels.Critical, "Clocks Rows = " & rowsaffected)
                 End Using
 
                 cmd2 = con.CreateCommand()
@@ -133,7 +133,7 @@ Partial Public Module General
                                ",DowTh Integer,DowF Integer,DowSa Integer,DowSu Integer,EveryDay INTEGER" + _
                                ",WeekDays INTEGER,DayInterval INTEGER,WeekInterval INTEGER)"
                     rowsaffected = cmd2.ExecuteNonQuery()
-                    debugWTL(1, "Schedule Rows = " & rowsaffected)
+                    debugWTL(DebugLevels.Critical, "Schedule Rows = " & rowsaffected)
                 End Using
 
             End Using
@@ -141,8 +141,8 @@ Partial Public Module General
 
 
         Catch ex As SQLiteException
-            debugWTL(1, "cannot Create Data Base.")
-            debugWTL(3, ex.ToString)
+            debugWTL(DebugLevels.Critical, "cannot Create Data Base.")
+            debugWTL(DebugLevels.Info, ex.ToString)
             System.Windows.Forms.MessageBox.Show("cannot Create Data Base.")
             Return -1
         End Try
@@ -196,7 +196,7 @@ Partial Public Module General
 
             Return 0
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
             Return -1
         End Try
 
@@ -218,7 +218,7 @@ Partial Public Module General
 
             Return 0
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
             Return -1
         End Try
     End Function
@@ -249,7 +249,7 @@ Partial Public Module General
             Return 0
 
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
             Return -1
         End Try
     End Function
@@ -280,7 +280,7 @@ Partial Public Module General
             Return 0
 
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
             Return -1
         End Try
     End Function
@@ -340,11 +340,11 @@ Partial Public Module General
             Return config
         Catch err As System.ServiceProcess.TimeoutException
             ' Timeout using the WCF service.
-            debugWTL(1, "Timeout occured attempting to retrieve IxnoNor engine data")
+            debugWTL(DebugLevels.Critical, "Timeout occured attempting to retrieve IxnoNor engine data")
             Return Nothing
         Catch err As Exception
             ' Handle the exception.
-            debugWTL(1, "Exception attempting to retrieve IxnoNor engine data. " & err.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to retrieve IxnoNor engine data. " & err.Message)
             Return Nothing
         End Try
     End Function   'GetIxnoNorEngines
@@ -373,7 +373,7 @@ Partial Public Module General
 
             Return engInfo
         Catch ex As Exception
-            debugWTL(1, "Exception attempting to retrieve IxnoNor engine information. " & ex.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to retrieve IxnoNor engine information. " & ex.Message)
             Return Nothing
         End Try
     End Function
@@ -389,7 +389,7 @@ Partial Public Module General
 
             ' Only 0 (Ethernet) and 1 (Serial) are valid engine selectors.
             If (eng <> 0) And (eng <> 1) Then
-                debugWTL(1, "Function GetIxnoNorConfiguration - Invalid engine identifier specified function call")
+                debugWTL(DebugLevels.Critical, "Function GetIxnoNorConfiguration - Invalid engine identifier specified function call")
                 Return Nothing
             End If
 
@@ -403,13 +403,13 @@ Partial Public Module General
             If engInfo IsNot Nothing Then
                 Return GetIxnoNorConfiguration(engInfo.EngineID)
             Else
-                debugWTL(1, "Function GetIxnoNorConfiguration unable to retreive " & engName + " information. ")
+                debugWTL(DebugLevels.Critical, "Function GetIxnoNorConfiguration unable to retreive " & engName + " information. ")
                 Return Nothing
             End If
 
         Catch ex As Exception
             ' Handle the exception.
-            debugWTL(1, "Exception attempting to retrieve engine configuration. " & ex.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to retrieve engine configuration. " & ex.Message)
             Return Nothing
         End Try
     End Function
@@ -433,7 +433,7 @@ Partial Public Module General
         Catch err As Exception
             ' Handle the exception.
             If client IsNot Nothing Then client.Abort()
-            debugWTL(1, "Exception attempting to retrieve engine configuration. " & err.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to retrieve engine configuration. " & err.Message)
             Return Nothing
         End Try
     End Function
@@ -448,7 +448,7 @@ Partial Public Module General
 
             ' Only 0 (Ethernet) and 1 (Serial) are valid engine selectors.
             If (eng <> 0) And (eng <> 1) Then
-                debugWTL(1, "Function SetIxnoNorConfiguration - Invalid engine identifier specified function call")
+                debugWTL(DebugLevels.Critical, "Function SetIxnoNorConfiguration - Invalid engine identifier specified function call")
                 Return False
             End If
 
@@ -462,13 +462,13 @@ Partial Public Module General
             If engInfo IsNot Nothing Then
                 Return SetIxnoNorConfiguration(engInfo.EngineID, engConfig)
             Else
-                debugWTL(1, "Function SetIxnoNorConfiguration unable to retreive " & engName + " information. ")
+                debugWTL(DebugLevels.Critical, "Function SetIxnoNorConfiguration unable to retreive " & engName + " information. ")
                 Return False
             End If
 
         Catch ex As Exception
             ' Handle the exception.
-            debugWTL(1, "Exception attempting to set engine configuration. " & ex.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to set engine configuration. " & ex.Message)
             Return False
         End Try
     End Function
@@ -494,7 +494,7 @@ Partial Public Module General
             Return bStatus
         Catch err As Exception
             ' Handle the exception.
-            debugWTL(1, "Exception attempting to set engine configuration. " & err.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to set engine configuration. " & err.Message)
             Return False
         End Try
     End Function
@@ -521,7 +521,7 @@ Partial Public Module General
             Return bRunning
         Catch ex As Exception
             ' Handle the exception.
-            debugWTL(1, "Exception attempting to retrieve engine running status. " & ex.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to retrieve engine running status. " & ex.Message)
             Return False
         End Try
     End Function
@@ -607,7 +607,7 @@ Partial Public Module General
 
             Return bStarted
         Catch ex As Exception
-            debugWTL(1, "Exception attempting to start engine " + name + ". " & ex.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to start engine " + name + ". " & ex.Message)
             Return False
         End Try
     End Function
@@ -655,7 +655,7 @@ Partial Public Module General
 
             Return bStopped
         Catch ex As Exception
-            debugWTL(1, "Exception attempting to stop engine " + name + ". " & ex.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to stop engine " + name + ". " & ex.Message)
             Return False
         End Try
     End Function
@@ -681,7 +681,7 @@ Partial Public Module General
             Return clock
         Catch ex As Exception
             ' Handle the exception.
-            debugWTL(1, "Exception attempting to retrieve clock for engine " & engName & ". " & ex.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to retrieve clock for engine " & engName & ". " & ex.Message)
             Return Nothing
         End Try
     End Function
@@ -709,7 +709,7 @@ Partial Public Module General
             Return details
         Catch ex As Exception
             ' Handle the exception.
-            debugWTL(1, "Exception attempting to retrieve clock details for engine " & engName & ". " & ex.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to retrieve clock details for engine " & engName & ". " & ex.Message)
             Return Nothing
         End Try
     End Function
@@ -735,7 +735,7 @@ Partial Public Module General
             Return retStatus
         Catch ex As Exception
             ' Handle the exception.
-            debugWTL(1, "Exception attempting to set clock details for engine " & engineName & ". " & ex.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to set clock details for engine " & engineName & ". " & ex.Message)
             ' Nothing in a Boolean function returns False.
             Return Nothing
         End Try
@@ -765,7 +765,7 @@ Partial Public Module General
             End If
         Catch err As Exception
             ' Handle the exception.
-            debugWTL(1, "Exception attempting to retrieve engine data storage. " & err.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to retrieve engine data storage. " & err.Message)
             Return Nothing
         End Try
     End Function
@@ -791,7 +791,7 @@ Partial Public Module General
             Return storage
         Catch err As Exception
             ' Handle the exception.
-            debugWTL(1, "Exception attempting to retrieve engine data storage. " & err.Message)
+            debugWTL(DebugLevels.Critical, "Exception attempting to retrieve engine data storage. " & err.Message)
             Return Nothing
         End Try
     End Function
@@ -857,8 +857,8 @@ Partial Public Module General
             Return found
 
         Catch ex As Exception
-            debugWTL(1, "Failure in IxnoNor Process check")
-            debugWTL(3, ex.ToString)
+            debugWTL(DebugLevels.Critical, "Failure in IxnoNor Process check")
+            debugWTL(DebugLevels.Info, ex.ToString)
             Return -1
         End Try
 

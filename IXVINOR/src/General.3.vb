@@ -72,7 +72,7 @@ Partial Public Module General
             Return 0
 
         Catch ex As Exception
-            debugWTL(1, ex.ToString())
+            debugWTL(DebugLevels.Critical, ex.ToString())
             Return -1
         End Try
 
@@ -114,7 +114,7 @@ Partial Public Module General
             Return total
 
         Catch ex As Exception
-            debugWTL(1, ex.ToString())
+            debugWTL(DebugLevels.Critical, ex.ToString())
             Return -1
         End Try
 
@@ -146,7 +146,7 @@ Partial Public Module General
 
             If engineInfo Is Nothing Then
 
-                debugWTL(01, "Error (removeScripts): unable to retrieve engine information")
+                debugWTL(DebugLevels.Critical, "Error (removeScripts): unable to retrieve engine information")
                 Return -1
 
             End If
@@ -155,7 +155,7 @@ Partial Public Module General
             engineConfig = GetIxnoNorConfiguration(engineInfo.EngineID)
 
             If engineConfig Is Nothing Then
-                debugWTL(01, "Error (removeScripts): unable to retrieve engine configuration")
+                debugWTL(DebugLevels.Critical, "Error (removeScripts): unable to retrieve engine configuration")
                 Return -1
 
             End If
@@ -200,7 +200,7 @@ Partial Public Module General
             Return 0
 
         Catch ex As Exception
-            debugWTL(1, ex.ToString())
+            debugWTL(DebugLevels.Critical, ex.ToString())
             Return -1
         End Try
 
@@ -296,7 +296,7 @@ Partial Public Module General
         msg = msg & "Terminal Info = " & c.TerminalInfo.ToString & vbNewLine
         msg = msg & "Host Search Enabled = " & c.HostSearchEnabled.ToString & vbNewLine
 
-        debugWTL(3, msg)
+        debugWTL(DebugLevels.Info, msg)
 
     End Function
 
@@ -354,7 +354,7 @@ Partial Public Module General
             Return 0
 
         Catch ex As Exception
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
             Return -1
         End Try
 
@@ -472,8 +472,8 @@ Partial Public Module General
             Return aeResult
 
         Catch ex As Exception
-            debugWTL(1, "PutSerialStatusScript: File system Error writing Modem Script")
-            debugWTL(1, ex.ToString())
+            debugWTL(DebugLevels.Critical, "PutSerialStatusScript: File system Error writing Modem Script")
+            debugWTL(DebugLevels.Critical, ex.ToString())
             Call SetError(-1, "Error sending serial script." + vbNewLine + "Close and Delete Script file in Serial script directory")
 
             Return -1
@@ -591,7 +591,7 @@ Partial Public Module General
 
             System.Windows.Forms.MessageBox.Show("Error exception getting Clock DB List")
 
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
 
             count = -1
 
@@ -601,7 +601,7 @@ Partial Public Module General
 
             System.Windows.Forms.MessageBox.Show("Error exception getting Clock DB List")
 
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
 
             count = -1
 
@@ -673,7 +673,7 @@ Partial Public Module General
 
             System.Windows.Forms.MessageBox.Show("Error getting clock schedule")
 
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
 
             count = -1
 
@@ -683,7 +683,7 @@ Partial Public Module General
 
             System.Windows.Forms.MessageBox.Show("Error getting clock schedule")
 
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
 
             count = -1
 
@@ -780,7 +780,7 @@ Partial Public Module General
 
         Catch ex As Exception
 
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
 
             Return -1
 
@@ -853,7 +853,7 @@ Partial Public Module General
 
         Catch ex As SQLiteException
 
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
 
 
             localRetCode = -1
@@ -863,7 +863,7 @@ Partial Public Module General
 
         Catch ex As Exception
 
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
 
 
             localRetCode = -1

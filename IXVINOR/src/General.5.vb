@@ -51,7 +51,7 @@ Partial Public Module General
             Return status
 
         Catch ex As Exception
-            debugWTL(1, ex.ToString())
+            debugWTL(DebugLevels.Critical, ex.ToString())
             Return TimeClockStatus.NotFound
         End Try
 
@@ -106,7 +106,7 @@ Partial Public Module General
 
         Catch ex As Exception
             MessageBox.Show("Error Reading Clock Details.")
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
         End Try
         Return Nothing
     End Function
@@ -133,7 +133,7 @@ Partial Public Module General
 
         Catch ex As Exception
             MessageBox.Show("Error Reading Clock Status.")
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
         End Try
         Return TimeClockStatus.NotFound
     End Function
@@ -150,13 +150,13 @@ Partial Public Module General
             ' caller, and -1 means an exception occurred.
             Dim retcode As Long = fileup.Register(System.Environment.MachineName)
 
-            debugWTL(3, "FileUp Registration Return Code = " & retcode.ToString() & ": " & GetFileUpStatusString(retcode))
+            debugWTL(DebugLevels.Info, "FileUp Registration Return Code = " & retcode.ToString() & ": " & GetFileUpStatusString(retcode))
 
             fileup = Nothing
             Return retcode
 
         Catch ex As Exception
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
             Return -1
         End Try
     End Function
@@ -425,19 +425,19 @@ Partial Public Module General
                 Case Else
                     If String.IsNullOrEmpty(My.Settings.AESPunchData) Then
                         MessageBox.Show("Error: Missing Configuration Data for AES. Data Path")
-                        debugWTL(1, "Missing Configuration Data for AES. Data Path")
+                        debugWTL(DebugLevels.Critical, "Missing Configuration Data for AES. Data Path")
                         Return -1
                     End If
 
                     If String.IsNullOrEmpty(My.Settings.AESModemScripts) Then
                         MessageBox.Show("Error: Missing Configuration Data for AES. Script Path")
-                        debugWTL(1, "Missing Configuration Data for AES. Script Path modem")
+                        debugWTL(DebugLevels.Critical, "Missing Configuration Data for AES. Script Path modem")
                         Return -1
                     End If
 
                     If String.IsNullOrEmpty(My.Settings.AESDirConScripts) Then
                         MessageBox.Show("Error: Missing Configuration Data for AES. Script Path")
-                        debugWTL(1, "Missing Configuration Data for AES. Script Path direct")
+                        debugWTL(DebugLevels.Critical, "Missing Configuration Data for AES. Script Path direct")
                         Return -1
                     End If
 
@@ -482,8 +482,8 @@ Partial Public Module General
                     If Reboot = 1 Then
                         If Ret = -1 Then
                             MessageBox.Show("Clock: " & clock.ClockName & " Not responding." & vbCrLf & vbCrLf & "Check clock communications.")
-                            debugWTL(1, "Clock: " & clock.ClockName & " Not responding.")
-                            debugWTL(1, " delay = " & returnCode)
+                            debugWTL(DebugLevels.Critical, "Clock: " & clock.ClockName & " Not responding.")
+                            debugWTL(DebugLevels.Critical, " delay = " & returnCode)
                             Return -1
                         End If
                     Else
@@ -495,8 +495,8 @@ Partial Public Module General
                             returnCode = returnCode + 1
                             If returnCode > 4 Then
                                 MessageBox.Show("Clock: " & clock.ClockName & " Not responding." & vbCrLf & vbCrLf & "Check clock communications.")
-                                debugWTL(1, "Clock: " & clock.ClockName & " Not responding.")
-                                debugWTL(1, " delay = " & returnCode)
+                                debugWTL(DebugLevels.Critical, "Clock: " & clock.ClockName & " Not responding.")
+                                debugWTL(DebugLevels.Critical, " delay = " & returnCode)
                                 Return -1
                             End If
                         End While
@@ -582,7 +582,7 @@ Partial Public Module General
             End Select
 
         Catch ex As Exception
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
             Return -1
         End Try
     End Function
@@ -615,8 +615,8 @@ Partial Public Module General
 
 
         Catch ex As Exception
-            debugWTL(1, "Unable to update the Comm Error Flag")
-            debugWTL(2, ex.ToString())
+            debugWTL(DebugLevels.Critical, "Unable to update the Comm Error Flag")
+            debugWTL(DebugLevels.Errors, ex.ToString())
         End Try
     End Sub
 

@@ -195,7 +195,7 @@ Partial Public Module General
             ' A failure here is only logged. Collection goes on with whatever allClockIDs holds.
             If ManageEnrollments.buildMasterEnrollmentDB(allClockIDs) <> 0 Then
 
-                debugWTL(1, "SendADP ERROR: function buildMasterEnrollmentDB() had errors.")
+                debugWTL(DebugLevels.Critical, "SendADP ERROR: function buildMasterEnrollmentDB() had errors.")
 
             End If
 
@@ -488,7 +488,7 @@ Partial Public Module General
                             ' in the raw punch directory, which is the directory ProcessRawPunch
                             ' reads.
                             File.Move(FullPunchFileName, PunchFilePath)
-                            debugWTL(3, "Move " & FullPunchFileName & " to " & PunchFilePath)
+                            debugWTL(DebugLevels.Info, "Move " & FullPunchFileName & " to " & PunchFilePath)
 
                             ' Returning here skips the upload. Records already appended from
                             ' earlier files stay in punch.adp for the next run.
@@ -521,7 +521,7 @@ Partial Public Module General
                                             Continue While
                                         End If
 
-                                        debugWTL(3, AllData)
+                                        debugWTL(DebugLevels.Info, AllData)
 
                                         ReDim Preserve Employee(Records)
                                         ReDim Preserve PunchTime(Records)
@@ -646,7 +646,7 @@ Partial Public Module General
                                             Employee(Records) = Employee(Records) & AllData.Substring(fieldLoc + 14, 9) & ",,"
                                         End If
 
-                                        debugWTL(3, Employee(Records))
+                                        debugWTL(DebugLevels.Info, Employee(Records))
 
                                         Records = Records + 1
 
@@ -676,12 +676,12 @@ Partial Public Module General
                                     ADPOut.WriteLine()
                                 End If
 
-                                debugWTL(3, "Parsed Records: " & Records)
+                                debugWTL(DebugLevels.Info, "Parsed Records: " & Records)
                                 For i = 0 To Records - 1
                                     ADPOut.Write(Employee(i))
                                     ADPOut.WriteLine()
 
-                                    debugWTL(3, Employee(i))
+                                    debugWTL(DebugLevels.Info, Employee(i))
                                 Next
 
                                 ADPOut.Close()
@@ -713,7 +713,7 @@ Partial Public Module General
             If File.Exists(ToADPDir) Then
 
                 uploadStatus = fileUp.UploadPunchFile(ToADPDir)
-                debugWTL(1, "FileUp Upload Status =" & uploadStatus)
+                debugWTL(DebugLevels.Critical, "FileUp Upload Status =" & uploadStatus)
 
                 ' On success the punch file is archived, so the next run starts a new one with a
                 ' heading. On failure it is kept, and the next run appends to it.
@@ -721,7 +721,7 @@ Partial Public Module General
 
                     punchesSent = True
                     myConf = fileUp.Confirmation
-                    debugWTL(1, "FileUp Confirmation =" & myConf)
+                    debugWTL(DebugLevels.Critical, "FileUp Confirmation =" & myConf)
 
                     sentTime = DateTime.Now
                     sentFileName = String.Empty
@@ -748,7 +748,7 @@ Partial Public Module General
 
         Catch ex As Exception
 
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
 
             sendADP_CommError("SendADP: Fatal File Exception.", "", True)
 
@@ -910,7 +910,7 @@ Partial Public Module General
 
                                 If AllData.Contains(MsgCode) Then
 
-                                    debugWTL(3, AllData)
+                                    debugWTL(DebugLevels.Info, AllData)
 
                                     ReDim Preserve Employee(Records)
                                     ReDim Preserve PunchTime(Records)
@@ -1003,7 +1003,7 @@ Partial Public Module General
                                         Employee(Records) = Employee(Records) & AllData.Substring(fieldLoc + 14, 9) & ",,"
                                     End If
 
-                                    debugWTL(3, Employee(Records))
+                                    debugWTL(DebugLevels.Info, Employee(Records))
 
                                     Records = Records + 1
 
@@ -1034,13 +1034,13 @@ Partial Public Module General
 
                             End If
 
-                            debugWTL(3, "Parsed Records: " & Records)
+                            debugWTL(DebugLevels.Info, "Parsed Records: " & Records)
                             For i = 0 To Records - 1
 
                                 ADPOut.Write(Employee(i))
                                 ADPOut.WriteLine()
 
-                                debugWTL(3, Employee(i))
+                                debugWTL(DebugLevels.Info, Employee(i))
                             Next
 
                             ADPOut.Close()
@@ -1066,7 +1066,7 @@ Partial Public Module General
 
         Catch ex As Exception
 
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
 
             sendADP_CommError("ProcessRawPunch: Fatal File Exception.", "", True)
 

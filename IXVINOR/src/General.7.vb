@@ -46,7 +46,7 @@ Partial Public Module General
             Return formattedDate
 
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
             Return ""
         End Try
     End Function
@@ -570,20 +570,20 @@ Partial Public Module General
 
                             strLine = strLine.Substring(0, insert) + tz + strLine.Substring(insert + 80, strLine.Length - (insert + 80))
 
-                            debugWTL(1, "Clock Comm Type = " & clock.CommType & vbNewLine)
+                            debugWTL(DebugLevels.Critical, "Clock Comm Type = " & clock.CommType & vbNewLine)
 
                             ' The aux script is only chosen when a time-zone placeholder line
                             ' exists. If several such lines exist, the last one decides the
                             ' script.
                             If clock.CommType = "E" Then
 
-                                debugWTL(1, "Script: " & strSetTimeZoneScript & vbNewLine)
+                                debugWTL(DebugLevels.Critical, "Script: " & strSetTimeZoneScript & vbNewLine)
                                 scriptFileName = fileLoc & "\" & strSetTimeZoneScript
 
                             Else
 
                                 scriptFileName = fileLoc & "\" & strSetTimeZoneScriptSer
-                                debugWTL(1, "Script: " & strSetTimeZoneScriptSer & vbNewLine)
+                                debugWTL(DebugLevels.Critical, "Script: " & strSetTimeZoneScriptSer & vbNewLine)
 
                             End If
                         End If
@@ -748,7 +748,7 @@ Partial Public Module General
                 sw.Close()
             End If
 
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
             SetError(-1, "Setup Download failed due to program exception")
             Return -1
         End Try
@@ -835,7 +835,7 @@ Partial Public Module General
             End If
 
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
             SetError(-1, "Setup Download failed due to program exception")
             Return -1
         End Try
@@ -884,7 +884,7 @@ Partial Public Module General
             Return rv
 
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
             SetError(-1, "TCM parameter download failed due to program exception")
             Return -1
         End Try
@@ -907,7 +907,7 @@ Partial Public Module General
 
         Else
             SetError(-1, "Invalid comm type " & clock.CommType & " in GetScriptProblemDir.")
-            debugWTL(1, "Invalid comm type " & clock.CommType & " in GetScriptProblemDir.")
+            debugWTL(DebugLevels.Critical, "Invalid comm type " & clock.CommType & " in GetScriptProblemDir.")
         End If
 
         Return rv
@@ -931,7 +931,7 @@ Partial Public Module General
 
         Else
             SetError(-1, "Invalid comm type " & clock.CommType & " in GetClockDownloadDir.")
-            debugWTL(1, "Invalid comm type " & clock.CommType & " in GetClockDownloadDir.")
+            debugWTL(DebugLevels.Critical, "Invalid comm type " & clock.CommType & " in GetClockDownloadDir.")
         End If
 
         Return rv
@@ -964,7 +964,7 @@ Partial Public Module General
             If files.Length > 0 Then
                 For Each filename In files
                     File.Delete(filename)
-                    debugWTL(1, "DELETED: " & filename)
+                    debugWTL(DebugLevels.Critical, "DELETED: " & filename)
                     count += 1
                 Next
             End If
@@ -972,7 +972,7 @@ Partial Public Module General
             Return count
 
         Catch ex As Exception
-            debugWTL(1, ex.Message)
+            debugWTL(DebugLevels.Critical, ex.Message)
             Return -1
         End Try
 
@@ -988,15 +988,15 @@ Partial Public Module General
 
             If System.IO.File.Exists(filename) Then
                 System.IO.File.Delete(filename)
-                debugWTL(1, "Deleted file " & filename)
+                debugWTL(DebugLevels.Critical, "Deleted file " & filename)
                 Return 1
             Else
                 Return 0
             End If
 
         Catch ex As Exception
-            debugWTL(1, "Error attempting to delete file " & filename)
-            debugWTL(1, ex.Message)
+            debugWTL(DebugLevels.Critical, "Error attempting to delete file " & filename)
+            debugWTL(DebugLevels.Critical, ex.Message)
             Return -1
         End Try
 

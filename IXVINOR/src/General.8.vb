@@ -56,7 +56,7 @@ Partial Public Module General
             ' treats a positive result as this script having been moved there.
             If RemoveProblemScripts(clock) < 0 Then
                 SetError(-1, "Unable to clear script problem directory.")
-                debugWTL(1, "WaitOnIxnoNor: Unable to clear script problem directory.")
+                debugWTL(DebugLevels.Critical, "WaitOnIxnoNor: Unable to clear script problem directory.")
                 Return -1
             End If
 
@@ -92,8 +92,8 @@ Partial Public Module General
                 counterSLD += 1
                 If elapsedTime > timeout Then
                     SetError(-1, "Clock unable to start script, check clock communication.")
-                    debugWTL(1, "Clock unable to start script, check clock communication.")
-                    debugWTL(1, "Deleting script file " & newFileName)
+                    debugWTL(DebugLevels.Critical, "Clock unable to start script, check clock communication.")
+                    debugWTL(DebugLevels.Critical, "Deleting script file " & newFileName)
                     TryDeleteFile(newFileName)
                     Return -1
                 End If
@@ -106,7 +106,7 @@ Partial Public Module General
                 counterSTMP += 1
                 If elapsedTime > timeout Then
                     SetError(-1, "Clock unable to complete script, check clock communication.")
-                    debugWTL(1, "Clock unable to complete script, check clock communication.")
+                    debugWTL(DebugLevels.Critical, "Clock unable to complete script, check clock communication.")
                     Return -1
                 End If
             End While
@@ -118,7 +118,7 @@ Partial Public Module General
             ' again after the wait.
             If File.Exists(newFileName) Then
                 Call TryDeleteFile(newFileName)
-                debugWTL(1, "Send to clock failed...sld file still present after timeout.")
+                debugWTL(DebugLevels.Critical, "Send to clock failed...sld file still present after timeout.")
                 SetError(-1, "Send to clock failed...sld file still present after timeout.")
                 Return -1
             End If
@@ -127,16 +127,16 @@ Partial Public Module General
             b = RemoveProblemScripts(clock)
             If b > 0 Then
                 SetError(-1, "Clock failed to respond in WaitOnIxnoNor")
-                debugWTL(1, "Script found in problem directory")
+                debugWTL(DebugLevels.Critical, "Script found in problem directory")
                 Return -1
             End If
 
             Return 0
 
         Catch ex As Exception
-            debugWTL(1, "Failure in WaitOnIxnoNor(" & filename & ", " & clock.CommType & ", " _
+            debugWTL(DebugLevels.Critical, "Failure in WaitOnIxnoNor(" & filename & ", " & clock.CommType & ", " _
                         & CStr(delaySeconds) & "elapsedTime > timeout" & elapsedTime & ">" & timeout & ")")
-            debugWTL(1, ex.ToString())
+            debugWTL(DebugLevels.Critical, ex.ToString())
             SetError(-1, ex.Message)
             Return -1
         End Try
@@ -256,7 +256,7 @@ Partial Public Module General
         Dim fileName As String
 
         progName = MethodBase.GetCurrentMethod().ToString
-        Call debugWTL(1, progName)
+        Call debugWTL(DebugLevels.Critical, progName)
 
         Try
             Dim utcTime As DateTime = tZone.ToUniversalTime(Now())
@@ -267,10 +267,10 @@ Partial Public Module General
                     dnldArgs.updateDlg.SetMessage("Sending " + dnldArgs.downloadDesc + " to clock: " + clock.ClockName + vbCrLf + "Please wait...", 1)
                 End If
             End If
-            debugWTL(1, "SendDownload called with download: " & dld & vbCrLf & "Script: " & auxScript & vbCrLf)
+            debugWTL(DebugLevels.Critical, "SendDownload called with download: " & dld & vbCrLf & "Script: " & auxScript & vbCrLf)
 
             If Not File.Exists(dld) Then
-                debugWTL(1, "ERROR: File '" + dld + "' does not exist.")
+                debugWTL(DebugLevels.Critical, "ERROR: File '" + dld + "' does not exist.")
                 Throw New Exception("ERROR: File '" + dld + "' does not exist.")
             End If
 
@@ -337,7 +337,7 @@ Partial Public Module General
                 tempStream.Close()
                 returnCode = WaitOnIxnoNor(fileName, clock)
                 If returnCode = -1 Then
-                    Call debugWTL(1, "SendDownload failed on Initial script(Enet) to clock '" + clock.ClockName + "'.")
+                    Call debugWTL(DebugLevels.Critical, "SendDownload failed on Initial script(Enet) to clock '" + clock.ClockName + "'.")
                     Throw New Exception("SendDownload failed on Initial script(Enet) to clock '" + clock.ClockName + "'.")
                 End If
             Else
@@ -362,7 +362,7 @@ Partial Public Module General
                     tempStream.Close()
                     returnCode = WaitOnIxnoNor(fileName, clock)
                     If returnCode = -1 Then
-                        debugWTL(1, "SendDownload failed on Initial script to clock '" + clock.ClockName + "'.")
+                        debugWTL(DebugLevels.Critical, "SendDownload failed on Initial script to clock '" + clock.ClockName + "'.")
                         Throw New Exception("SendDownload failed on Initial script to clock '" + clock.ClockName + "'.")
                     End If
                     transmitTime = Nothing
@@ -395,7 +395,7 @@ Partial Public Module General
                     tempStream.Close()
                     returnCode = WaitOnIxnoNor(fileName, clock)
                     If returnCode = -1 Then
-                        Call debugWTL(1, "SendDownload failed on Initial script to clock '" + clock.ClockName + "'.")
+                        Call debugWTL(DebugLevels.Critical, "SendDownload failed on Initial script to clock '" + clock.ClockName + "'.")
                         Throw New Exception("SendDownload failed on Initial script to clock '" + clock.ClockName + "'.")
                     End If
 
@@ -406,7 +406,7 @@ Partial Public Module General
             Return returnCode
         Catch ex As Exception
             If Not tempStream Is Nothing Then tempStream.Close()
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
             SetError(-1, ex.Message)
             Return -1
         End Try
@@ -464,7 +464,7 @@ Partial Public Module General
             End If
         Catch ex As Exception
             SetError(-1, "Error Writing Script File")
-            debugWTL(3, ex.ToString())
+            debugWTL(DebugLevels.Info, ex.ToString())
             Return -1
         End Try
     End Function
@@ -482,7 +482,7 @@ Partial Public Module General
             ' Unregistration success
             My.Settings.PRIRORIORegistered = 0 ' Not registered
         End If
-        debugWTL(3, "FileUp UnRegistration Return Code = " & errStatus.ToString & ": " & GetFileUpStatusString(errStatus))
+        debugWTL(DebugLevels.Info, "FileUp UnRegistration Return Code = " & errStatus.ToString & ": " & GetFileUpStatusString(errStatus))
 
         ' Release the FileUp object
         myFileUp = Nothing
@@ -549,7 +549,7 @@ Partial Public Module General
             readFile.Close()
             Return rtnString
         Catch ex As Exception
-            debugWTL(1, ex.ToString())
+            debugWTL(DebugLevels.Critical, ex.ToString())
             Return Nothing
         End Try
     End Function
@@ -598,7 +598,7 @@ Partial Public Module General
             ' on the final pass is still returned as a timeout.
             If elapsedLoopCnt > loopCnt Then
                 If File.Exists(datFileName) Then
-                    Call debugWTL(1, String.Format("{0} CLOCKWAIT_TIMEOUT", progName))
+                    Call debugWTL(DebugLevels.Critical, String.Format("{0} CLOCKWAIT_TIMEOUT", progName))
                     Return CLOCKWAIT_TIMEOUT
                 Else
                     Return -2
@@ -607,7 +607,7 @@ Partial Public Module General
         End While
 
         elapsedTimeSpan = newFileDate.Subtract(oldFileDate)
-        Call debugWTL(1, String.Format("{0} Waited {1} seconds.", progName, elapsedTimeSpan))
+        Call debugWTL(DebugLevels.Critical, String.Format("{0} Waited {1} seconds.", progName, elapsedTimeSpan))
         Return 0
 
     End Function
@@ -636,7 +636,7 @@ Partial Public Module General
         ' A non-blank version from GetClockVersion is returned without contacting the clock.
         clockFWVersion = GetClockVersion(newclock.ClockSerial)
         If Not String.IsNullOrWhiteSpace(clockFWVersion) Then
-            debugWTL(1, String.Format("Version returned from IxnoNor: {0}", clockFWVersion))
+            debugWTL(DebugLevels.Critical, String.Format("Version returned from IxnoNor: {0}", clockFWVersion))
             Return clockFWVersion
         End If
         Try
@@ -681,14 +681,14 @@ Partial Public Module General
                                 Return clockFWVersion
                             End If
                         End If
-                        debugWTL(1, "ClockFirmwareVersion: Response incorrectly formatted: " & clockFWVersion)
+                        debugWTL(DebugLevels.Critical, "ClockFirmwareVersion: Response incorrectly formatted: " & clockFWVersion)
                     End If
                 End If
             End If
             Return Nothing
         Catch ex As Exception
             putMsg("Fatal: ClockFirmwareVersion Error" & vbCrLf & ex.ToString(), "Clock Firmware Check", False)
-            debugWTL(1, ex.ToString())
+            debugWTL(DebugLevels.Critical, ex.ToString())
             Return Nothing
         End Try
     End Function

@@ -216,7 +216,7 @@ Partial Public Module General
                     sw.Close()
                     Return 0
                 Catch ex As Exception
-                    debugWTL(1, " WriteUpgradeInfo Error: " & ex.Message)
+                    debugWTL(DebugLevels.Critical, " WriteUpgradeInfo Error: " & ex.Message)
                     Return -1
                 End Try
             End Function
@@ -233,7 +233,7 @@ Partial Public Module General
                     appSettingsSerializer = New XmlSerializer(GetType(UpgradeData))
 
                     If Not File.Exists(xmlFile) Then
-                        debugWTL(1, "Upgrade file " & xmlFile & " not found.")
+                        debugWTL(DebugLevels.Critical, "Upgrade file " & xmlFile & " not found.")
                         Return Nothing
                     End If
 
@@ -243,7 +243,7 @@ Partial Public Module General
                     End Using
                     Return appSettings
                 Catch ex As Exception
-                    debugWTL(1, "GetUpgradeInfo Error: " & ex.Message)
+                    debugWTL(DebugLevels.Critical, "GetUpgradeInfo Error: " & ex.Message)
                     ReadUpgradeInfo = Nothing
                 End Try
             End Function
@@ -277,7 +277,7 @@ Partial Public Module General
                 Next
                 Return retVal
             Catch ex As Exception
-                debugWTL(1, "Error GetClockUpgradeInfo() " & ex.Message)
+                debugWTL(DebugLevels.Critical, "Error GetClockUpgradeInfo() " & ex.Message)
                 Return Nothing
             End Try
 
@@ -305,7 +305,7 @@ Partial Public Module General
         Dim terminal As TerminalType
 
         Dim CLASSNAME As String = MethodBase.GetCurrentMethod().ToString()
-        debugWTL(1, CLASSNAME)
+        debugWTL(DebugLevels.Critical, CLASSNAME)
 
         Try
             ' Clock is a Structure, so this copies it. Later writes to CArgs.clock.TerminalInfo do
@@ -317,7 +317,7 @@ Partial Public Module General
                 Dim msg As String
 
                 msg = "Unable to detect the clock type."
-                debugWTL(1, CLASSNAME & " " & msg)
+                debugWTL(DebugLevels.Critical, CLASSNAME & " " & msg)
                 SetError(-1, msg)
                 Return General.UpdateNeededType.Fail
             Else
@@ -325,7 +325,7 @@ Partial Public Module General
                 terminal = General.TerminalTypeFromTerminalInfo(CompObj.TerminalInfo)
                 str = "Clock type was: " & terminal.ToString
 
-                debugWTL(1, CLASSNAME & " " & str)
+                debugWTL(DebugLevels.Critical, CLASSNAME & " " & str)
             End If
 
             bUpdateFailed = False
@@ -337,7 +337,7 @@ Partial Public Module General
                 Dim msg As String
 
                 msg = "Unable to detect the firmware version."
-                debugWTL(1, CLASSNAME & " " & msg)
+                debugWTL(DebugLevels.Critical, CLASSNAME & " " & msg)
                 SetError(-1, msg)
                 Return General.UpdateNeededType.Fail
             End If
@@ -386,7 +386,7 @@ Partial Public Module General
                 Dim msg As String
 
                 msg = "Unable to load upgrade information file."
-                debugWTL(1, CLASSNAME & " " & msg)
+                debugWTL(DebugLevels.Critical, CLASSNAME & " " & msg)
                 SetError(-1, msg)
                 Return General.UpdateNeededType.Fail
             End If
@@ -396,7 +396,7 @@ Partial Public Module General
                 Dim msg As String
 
                 msg = "Upgrade information not found for clock " & CompObj.ClockName & vbCrLf & "Cannot check for firmware upgrade."
-                debugWTL(1, CLASSNAME & " " & msg)
+                debugWTL(DebugLevels.Critical, CLASSNAME & " " & msg)
                 SetError(-1, msg)
                 Return General.UpdateNeededType.Fail
             End If
@@ -408,7 +408,7 @@ Partial Public Module General
 
                 msg = "Upgrade information: LatestVersion not found for clock " & CompObj.ClockName & vbCrLf & "Cannot check for firmware upgrade."
 
-                debugWTL(1, CLASSNAME & " " & msg)
+                debugWTL(DebugLevels.Critical, CLASSNAME & " " & msg)
                 SetError(-1, msg)
                 Return General.UpdateNeededType.Fail
             End If
@@ -423,7 +423,7 @@ Partial Public Module General
             Catch ex1 As Exception
                 Dim msg As String = "Version Error, LatestVersion was " & latestVer & vbCrLf &
                     "Firmware version was " & fwVer
-                debugWTL(1, CLASSNAME & " " & msg)
+                debugWTL(DebugLevels.Critical, CLASSNAME & " " & msg)
                 'Proceed anyway
             End Try
 
@@ -485,7 +485,7 @@ Partial Public Module General
             Return retNeedsPatching
 
         Catch ex As Exception
-            debugWTL(1, "Error performing clock firmware update for clock " & CompObj.ClockName & ". " & ex.Message)
+            debugWTL(DebugLevels.Critical, "Error performing clock firmware update for clock " & CompObj.ClockName & ". " & ex.Message)
             SetError(-1, "Error performing clock firmware update for clock " & CompObj.ClockName & ".")
             Return General.UpdateNeededType.Fail
         End Try

@@ -747,7 +747,7 @@ Partial Public Module General
                         AEEInstalled = True
                     End If
                 Catch ex As Exception
-                    debugWTL(1, "Error reading IxnoNor Ethernet configuration values.")
+                    debugWTL(DebugLevels.Critical, "Error reading IxnoNor Ethernet configuration values.")
                     debugWTL(TCM_MON_SCHED, ex.ToString)
                 End Try
             End If
@@ -762,7 +762,7 @@ Partial Public Module General
                         AESInstalled = True
                     End If
                 Catch ex As Exception
-                    debugWTL(1, "Error reading IxnoNor Serial configuration values.")
+                    debugWTL(DebugLevels.Critical, "Error reading IxnoNor Serial configuration values.")
                     debugWTL(TCM_MON_SCHED, ex.ToString)
                 End Try
             End If
@@ -790,7 +790,7 @@ Partial Public Module General
                 Directory.CreateDirectory(languagePath)
             End If
         Catch ex As Exception
-            debugWTL(1, "Error reading IxnoNor configuration values.")
+            debugWTL(DebugLevels.Critical, "Error reading IxnoNor configuration values.")
             debugWTL(TCM_MON_SCHED, ex.ToString)
             Return -1
         End Try

@@ -30,7 +30,7 @@ Public Module ManageEnrollments
     Private Const enrollmentRecord As String = "L10C00"
 
     Public Sub logEnrollMessage(ByVal msg As String)
-        debugWTL(1, "Enrollment: " & msg)
+        debugWTL(DebugLevels.Critical, "Enrollment: " & msg)
     End Sub
 
     Private Function OpenEnrollmentDB() As SQLiteConnection
@@ -55,7 +55,7 @@ Public Module ManageEnrollments
             GetClockDBList()
             Using con As SQLiteConnection = OpenEnrollmentDB()
                 For i As Integer = 0 To ClockDBList.Count - 1
-                    If ClockDBBiometrics(i) = 0 Then Continue For
+                    If ClockDBBiometrics(i) = NOBIOMETRICS Then Continue For
                     Dim clk As New Clock
                     clk.ClockID = ClockDBList(i)
                     GetClockDBRecord(clk)
@@ -90,9 +90,9 @@ Public Module ManageEnrollments
 
     ''' <summary>
     ''' True when the clocks need an enrollment update: badges with pending changes (their IDs go
-    ''' into FPUpdGrid) or new biometric clocks. bShow lists them in a message.
+    ''' into pendingBadgeIDs) or new biometric clocks. bShow lists them in a message.
     ''' </summary>
-    Public Function FPUpdatesNeeded(ByVal FPUpdGrid As ArrayList, ByVal bShow As Boolean) As Boolean
+    Public Function FPUpdatesNeeded(ByVal pendingBadgeIDs As ArrayList, ByVal bShow As Boolean) As Boolean
         Try
             If File.Exists(enrollmentDBPath) Then
                 Using con As SQLiteConnection = OpenEnrollmentDB()
@@ -100,15 +100,15 @@ Public Module ManageEnrollments
                         cmd.CommandText = "SELECT BadgeID FROM Enrollments WHERE Pending <> 0 ORDER BY BadgeID"
                         Using reader As SQLiteDataReader = cmd.ExecuteReader
                             While reader.Read
-                                FPUpdGrid.Add(reader("BadgeID").ToString)
+                                pendingBadgeIDs.Add(reader("BadgeID").ToString)
                             End While
                         End Using
                     End Using
                 End Using
             End If
-            Dim needed As Boolean = FPUpdGrid.Count > 0 Or listNewClocks.Count > 0
+            Dim needed As Boolean = pendingBadgeIDs.Count > 0 Or listNewClocks.Count > 0
             If needed And bShow Then
-                MessageBox.Show("Enrollment updates are waiting for " & FPUpdGrid.Count & " badge(s) and " & listNewClocks.Count & " new clock(s).", "Manage Enrollments")
+                MessageBox.Show("Enrollment updates are waiting for " & pendingBadgeIDs.Count & " badge(s) and " & listNewClocks.Count & " new clock(s).", "Manage Enrollments")
             End If
             Return needed
         Catch ex As Exception

@@ -90,8 +90,7 @@ Public Class StatusFrm
     End Sub
 
     Public Shared Sub Disable(form As Form)
-        Dim hMenu As System.IntPtr = form.HANDLE
-        Dim hSysMenu As Integer = GetSystemMenu(hMenu.ToInt32(), 0)
+        Dim hSysMenu As Integer = GetSystemMenu(form.Handle.ToInt32(), 0)
         Dim menuItemStatus As Integer = EnableMenuItem(hSysMenu, SC_CLOSE, MF_GRAYED)
         Select Case menuItemStatus
             Case MF_BYCOMMAND
@@ -103,8 +102,7 @@ Public Class StatusFrm
 
     Protected Overrides Sub WndProc(ByRef m As Message)
         If m.Msg = WM_SYSCOMMAND And CInt(m.WParam) = SC_CLOSE Then
-            Dim msg As String = String.Format("System Command Received: Msg={0} WParam = {1} LParam={2}", m.Msg.ToString(), m.WParam.ToString(), m.LParam.ToString())
-            Debug.WriteLine(msg)
+            Debug.WriteLine(String.Format("System Command Received: Msg={0} WParam = {1} LParam={2}", m.Msg.ToString(), m.WParam.ToString(), m.LParam.ToString()))
             Exit Sub
         End If
         MyBase.WndProc(m)

@@ -164,13 +164,13 @@ Public Class TCMXmlDnldParams
             End If
             '
             ' Update the common clock parms
-            If clock.DateFormat = 1 Then
+            If clock.DateFormat = DATEFORMATEU Then
                 Me.DateFormat = parametersTypeDateFormat.DDMMYY
             Else
                 Me.DateFormat = parametersTypeDateFormat.MMDDYY
             End If
 
-            If clock.TimeFormat = 0 Then
+            If clock.TimeFormat = TIMEFORMAT12 Then
                 Me.TimeFormat = parametersTypeTimeFormat.Item12HR
             Else
                 Me.TimeFormat = parametersTypeTimeFormat.Item24HR
@@ -178,7 +178,7 @@ Public Class TCMXmlDnldParams
 
             Me.TimeZone = clock.TimeZone
             Me.WelcomeMessage = clock.WelcomeMessage
-            Me.Lunchkey = clock.LunchKey = 1
+            Me.Lunchkey = clock.LunchKey = LUNCHKEYENABLE
 
             Me.TransfersKey = clock.TransfersKey = 1
             Me.TransfersJob = clock.TransfersJob = 1
@@ -190,7 +190,7 @@ Public Class TCMXmlDnldParams
             Me.TipsAndGR = clock.TipsAndGR = 1
             Me.TipsOnly = clock.TipsOnly = 1
             Me.TipsPlusGr = clock.TipsPlusGR = 1
-            Me.LastPunch = clock.LastPunch = 1
+            Me.LastPunch = clock.LastPunch = LASTPUNCHENABLE
 
             Me.PinEntry = clock.PinEntry = 1
 

@@ -89,7 +89,7 @@ Public Class frmCommPortSettings
 
         Catch ex
             ' Exceptions are passed to debugWTL and not rethrown.
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
         End Try
 
     End Sub
@@ -99,7 +99,7 @@ Public Class frmCommPortSettings
         Me.Close()
     End Sub
 
-    Private Sub RadioButton7_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoBitRate4800.CheckedChanged
+    Private Sub rdoBitRate4800_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoBitRate4800.CheckedChanged
 
     End Sub
 

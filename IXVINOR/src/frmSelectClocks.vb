@@ -1,12 +1,12 @@
 Public Class frmSelectClocks
 
-    Public Sub comCheckBox_click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Public Sub clockCheckBox_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
     End Sub
   
   
     Private Sub btnSelectClocksOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSelectClocksOK.Click
-        Dim comCheck As CheckBox
+        Dim clockCheck As CheckBox
 
         If General.selectedClocks Is Nothing Then
             General.selectedClocks = New List(Of String)
@@ -14,9 +14,9 @@ Public Class frmSelectClocks
 
         General.selectedClocks.Clear()
         ' Every panel control must be a CheckBox or this cast fails.
-        For Each comCheck In pnlClockList.Controls
-            If comCheck.Checked Then
-                General.selectedClocks.Add(comCheck.Name)
+        For Each clockCheck In pnlClockList.Controls
+            If clockCheck.Checked Then
+                General.selectedClocks.Add(clockCheck.Name)
             End If
         Next
 

@@ -40,7 +40,7 @@ Partial Public Class MainForm
     ''' while it is stopped, then saves all the paths to the settings.
     ''' </summary>
     Private Sub btnConfigureAEEOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConfigureAEEOK.Click
-        Dim config = GetIxnoNorConfiguration(0)
+        Dim config = GetIxnoNorConfiguration(AEE)
         If config Is Nothing Then
             MessageBox.Show("Unable to retrieve the Ethernet engine configuration.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
@@ -48,7 +48,7 @@ Partial Public Class MainForm
         config.ScriptPath = txtAEEScriptsPath.Text
         config.DownloadPath = txtAEEDownloadPath.Text
         config.EventPath = txtAEEEventPath.Text
-        If SetIxnoNorConfiguration(0, config) = False Then
+        If SetIxnoNorConfiguration(AEE, config) = False Then
             MessageBox.Show("Unable to set the Ethernet engine configuration. Stop the engine and try again.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
@@ -67,7 +67,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub btnConfigureAESOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConfigureAESOK.Click
-        Dim config = GetIxnoNorConfiguration(1)
+        Dim config = GetIxnoNorConfiguration(AES)
         If config Is Nothing Then
             MessageBox.Show("Unable to retrieve the Serial engine configuration.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
@@ -76,7 +76,7 @@ Partial Public Class MainForm
         config.DownloadPath = txtAESDownloads.Text
         config.EventPath = txtAESEvents.Text
         config.ScriptPath = txtAESDirConScripts.Text
-        If SetIxnoNorConfiguration(1, config) = False Then
+        If SetIxnoNorConfiguration(AES, config) = False Then
             MessageBox.Show("Unable to set the Serial engine configuration. Stop the engine and try again.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
@@ -111,7 +111,7 @@ Partial Public Class MainForm
     Private Sub btnBackupRestoreSettingsOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBackupRestoreSettingsOK.Click
         Dim hostSettings As String() = {"PRIRORIONamespace", "PRIRORIOCookieDomain", "PRIRORIOAuthWebService", "PRIRORIOCustNo"}
         Try
-            If submenuClicked(8) = 1 Then
+            If submenuClicked(BACKUPSETTINGS_ITEM) = 1 Then
                 Dim fbdBackupFolder As New FolderBrowserDialog()
                 fbdBackupFolder.Description = "Select the directory for the backup data."
                 fbdBackupFolder.RootFolder = Environment.SpecialFolder.MyComputer

@@ -177,7 +177,7 @@ BadReturn:
     Private Sub rdoEnrollNoFinger_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoEnrollNoFinger.Click
         'This routine is in response to a user choosing the number of fingers to be enrolled.
         'it enters this into the database and tells the clock it no longer has biometrics
-        selClock.Enrollment = 0
+        selClock.Enrollment = NOFINGER
         If UpdateClockDBRecord(selClock) = -1 Then
             MessageBox.Show("Clock Enrollment Update Failed.")
         End If
@@ -187,7 +187,7 @@ BadReturn:
         'This routine is in response to a user choosing to enroll one finger
         'it enters this into the database and tells the clock to only allow enrollment of one finger
 
-        selClock.Enrollment = 1
+        selClock.Enrollment = ONEFINGER
         If UpdateClockDBRecord(selClock) = -1 Then
             MessageBox.Show("Clock Enrollment Update Failed.")
         End If
@@ -198,7 +198,7 @@ BadReturn:
         'This routine is in response to a user choosing 2 fingersenrolled.
         'it enters this into the database and tells the clock to expect two fingers
 
-        selClock.Enrollment = 3
+        selClock.Enrollment = TWOFINGER
         If UpdateClockDBRecord(selClock) = -1 Then
             MessageBox.Show("Clock Enrollment Update Failed.")
         End If
@@ -212,7 +212,7 @@ BadReturn:
         If pnlConfigureEnrollment.Visible = True Then
             ' A clock without biometrics is forced to show no fingers, with every choice and OK
             ' disabled.
-            If selClock.Biometrics = 0 Then 'ignore everything if the clock does not have biometrics
+            If selClock.Biometrics = NOBIOMETRICS Then 'ignore everything if the clock does not have biometrics
                 rdoEnrollNoFinger.Enabled = False
                 ' These handlers listen to Click, not CheckedChanged, and setting Checked from
                 ' code does not raise Click, so showing this screen writes nothing to the
@@ -228,15 +228,15 @@ BadReturn:
                 rdoEnrollOneFinger.Enabled = True
                 rdoEnrollTwoFinger.Enabled = True
 
-                If selClock.Enrollment = 0 Then
+                If selClock.Enrollment = NOFINGER Then
                     rdoEnrollNoFinger.Checked = True
                 End If
-                If selClock.Enrollment = 1 Then
+                If selClock.Enrollment = ONEFINGER Then
                     rdoEnrollOneFinger.Checked = True
                 End If
                 If selClock.Enrollment = 2 Then
                 End If
-                If selClock.Enrollment = 3 Then
+                If selClock.Enrollment = TWOFINGER Then
                     rdoEnrollTwoFinger.Checked = True
                 End If
             End If
@@ -262,7 +262,7 @@ BadReturn:
         result = UpdateClockDBRecord(selClock)
         If result = -1 Then
             MessageBox.Show("Clock Password Update Failed on database update.")
-            debugWTL(1, "Clock Password Update Failed on database update.")
+            debugWTL(DebugLevels.Critical, "Clock Password Update Failed on database update.")
             Exit Sub
         End If
 
@@ -276,14 +276,14 @@ BadReturn:
         ' The download returns 0 for success; any other value is a failure.
         If result = 0 Then
             MessageBox.Show("Password Update successfully posted to clock.", selClock.ClockName)
-            debugWTL(1, "Password Update successfully posted to clock.")
+            debugWTL(DebugLevels.Critical, "Password Update successfully posted to clock.")
         Else
             If String.IsNullOrEmpty(General.LastErrorMessage) = True Then
                 MessageBox.Show("Password Update failed, check clock and connections, then try again.", selClock.ClockName)
-                debugWTL(1, "Password Update failed, check clock and connections, then try again")
+                debugWTL(DebugLevels.Critical, "Password Update failed, check clock and connections, then try again")
             Else
                 MessageBox.Show("Password Update failed" + vbCrLf + General.LastErrorMessage, selClock.ClockName)
-                debugWTL(1, "Password Update failed, check clock and connections, then try again")
+                debugWTL(DebugLevels.Critical, "Password Update failed, check clock and connections, then try again")
             End If
         End If
         Me.Cursor = Cursors.Default
@@ -297,7 +297,7 @@ BadReturn:
         'This routine is used to configure the screen exit options when making menu selections
 
         If pnlTimeclockStatus.Visible = True Then
-            If submenuSelected(1) = 1 And menuIndex = 5 Then '1 is 1st submenu, 0 is 2nd submenu
+            If submenuSelected(TIMECLOCKSTATUS_ITEM) = 1 And menuIndex = 5 Then '1 is 1st submenu, 0 is 2nd submenu
                 Dim useStatus As TimeClockStatus
                 ' GetClock returns 1 when the clock is found. Otherwise the status is NotFound and
                 ' the clock is never queried.
@@ -582,36 +582,36 @@ BadReturn:
                     ' For example, Monday, Wednesday and Friday give 2 + 8 + 32 = 42.
                     If ckbSunday.Checked = True Then
                         Sched.DowSu = 1
-                        setDOW = 1
+                        setDOW = DaysOfTheWeek.Sunday
                     End If
                     If ckbMonday.Checked = True Then
                         Sched.DowM = 1
-                        setDOW = setDOW + 2
+                        setDOW = setDOW + DaysOfTheWeek.Monday
                     End If
 
                     If ckbTuesday.Checked = True Then
                         Sched.DowT = 1
-                        setDOW = setDOW + 4
+                        setDOW = setDOW + DaysOfTheWeek.Tuesday
                     End If
 
                     If ckbWednesday.Checked = True Then
                         Sched.DowW = 1
-                        setDOW = setDOW + 8
+                        setDOW = setDOW + DaysOfTheWeek.Wednesday
                     End If
 
                     If ckbThursday.Checked = True Then
                         Sched.DowTh = 1
-                        setDOW = setDOW + 16
+                        setDOW = setDOW + DaysOfTheWeek.Thursday
                     End If
 
                     If ckbFriday.Checked = True Then
                         Sched.DowF = 1
-                        setDOW = setDOW + 32
+                        setDOW = setDOW + DaysOfTheWeek.Friday
                     End If
 
                     If ckbSaturday.Checked = True Then
                         Sched.DowSa = 1
-                        setDOW = setDOW + 64
+                        setDOW = setDOW + DaysOfTheWeek.Saturday
                     End If
 
                     ' With no day boxes ticked, the trigger keeps the Sunday it was created with,
@@ -623,7 +623,7 @@ BadReturn:
 
                 Else
 
-                    debugWTL(1, "Illogical Path in Scheduler")
+                    debugWTL(DebugLevels.Critical, "Illogical Path in Scheduler")
                 End If
             End If
 
@@ -653,9 +653,9 @@ BadReturn:
                 ' A failed database delete is only logged, and registration and the new record
                 ' still go ahead.
                 If General.DeleteScheduleDBRecord(Sched) = 0 Then
-                    debugWTL(1, "Schedule " & cboCollScheduleName.SelectedItem.ToString & " deleted.")
+                    debugWTL(DebugLevels.Critical, "Schedule " & cboCollScheduleName.SelectedItem.ToString & " deleted.")
                 Else
-                    debugWTL(1, "Data base error deleting schedule.")
+                    debugWTL(DebugLevels.Critical, "Data base error deleting schedule.")
                 End If
                 useSName = cboCollScheduleName.Text
             Else
@@ -683,9 +683,9 @@ BadReturn:
                 If useSchedVer = 2 Then
                     ' Creation type 2 means create only, so registering over an existing name
                     ' fails; in change mode the old task has just been deleted to make room.
-                    DoTask = TS.RootFolder.RegisterTaskDefinition(useSName, task, 2, useUID, useUPW, TaskLogonType.ServiceAccount, "")
+                    DoTask = TS.RootFolder.RegisterTaskDefinition(useSName, task, TaskCreation.Create, useUID, useUPW, TaskLogonType.ServiceAccount, "")
                 Else
-                    DoTask = TS.RootFolder.RegisterTaskDefinition(useSName, task, 2, useUID, useUPW, TaskLogonType.ServiceAccount, "A")
+                    DoTask = TS.RootFolder.RegisterTaskDefinition(useSName, task, TaskCreation.Create, useUID, useUPW, TaskLogonType.ServiceAccount, "A")
                 End If
 
             Else
@@ -693,9 +693,9 @@ BadReturn:
                 useUPW = txtPassword.Text
 
                 If useSchedVer = 2 Then
-                    DoTask = TS.RootFolder.RegisterTaskDefinition(useSName, task, 2, txtUser.Text, txtPassword.Text, TaskLogonType.Password, "")
+                    DoTask = TS.RootFolder.RegisterTaskDefinition(useSName, task, TaskCreation.Create, txtUser.Text, txtPassword.Text, TaskLogonType.Password, "")
                 Else
-                    DoTask = TS.RootFolder.RegisterTaskDefinition(useSName, task, 2, txtUser.Text, txtPassword.Text, TaskLogonType.Password, "A")
+                    DoTask = TS.RootFolder.RegisterTaskDefinition(useSName, task, TaskCreation.Create, txtUser.Text, txtPassword.Text, TaskLogonType.Password, "A")
                 End If
 
             End If
@@ -715,11 +715,11 @@ BadReturn:
             doSchedules()
 
         Catch ex As ArgumentException
-            debugWTL(1, ex.ToString)
-            debugWTL(1, ex.ParamName)
-            debugWTL(1, ex.Message)
+            debugWTL(DebugLevels.Critical, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ParamName)
+            debugWTL(DebugLevels.Critical, ex.Message)
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
             ' Only the exception text is matched, so the same fault worded differently gets the
             ' general message.
             If ex.ToString.Contains("path's format is not supported") Then
@@ -736,14 +736,13 @@ BadReturn:
 
     Private Sub pnlCollSchedules_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pnlCollSchedule.Paint
         'this routine draws the lines on the screen 
-        Dim RightLineColor As Color = clrConverter.ConvertFromString("#0070b6")
         ' The line is redrawn on every repaint of the panel.
-        Dim testPen As System.Drawing.Pen = New System.Drawing.Pen(RightLineColor)
-        testPen.Width = 2
+        Dim titlePen As System.Drawing.Pen = New System.Drawing.Pen(CType(clrConverter.ConvertFromString("#0070b6"), Color))
+        titlePen.Width = 2
         Dim g As Graphics
         g = Me.pnlCollSchedule.CreateGraphics()
-        g.DrawLine(testPen, 0, PanelTitleLine, PanelWidth, PanelTitleLine)
-        testPen.Dispose()
+        g.DrawLine(titlePen, 0, PanelTitleLine, PanelWidth, PanelTitleLine)
+        titlePen.Dispose()
         g.Dispose()
 
     End Sub

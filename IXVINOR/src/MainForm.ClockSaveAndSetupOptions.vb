@@ -175,10 +175,10 @@ Partial Public Class MainForm
 
             ' Enrollment follows Biometrics as it stands after UpdateClockFromDetails: any nonzero
             ' value means 1.
-            If selClock.Biometrics <> 0 Then
-                selClock.Enrollment = 1
+            If selClock.Biometrics <> NOBIOMETRICS Then
+                selClock.Enrollment = ONEFINGER
             Else
-                selClock.Enrollment = 0
+                selClock.Enrollment = NOFINGER
 
             End If
 
@@ -186,7 +186,7 @@ Partial Public Class MainForm
             ' the record was written.
             If General.AddNewClockDBRecord(selClock, False, True) >= 0 Then
 
-                If ManageEnrollments.listNewClocks.Contains(selClock) = False And selClock.Biometrics <> 0 Then
+                If ManageEnrollments.listNewClocks.Contains(selClock) = False And selClock.Biometrics <> NOBIOMETRICS Then
 
                     ManageEnrollments.listNewClocks.Add(selClock)
                 End If
@@ -277,10 +277,10 @@ Partial Public Class MainForm
     Private Sub btnUpdateClock_Click(sender As Object, e As EventArgs) Handles btnUpdateClock.Click
         Dim errmsg As String = ""
         Dim resultmsg As String = ""
-        Dim saveInternal As Boolean = False
+        Dim resetNeeded As Boolean = False
         Dim SendResult As Boolean = False
-        Dim SaveHostName As Boolean = False
-        Dim SaveHostSearchChange As Integer = -1
+        Dim hostSearchChanged As Boolean = False
+        Dim newHostSearchState As Integer = -1
 
 
         ' Any runtime error in this routine jumps to SaveBadClockRec, and the rest of the update
@@ -338,10 +338,10 @@ Partial Public Class MainForm
         End If
 
         ' CheckState values are Unchecked = 0, Checked = 1 and Indeterminate = 2. A
-        ' SaveHostSearchChange of 1 sends the On script; 0 or 2 sends the Off script.
+        ' newHostSearchState of 1 sends the On script; 0 or 2 sends the Off script.
         If (selClock.HostSearchEnabled <> chkboxHostSearch.CheckState) Then
-            SaveHostSearchChange = chkboxHostSearch.CheckState
-            SaveHostName = True
+            newHostSearchState = chkboxHostSearch.CheckState
+            hostSearchChanged = True
         End If
 
         If errmsg = "" Then
@@ -355,18 +355,18 @@ Partial Public Class MainForm
                 If General.SetupDownload(selClock, General.enrollmentUpdateType.vFilesOnly) = 0 Then
                     If selClock.CommType = "E" Then
                         If chkboxUpdateHostName.Checked Then
-                            ' A host name change sets saveInternal, so the clock is reset after
+                            ' A host name change sets resetNeeded, so the clock is reset after
                             ' the other changes.
                             General.setgetHostIP_ByComputerName(selClock, True, False, False)
-                            saveInternal = True
+                            resetNeeded = True
                         End If
                         ' The clock leaves the pending host list whether or not the host name box
                         ' was checked.
                         listClockHostUpdate.Remove(selClock.ClockName)
                     End If
 
-                    If SaveHostName And General.LastError = 0 Then
-                        If SaveHostSearchChange = 1 Then
+                    If hostSearchChanged And General.LastError = 0 Then
+                        If newHostSearchState = 1 Then
                             If selClock.CommType = "E" Then
                                 ' Ethernet clocks take scripts by ClockID. Serial clocks take them
                                 ' through PutSerialStatusScript.
@@ -374,7 +374,7 @@ Partial Public Class MainForm
                                     MessageBox.Show(General.LastErrorMessage, "Error", MessageBoxButtons.OK)
                                 End If
                             Else
-                                If General.PutSerialStatusScript(selClock, "SetNetCatOn.script", 240) < 0 Then
+                                If General.PutSerialStatusScript(selClock, "SetNetCatOn.script", defaultSerialScriptDelay) < 0 Then
                                     MessageBox.Show(General.LastErrorMessage, "Error", MessageBoxButtons.OK)
                                 End If
                             End If
@@ -384,7 +384,7 @@ Partial Public Class MainForm
                                     MessageBox.Show(General.LastErrorMessage, "Error", MessageBoxButtons.OK)
                                 End If
                             Else
-                                If General.PutSerialStatusScript(selClock, "SetNetCatOff.script", 240) < 0 Then
+                                If General.PutSerialStatusScript(selClock, "SetNetCatOff.script", defaultSerialScriptDelay) < 0 Then
                                     MessageBox.Show(General.LastErrorMessage, "Error", MessageBoxButtons.OK)
                                 End If
                             End If
@@ -393,35 +393,35 @@ Partial Public Class MainForm
                         ' record keeps the old value on failure and the next update sends the
                         ' change again.
                         If General.LastError = 0 Then
-                            selClock.HostSearchEnabled = SaveHostSearchChange
+                            selClock.HostSearchEnabled = newHostSearchState
                             General.UpdateClockDBRecord(selClock)
-                            saveInternal = True
+                            resetNeeded = True
                         End If
                     End If
                     ' One Reset is sent after all changes, and only when something needing a
                     ' restart succeeded.
-                    If saveInternal And General.LastError = 0 Then
+                    If resetNeeded And General.LastError = 0 Then
                         If selClock.CommType = "E" Then
                             If General.SendScript(selClock.ClockID, "Reset.script") < 0 Then
                                 MessageBox.Show(General.LastErrorMessage, "Error", MessageBoxButtons.OK)
                             End If
                         Else
-                            If General.PutSerialStatusScript(selClock, "Reset.script", 240) < 0 Then
+                            If General.PutSerialStatusScript(selClock, "Reset.script", defaultSerialScriptDelay) < 0 Then
                                 MessageBox.Show(General.LastErrorMessage, "Error", MessageBoxButtons.OK)
                             End If
                         End If
                     End If
                     If General.LastError = 0 Then
-                        If Not saveInternal Then
+                        If Not resetNeeded Then
                             MessageBox.Show("Update successfully posted to clock " & selClock.ClockName, "TCM Clock Update")
-                            General.debugWTL(1, "Update successfully posted to clock.")
+                            General.debugWTL(DebugLevels.Critical, "Update successfully posted to clock.")
                         Else
                             MessageBox.Show("Update successfully posted to clock " & selClock.ClockName & vbCrLf & "Clock is restarting.", "TCM Clock Update")
-                            General.debugWTL(1, "Update successfully posted to clock.")
+                            General.debugWTL(DebugLevels.Critical, "Update successfully posted to clock.")
                         End If
                     Else
                         MessageBox.Show("Error sending update to clock " & selClock.ClockName, "Error")
-                        General.debugWTL(1, "Error sending update to clock.")
+                        General.debugWTL(DebugLevels.Critical, "Error sending update to clock.")
                     End If
                 Else
                     ' With no error text, a generic message is shown with the clock name as the
@@ -432,15 +432,15 @@ Partial Public Class MainForm
                     Else
                         MessageBox.Show("Clock Update failed." & vbCrLf & General.LastErrorMessage)
                     End If
-                    General.debugWTL(1, "Clock Update failed. Check connections and verify clock online, then retry update.")
+                    General.debugWTL(DebugLevels.Critical, "Clock Update failed. Check connections and verify clock online, then retry update.")
                 End If
             Else
                 MessageBox.Show("Update failed on a database error.")
-                General.debugWTL(1, "Update failed on a database error.")
+                General.debugWTL(DebugLevels.Critical, "Update failed on a database error.")
             End If
         Else
             MessageBox.Show(errmsg)
-            General.debugWTL(3, errmsg)
+            General.debugWTL(DebugLevels.Info, errmsg)
         End If
         Cursor = Cursors.Default
 
@@ -456,17 +456,17 @@ SaveBadClockRec:
     ''' </summary>
     Private Sub pnlLastPunch_VisibleChanged(sender As Object, e As EventArgs) Handles pnlLastPunch.VisibleChanged
         If pnlLastPunch.Visible Then
-            Dim newchecked As Boolean
-            newchecked = selClock.LastPunch = 0
-            If newchecked Then
+            Dim isDisabled As Boolean
+            isDisabled = selClock.LastPunch = LASTPUNCHDISABLE
+            If isDisabled Then
                 rdoLastPunchDisable.Checked = True
                 rdoLastPunchEnable.Checked = False
             Else
                 rdoLastPunchDisable.Checked = False
                 rdoLastPunchEnable.Checked = True
             End If
-            newchecked = selClock.PinEntry = 0
-            If newchecked Then
+            isDisabled = selClock.PinEntry = 0
+            If isDisabled Then
                 rdoEnablePinEntry.Checked = False
                 rdoDisablePinEntry.Checked = True
             Else
@@ -642,14 +642,14 @@ SaveBadClockRec:
     ''' until Update is pressed. DateFormat 0 is US and 1 is European.
     ''' </summary>
     Private Sub rdoUSFormat_Click(sender As Object, e As EventArgs) Handles rdoUSFormat.Click
-        selClock.DateFormat = 0
+        selClock.DateFormat = DATEFORMATUS
         If General.UpdateClockDBRecord(selClock) = -1 Then
             MessageBox.Show("Clock Database Update Failed.")
         End If
     End Sub
 
     Private Sub rdoEuropeanFormat_Click(sender As Object, e As EventArgs) Handles rdoEuropeanFormat.Click
-        selClock.DateFormat = 1
+        selClock.DateFormat = DATEFORMATEU
 
         If General.UpdateClockDBRecord(selClock) = -1 Then
             MessageBox.Show("Clock Database Update Failed.")
@@ -660,7 +660,7 @@ SaveBadClockRec:
     ''' TimeFormat 0 is 12-hour and 1 is 24-hour.
     ''' </summary>
     Private Sub rdoTimeFormat12_Click(sender As Object, e As EventArgs) Handles rdoTimeFormat12.Click
-        selClock.TimeFormat = 0
+        selClock.TimeFormat = TIMEFORMAT12
 
         If General.UpdateClockDBRecord(selClock) = -1 Then
             MessageBox.Show("Clock Database Update Failed.")
@@ -668,7 +668,7 @@ SaveBadClockRec:
     End Sub
 
     Private Sub rdoTimeFormat24_Click(sender As Object, e As EventArgs) Handles rdoTimeFormat24.Click
-        selClock.TimeFormat = 1
+        selClock.TimeFormat = TIMEFORMAT24
         '24Hr
 
         If General.UpdateClockDBRecord(selClock) = -1 Then
@@ -679,7 +679,7 @@ SaveBadClockRec:
 
     Private Sub rdoLunchKeyDisable_Click(sender As Object, e As EventArgs) Handles rdoLunchKeyDisable.Click
 
-        selClock.LunchKey = 0
+        selClock.LunchKey = LUNCHKEYDISABLE
         If General.UpdateClockDBRecord(selClock) = -1 Then
             MessageBox.Show("Clock Database Update Failed.")
         End If
@@ -688,7 +688,7 @@ SaveBadClockRec:
 
     Private Sub rdoLunchKeyEnable_Click(sender As Object, e As EventArgs) Handles rdoLunchKeyEnable.Click
 
-        selClock.LunchKey = 1
+        selClock.LunchKey = LUNCHKEYENABLE
 
         If General.UpdateClockDBRecord(selClock) = -1 Then
             MessageBox.Show("Clock Database Update Failed.")
@@ -697,14 +697,14 @@ SaveBadClockRec:
     End Sub
 
     Private Sub rdoLastPunchDisable_Click(sender As Object, e As EventArgs) Handles rdoLastPunchDisable.Click
-        selClock.LastPunch = 0
+        selClock.LastPunch = LASTPUNCHDISABLE
         If General.UpdateClockDBRecord(selClock) = -1 Then
             MessageBox.Show("Clock Database Update Failed.")
         End If
     End Sub
 
     Private Sub rdoLastPunchEnable_Click(sender As Object, e As EventArgs) Handles rdoLastPunchEnable.Click
-        selClock.LastPunch = 1
+        selClock.LastPunch = LASTPUNCHENABLE
         If General.UpdateClockDBRecord(selClock) = -1 Then
             MessageBox.Show("Clock Database Update Failed.")
         End If
@@ -735,7 +735,7 @@ SaveBadClockRec:
         lblTransferFieldLen.Visible = True
 
         If General.UpdateClockDBRecord(selClock) = -1 Then
-            General.debugWTL(1, "DB Update Fail transfer job.")
+            General.debugWTL(DebugLevels.Critical, "DB Update Fail transfer job.")
             MessageBox.Show("Clock Database Update Failed.")
         End If
     End Sub
@@ -759,7 +759,7 @@ SaveBadClockRec:
 
         If General.UpdateClockDBRecord(selClock) = -1 Then
 
-            General.debugWTL(1, "DB Update Fail transfer dept.")
+            General.debugWTL(DebugLevels.Critical, "DB Update Fail transfer dept.")
             MessageBox.Show("Clock Database Update Failed.")
         End If
     End Sub
@@ -788,7 +788,7 @@ SaveBadClockRec:
         End If
 
         If General.UpdateClockDBRecord(selClock) = -1 Then
-            General.debugWTL(1, "DB Update Fail transfer both.")
+            General.debugWTL(DebugLevels.Critical, "DB Update Fail transfer both.")
             MessageBox.Show("Clock Database Update Failed.")
         End If
     End Sub

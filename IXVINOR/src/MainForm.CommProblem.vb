@@ -25,9 +25,7 @@ Partial Public Class MainForm
         Try
             ' The menu text is read through the sender's ToString result, not through a typed
             ' property.
-            Dim tmpString As String = sender.ToString
-
-            Dim tmpStringArray As String() = Split(tmpString, ":")
+            Dim tmpStringArray As String() = Split(sender.ToString, ":")
 
             ' Only the part between the first and second colon is kept, minus its first character
             ' (the space after the colon). For example, "Clock: Lobby" gives "Lobby". Text with no
@@ -47,7 +45,7 @@ Partial Public Class MainForm
         Catch ex As Exception
             ' Any failure, including badly formed menu text, is only logged, so the pick does
             ' nothing further.
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
         End Try
     End Sub
 

@@ -27,7 +27,7 @@ Partial Public Class MainForm
         If ClockDBList.Count <> 0 Then
             cboASWorkClockName.Items.Clear()
             For index = 0 To ClockDBList.Count - 1
-                cboASWorkClockName.Items.Add(CType(ClockDBName(index), String))
+                cboASWorkClockName.Items.Add(ClockDBName(index))
             Next
         End If
 
@@ -60,7 +60,7 @@ ErrorHandler:
         If ClockDBList.Count <> 0 Then
             cboASWorkClockName.Items.Clear()
             For index = 0 To ClockDBList.Count - 1
-                cboASWorkClockName.Items.Add(CType(ClockDBName(index), String))
+                cboASWorkClockName.Items.Add(ClockDBName(index))
             Next
         End If
         Call pnlSubMenu_VisibleChanged(mySender, myEvent)
@@ -89,7 +89,7 @@ ErrorHandler:
             If ClockDBList.Count <> 0 Then
                 cboASWorkClockName.Items.Clear()
                 For index = 0 To ClockDBList.Count - 1
-                    cboASWorkClockName.Items.Add(CType(ClockDBName(index), String))
+                    cboASWorkClockName.Items.Add(ClockDBName(index))
                 Next
             End If
             Call pnlSubMenu_VisibleChanged(mySender, myEvent)
@@ -97,7 +97,7 @@ ErrorHandler:
             pnlSubMenu.Visible = True
         Catch Ex As Exception
             MessageBox.Show("Fatal Error - Proximity update setup.")
-            debugWTL(1, Ex.ToString)
+            debugWTL(DebugLevels.Critical, Ex.ToString)
         End Try
 
     End Sub
@@ -140,24 +140,22 @@ ErrorHandler:
         pnlSubMenu.Visible = True
 
     End Sub
-    Private Sub PopulateClockListComboBox(ByVal o As ComboBox, ByRef itemList As List(Of String))
+    Private Sub PopulateClockListComboBox(ByVal comboBox As ComboBox, ByRef itemList As List(Of String))
         Dim index As Int32
-        o.Text = ""
+        comboBox.Text = ""
         ' With an empty list the existing items are not cleared. The box keeps its previous
         ' entries while its text is blanked.
         If itemList.Count <> 0 Then
-            o.Items.Clear()
+            comboBox.Items.Clear()
             For index = 0 To itemList.Count - 1
-                o.Items.Add(CType(itemList.Item(index), String))
+                comboBox.Items.Add(itemList.Item(index))
             Next
         End If
     End Sub
 
 
     Private Sub doManageEnrollments()
-        Dim FPUpdGrid As New ArrayList
-        Dim result As Int32
-        Dim result2 As Boolean
+        Dim pendingBadgeIDs As New ArrayList
         Try
             submenuActive = 1
             doWriteMenus()
@@ -187,27 +185,24 @@ ErrorHandler:
             ManageEnrollments.inManageEnrollments = True
             ' The update button is enabled only when FPUpdatesNeeded returns True. Otherwise it
             ' stays visible but disabled.
-            result2 = ManageEnrollments.FPUpdatesNeeded(FPUpdGrid, False)
-            If result2 Then btnUpdateTCEnrollments.Enabled = True
+            If ManageEnrollments.FPUpdatesNeeded(pendingBadgeIDs, False) Then btnUpdateTCEnrollments.Enabled = True
 
             ' Any non-zero result is treated as failure. The missing-database and empty-database
             ' cases return 0 and show no message.
-            result = displayEnrollmentData()
-            If result <> 0 Then
+            If displayEnrollmentData() <> 0 Then
                 MessageBox.Show("ERROR: displayEnrollmentData failed")
             End If
 
         Catch Ex As Exception
-            debugWTL(1, Ex.ToString)
+            debugWTL(DebugLevels.Critical, Ex.ToString)
             MessageBox.Show(Ex.ToString, "doManageEnrollments")
         End Try
     End Sub
     Function displayEnrollmentData() As Int32
-        Dim clr As System.Drawing.Color, clrCode As String
         Dim lineID As Int32
         Try
 
-            Dim dblen As System.IO.FileInfo
+            Dim dbFileInfo As System.IO.FileInfo
             Dim myReader As System.Data.SQLite.SQLiteDataReader
             Dim myErrCode As System.Data.SQLite.SQLiteErrorCode
             Dim dataCount As Int32
@@ -220,8 +215,8 @@ ErrorHandler:
                 If calledFromCollectingPunches Then logEnrollMessage(vbTab & "...called from SendPRIRORIO during collect/send punches")
                 Return 0
             Else
-                dblen = My.Computer.FileSystem.GetFileInfo(enrollmentDBPath)
-                If dblen.Length = 0 Then
+                dbFileInfo = My.Computer.FileSystem.GetFileInfo(enrollmentDBPath)
+                If dbFileInfo.Length = 0 Then
                     logEnrollMessage("Enrollment DB is empty")
                     Return 0
                 End If
@@ -253,16 +248,16 @@ ErrorHandler:
                         cell.Value = myReader("BadgeID").ToString
                         row.Cells.Add(cell)
                         cell = New DataGridViewCheckBoxCell
-                        Dim enrollStatus As String = myReader("AllowPINEntry").ToString
+                        Dim allowPinText As String = myReader("AllowPINEntry").ToString
                         ' The cell is ticked only when the column text equals [checked].ToString.
                         ' Under Option Compare Text that match ignores case, and any other value,
                         ' including an empty one, shows unticked.
-                        cell.Value = (enrollStatus = [checked].ToString)
+                        cell.Value = (allowPinText = [checked].ToString)
                         row.Cells.Add(cell)
 
                         cell = New DataGridViewCheckBoxCell
-                        Dim demoStatus As String = myReader("DeleteBadge").ToString
-                        cell.Value = (demoStatus = [checked].ToString)
+                        Dim deleteBadgeText As String = myReader("DeleteBadge").ToString
+                        cell.Value = (deleteBadgeText = [checked].ToString)
                         row.Cells.Add(cell)
 
                         ' Odd lineID values get the light green back colour, so the 2nd, 4th,
@@ -276,10 +271,7 @@ ErrorHandler:
                 End Using
             End Using
 
-            clrCode = "#d5e2a4"
-            clr = CType(clrConverter.ConvertFromString(clrCode), System.Drawing.Color)
-
-            Dim pUpper As Pen = New Pen(clr)
+            Dim pUpper As Pen = New Pen(CType(clrConverter.ConvertFromString("#d5e2a4"), System.Drawing.Color))
             pUpper.Width = 3
             ' The line is drawn straight onto the panel surface, so the next repaint of pnlSubMenu
             ' erases it. It is 3 pixels wide, with its centre 3 pixels in from the right edge.
@@ -356,7 +348,7 @@ ErrorHandler:
         Dim checkGap As Integer = 34
 
         If General.flgInTC = False Then
-            submenuClick(6)
+            submenuClick(CONFIGAES_ITEM)
             submenuSelected(0) = 0
             submenuActive = 1
             doWriteMenus()
@@ -418,7 +410,7 @@ ErrorHandler:
 
     End Sub
     Private Sub comCheckBox_Click(ByVal sender As Object, ByVal e As EventArgs)
-        Dim cb1 As CheckBox, lineNum As Integer, comPortName As String
+        Dim cb1 As CheckBox, readResult As Integer, comPortName As String
         Dim settings() As String
         Try
             cb1 = CType(sender, CheckBox)
@@ -426,14 +418,14 @@ ErrorHandler:
             ' nothing in this handler.
             If cb1.Checked = True Then
                 comPortName = cb1.Name
-                lineNum = getComReg(comPortName)
+                readResult = getComReg(comPortName)
 
                 frmCommPortSettings.lblComPort.Text = cb1.Name
 
                 ' The settings form is loaded from comConfig only when getComReg returns 0.
                 ' Otherwise the form opens showing whatever it last held, with only the port label
                 ' updated.
-                If lineNum = 0 Then 'comPort has settings
+                If readResult = 0 Then 'comPort has settings
                     ' Auto-answer is only ever forced to No here. A value other than strFalse
                     ' leaves the auto-answer radios unchanged.
                     If comConfig.autoans = strFalse Then frmCommPortSettings.rdoAutoAnsNo.Checked = True
@@ -492,7 +484,7 @@ ErrorHandler:
                 frmCommPortSettings.Focus()
             End If
         Catch Ex As Exception
-            debugWTL(1, Ex.ToString)
+            debugWTL(DebugLevels.Critical, Ex.ToString)
         End Try
     End Sub
 

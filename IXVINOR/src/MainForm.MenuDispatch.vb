@@ -19,17 +19,17 @@ Partial Public Class MainForm
     ''' </summary>
     Private Sub btnCollectSend_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCollectSend.Click
         Dim selectClocks As New frmSelectClocks
-        Dim comCheck As CheckBox
+        Dim clockCheck As CheckBox
 
         GetClockDBList()
         For Each clockName As String In ClockDBName
-            comCheck = New CheckBox
-            comCheck.Name = clockName
-            comCheck.Text = clockName
-            comCheck.AutoSize = True
-            comCheck.Location = New Point(10, 10 + 25 * selectClocks.pnlClockList.Controls.Count)
-            AddHandler comCheck.Click, AddressOf selectClocks.comCheckBox_click
-            selectClocks.pnlClockList.Controls.Add(comCheck)
+            clockCheck = New CheckBox
+            clockCheck.Name = clockName
+            clockCheck.Text = clockName
+            clockCheck.AutoSize = True
+            clockCheck.Location = New Point(10, 10 + 25 * selectClocks.pnlClockList.Controls.Count)
+            AddHandler clockCheck.Click, AddressOf selectClocks.clockCheckBox_Click
+            selectClocks.pnlClockList.Controls.Add(clockCheck)
         Next
         selectClocks.ShowDialog(Me)
     End Sub
@@ -42,10 +42,10 @@ Partial Public Class MainForm
     Public Sub finishPRIRORIOSend()
         Try
             Dim retValSend As Integer = 0
-            Dim noPunches As Boolean = False
+            Dim punchesSent As Boolean = False
             Me.Cursor = Cursors.WaitCursor
 
-            retValSend = SendADP(noPunches)
+            retValSend = SendADP(punchesSent)
 
             Me.Cursor = Cursors.Arrow
             If retValSend = 0 Then
@@ -53,7 +53,7 @@ Partial Public Class MainForm
                 SetCommErrorFlag(False) 'Reset last send error, if any
                 ' The flag filled by SendADP picks between the confirmation-number message
                 ' and the no-punches message.
-                If noPunches Then
+                If punchesSent Then
                     MessageBox.Show("Punch transmit successful. Confirmation number = " & myConf)
                 Else
                     MessageBox.Show("Collection complete. No punches found.")
@@ -63,7 +63,7 @@ Partial Public Class MainForm
                 MessageBox.Show("Error with Clock Communications or Punch Transmit; check log.")
             End If
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
         End Try
     End Sub
 
@@ -76,9 +76,8 @@ Partial Public Class MainForm
                 ' No exits before any state is reset, so inManageEnrollments stays True and the
                 ' user stays on the screen.
                 If btnUpdateTCEnrollments.Enabled Then
-                    Dim retVal = MessageBox.Show("Navigating away from Manage Enrollments will cause all changes to be lost. Continue anyway?", _
-                                                 "Warning", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2)
-                    If retVal = DialogResult.No Then
+                    If MessageBox.Show("Navigating away from Manage Enrollments will cause all changes to be lost. Continue anyway?", _
+                                       "Warning", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) = DialogResult.No Then
                         Exit Sub
                     End If
                 End If
@@ -240,78 +239,78 @@ Partial Public Class MainForm
                     submenuSelected(5) = 0
                 Case "Update Firmware"
                     clearSubMenuHighlight()
-                    submenuSelected(0) = 0
-                    submenuClick(0)
+                    submenuSelected(UPDATEFIRMWARE_ITEM) = 0
+                    submenuClick(UPDATEFIRMWARE_ITEM)
                     doFirmware()
-                    submenuClicked(0) = 0
+                    submenuClicked(UPDATEFIRMWARE_ITEM) = 0
                 Case "Timeclock Status"
                     clearSubMenuHighlight()
-                    submenuClick(1)
+                    submenuClick(TIMECLOCKSTATUS_ITEM)
                     submenuSelected(0) = 0
                     doTimeclockStatus()
-                    submenuClicked(1) = 0
+                    submenuClicked(TIMECLOCKSTATUS_ITEM) = 0
                 Case "Proximity Card File"
                     clearSubMenuHighlight()
-                    submenuClick(2)
+                    submenuClick(PROXIMITYFILE_ITEM)
                     submenuSelected(0) = 0
                     doProximityCard()
-                    submenuClicked(2) = 0
+                    submenuClicked(PROXIMITYFILE_ITEM) = 0
                 Case "Configure Enrollment"
                     clearSubMenuHighlight()
-                    submenuClick(3)
+                    submenuClick(ENROLL_ITEM)
                     submenuSelected(0) = 0
                     doConfigureEnrollment()
-                    submenuClicked(3) = 0
+                    submenuClicked(ENROLL_ITEM) = 0
                 Case "Manage Enrollments"
                     clearSubMenuHighlight()
-                    submenuClick(4)
+                    submenuClick(MANAGE_ENROLL_ITEM)
                     submenuSelected(0) = 0
                     doManageEnrollments()
-                    submenuClicked(4) = 0
-                    submenuSelected(4) = 0
+                    submenuClicked(MANAGE_ENROLL_ITEM) = 0
+                    submenuSelected(MANAGE_ENROLL_ITEM) = 0
                 Case "Configure AEE"
                     clearSubMenuHighlight()
-                    submenuClick(5)
+                    submenuClick(CONFIGAEE_ITEM)
                     submenuSelected(0) = 0
                     doConfigureAEE()
-                    submenuClicked(5) = 0
-                    submenuSelected(5) = 0
+                    submenuClicked(CONFIGAEE_ITEM) = 0
+                    submenuSelected(CONFIGAEE_ITEM) = 0
                 Case "Configure AES"
                     clearSubMenuHighlight()
-                    submenuClick(6)
+                    submenuClick(CONFIGAES_ITEM)
                     submenuSelected(0) = 0
                     doConfigureAES()
-                    submenuClicked(6) = 0
-                    submenuSelected(6) = 0
+                    submenuClicked(CONFIGAES_ITEM) = 0
+                    submenuSelected(CONFIGAES_ITEM) = 0
                 Case "Configure PRIRORIO Host"
                     clearSubMenuHighlight()
-                    submenuClick(7)
+                    submenuClick(CONFIGADPHOST_ITEM)
                     submenuSelected(0) = 0
                     doConfigurePRIRORIOHost()
-                    submenuClicked(7) = 0
-                    submenuSelected(7) = 0
+                    submenuClicked(CONFIGADPHOST_ITEM) = 0
+                    submenuSelected(CONFIGADPHOST_ITEM) = 0
 
                 Case "Backup Settings"
                     clearSubMenuHighlight()
-                    submenuClick(8)
+                    submenuClick(BACKUPSETTINGS_ITEM)
                     ' Backup and Restore share one panel, so entering either clears the clicked
                     ' mark of the other.
-                    submenuClicked(9) = 0
+                    submenuClicked(RESTORESETTINGS_ITEM) = 0
                     submenuSelected(0) = 0
 
                     doBackupSettings()
-                    submenuSelected(8) = 0
+                    submenuSelected(BACKUPSETTINGS_ITEM) = 0
                 Case "Restore Settings"
                     clearSubMenuHighlight()
-                    submenuClick(9)
-                    submenuClicked(8) = 0
+                    submenuClick(RESTORESETTINGS_ITEM)
+                    submenuClicked(BACKUPSETTINGS_ITEM) = 0
                     submenuSelected(0) = 0
                     ' A nonzero result (cancel, missing options file or exception) redraws
                     ' Advanced Settings so the half-prepared restore panel is not left showing.
                     If doRestoreSettings() <> 0 Then
                         doAdvancedSettings()
                     End If
-                    submenuSelected(9) = 0
+                    submenuSelected(RESTORESETTINGS_ITEM) = 0
 
                 Case "View Timeclocks"
                     lblAdvancedSettings.Text = "Cloud Upgrade"
@@ -337,7 +336,7 @@ Partial Public Class MainForm
                     doErrorSelect()
             End Select
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
         End Try
     End Sub
 
@@ -384,8 +383,7 @@ Partial Public Class MainForm
         End If
         clockSelectedIndex = 0
         clockSelectedText = ""
-        Dim maxIdx As Integer = mainMenu.Length - 1
-        doWriteMainMenu(0, maxIdx)
+        doWriteMainMenu(0, mainMenu.Length - 1)
         AllPanelsInvisible()
 
         ' pnlSubMenu is shared with Advanced Settings. It is moved under this screen and emptied
@@ -614,9 +612,7 @@ Partial Public Class MainForm
             fbdRestoreFolder.Description = "Select the directory with the restore data."
             fbdRestoreFolder.RootFolder = Environment.SpecialFolder.MyComputer
 
-            Dim dialogResult As DialogResult = fbdRestoreFolder.ShowDialog
-
-            If dialogResult = DialogResult.OK Then
+            If fbdRestoreFolder.ShowDialog = DialogResult.OK Then
                 ' -1 on cancel lets doMenuItem fall back to the Advanced Settings screen.
                 bkupDir = fbdRestoreFolder.SelectedPath
             Else
@@ -651,15 +647,15 @@ Partial Public Class MainForm
             ' This is a substring test with String.IndexOf. It is culture-sensitive and
             ' case-sensitive; Option Compare Text does not apply. An option name contained in
             ' another name would also match.
-            If retInf.IndexOf(backupRestoreOptions(0)) = -1 Then
+            If retInf.IndexOf(backupRestoreOptions(TC_BKUP)) = -1 Then
                 cboTimeclockSetup.Checked = False
                 cboTimeclockSetup.Enabled = False
             End If
-            If retInf.IndexOf(backupRestoreOptions(1)) = -1 Then
+            If retInf.IndexOf(backupRestoreOptions(COLL_SCHED_BKUP)) = -1 Then
                 cboCollectionSchedule.Checked = False
                 cboCollectionSchedule.Enabled = False
             End If
-            If retInf.IndexOf(backupRestoreOptions(2)) = -1 Then
+            If retInf.IndexOf(backupRestoreOptions(PRIRORIO_HOST_CFG_BKUP)) = -1 Then
                 cboPRIRORIOHostConfig.Checked = False
                 cboPRIRORIOHostConfig.Enabled = False
             End If
@@ -701,8 +697,7 @@ Partial Public Class MainForm
             clockSelectedText = ""
             ' This redraws every main menu entry, from index 0 to the last one. An empty mainMenu
             ' gives -1.
-            Dim maxIdx As Integer = mainMenu.Length - 1
-            doWriteMainMenu(0, maxIdx)
+            doWriteMainMenu(0, mainMenu.Length - 1)
             AllPanelsInvisible()
 
             ' This takes the shared submenu panel back from Timeclock Setup and empties it before

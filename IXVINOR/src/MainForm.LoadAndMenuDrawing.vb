@@ -342,7 +342,7 @@ Partial Public Class MainForm
             Next
             Return info.Result
         Catch ex As Exception
-            debugWTL(1, "AddVirtualClock: " & ex.ToString)
+            debugWTL(DebugLevels.Critical, "AddVirtualClock: " & ex.ToString)
             info.Result = -1
             Return -1
         End Try
@@ -406,7 +406,7 @@ Partial Public Class MainForm
                         wtrig.DaysOfWeek = DaysOfTheWeek.Monday Or DaysOfTheWeek.Tuesday Or DaysOfTheWeek.Wednesday Or DaysOfTheWeek.Thursday Or DaysOfTheWeek.Friday
                     Else
                         wtrig.WeeksInterval = If(sched.WeekInterval = 0, 1, sched.WeekInterval)
-                        Dim dow As Integer = sched.DowSu * 1 + sched.DowM * 2 + sched.DowT * 4 + sched.DowW * 8 + sched.DowTh * 16 + sched.DowF * 32 + sched.DowSa * 64
+                        Dim dow As Integer = sched.DowSu * DaysOfTheWeek.Sunday + sched.DowM * DaysOfTheWeek.Monday + sched.DowT * DaysOfTheWeek.Tuesday + sched.DowW * DaysOfTheWeek.Wednesday + sched.DowTh * DaysOfTheWeek.Thursday + sched.DowF * DaysOfTheWeek.Friday + sched.DowSa * DaysOfTheWeek.Saturday
                         If dow <> 0 Then wtrig.DaysOfWeek = dow
                     End If
                 End If
@@ -416,17 +416,17 @@ Partial Public Class MainForm
                 task.Principal.UserId = "NT Authority\System"
 
                 If TS.GetTask(schName) IsNot Nothing Then TS.RootFolder.DeleteTask(schName, False)
-                TS.RootFolder.RegisterTaskDefinition(schName, task, 2, "", "", TaskLogonType.ServiceAccount, "")
+                TS.RootFolder.RegisterTaskDefinition(schName, task, TaskCreation.Create, "", "", TaskLogonType.ServiceAccount, "")
 
                 Dim existing As New Schedule
                 existing.ScheduleName = schName
                 If GetScheduleDBRecordByName(existing, connString) <> 0 Then AddNewScheduleDBRecord(sched)
                 restored += 1
             Next
-            debugWTL(1, "restoreSchedules: " & restored & " schedule(s) restored from " & dbPath)
+            debugWTL(DebugLevels.Critical, "restoreSchedules: " & restored & " schedule(s) restored from " & dbPath)
             Return restored
         Catch ex As Exception
-            debugWTL(1, "restoreSchedules: " & ex.ToString)
+            debugWTL(DebugLevels.Critical, "restoreSchedules: " & ex.ToString)
             Return -1
         End Try
     End Function

@@ -17,12 +17,12 @@ using System.Data.SQLite;
 
 namespace GALVEFEN.AEEngine
 {
-    // this class handles the sqllite clock database for the calteto engine.
+    // this class handles the SQLite clock database for the calteto engine.
     internal class AESQLiteClockDB: IDisposable 
     {
 
         private bool m_bDisposed = false;
-        protected SQLiteConnection m_SQLconnect = null; // Interface we use to open up a sqllite database   
+        protected SQLiteConnection m_SQLconnect = null; // Interface we use to open up a SQLite database   
 
         ~AESQLiteClockDB()
         {
@@ -228,11 +228,11 @@ namespace GALVEFEN.AEEngine
                                     // populate it 
                                     clock.ClockName = reader.GetString(AESQLiteClockDB.DBClockColumMap["Name"]);
                                     string sGUID = reader.GetString(AESQLiteClockDB.DBClockColumMap["ClockID"]);
-                                    Guid clientID;
+                                    Guid clockID;
                                     // An unparseable ClockID leaves the clock's own default
                                     // ClockID in place instead of failing the row.
-                                    if (!String.IsNullOrEmpty(sGUID) && Guid.TryParse(sGUID, out clientID))
-                                        clock.ClockID = (Guid)clientID;
+                                    if (!String.IsNullOrEmpty(sGUID) && Guid.TryParse(sGUID, out clockID))
+                                        clock.ClockID = clockID;
                                     clock.SerialNumber = reader.GetString(AESQLiteClockDB.DBClockColumMap["SerialNumber"]);
                                     clock.TerminalAddress = reader.GetInt32(AESQLiteClockDB.DBClockColumMap["TerminalAddr"]);
                                     clock.TerminalAppID = reader.GetInt32(AESQLiteClockDB.DBClockColumMap["TerminalAppID"]);
@@ -470,13 +470,13 @@ namespace GALVEFEN.AEEngine
 
                 using (SQLiteCommand cmd = m_SQLconnect.CreateCommand())
                 {
-                    StringBuilder insCmdStr = new StringBuilder("DELETE FROM Clocks WHERE ");                 
+                    StringBuilder deleteCmdStr = new StringBuilder("DELETE FROM Clocks WHERE ");                 
                      // Guid.ToString gives the same 36-character hyphenated text that UpdateClock
                      // stores, so the comparison matches. When no row matches, ExecuteNonQuery
                      // returns 0 and the method returns false.
-                     insCmdStr.AppendFormat("ClockID = '{0}'", clock.ClockID.ToString());                   
+                     deleteCmdStr.AppendFormat("ClockID = '{0}'", clock.ClockID.ToString());                   
 
-                    cmd.CommandText = insCmdStr.ToString();
+                    cmd.CommandText = deleteCmdStr.ToString();
                     result = cmd.ExecuteNonQuery();
                 }
                 if (result > 0)

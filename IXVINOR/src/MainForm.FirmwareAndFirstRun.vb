@@ -19,7 +19,7 @@ Partial Public Class MainForm
         Try
             MsgBox("Serial port configuration not available", MsgBoxStyle.Exclamation, "TCM")
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
         End Try
     End Sub
 #End Region
@@ -36,7 +36,7 @@ Partial Public Class MainForm
             ' UpdateClockDBRecord returns -1 on failure.
             If UpdateClockDBRecord(selClock) = -1 Then
                 MessageBox.Show("Clock Password Database Update Failed.", selClock.ClockName)
-                debugWTL(1, "Clock Password Database Update Failed.")
+                debugWTL(DebugLevels.Critical, "Clock Password Database Update Failed.")
             End If
         End If
     End Sub
@@ -101,7 +101,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub btnASWorkNext_Click(sender As Object, e As EventArgs) Handles btnASWorkNext.Click
-        Dim firmwarepunch As Boolean = False
+        Dim isFirmwareUpdate As Boolean = False
         Dim objectType As String = Nothing
         Dim fileFilter As String = "Download (*.dld)|*.dld|All Files (*.*)|*.*"
         Dim scriptToRun As String = ""
@@ -113,7 +113,7 @@ Partial Public Class MainForm
         GetClock(cboASWorkClockName.Text, "Name", selClock)
 
         Try
-            If submenuSelected(1) = 1 Then  'Configure Clock
+            If submenuSelected(TIMECLOCKSTATUS_ITEM) = 1 Then  'Configure Clock
                 pnlTimeclockStatus.Parent = pnlASWorkArea
                 pnlTimeclockStatus.Location = New Point(0, 0)
                 pnlTimeclockStatus.Show()
@@ -121,7 +121,7 @@ Partial Public Class MainForm
                 pnlTimeclockStatus.Enabled = True
                 pnlTimeclockStatus.Visible = True
 
-            ElseIf submenuSelected(3) = 1 Then
+            ElseIf submenuSelected(ENROLL_ITEM) = 1 Then
                 pnlConfigureEnrollment.Parent = pnlASWorkArea
                 pnlConfigureEnrollment.Location = New Point(0, 0)
                 pnlConfigureEnrollment.Show()
@@ -146,15 +146,15 @@ Partial Public Class MainForm
                 updateTime = False
                 rdoUpdateClockTime.Checked = False
                 Dim openFirmwareDialogBox As New Microsoft.Win32.OpenFileDialog
-                Dim zipFile As String = ""
+                Dim selectedFile As String = ""
 
                 termType = TerminalTypeFromTerminalInfo(selClock.TerminalInfo)
 
                 ' Index 0 selects a firmware update. Any other selection sends a proximity card
                 ' file. Falcon terminals take .dld firmware; all other terminals take .700
                 ' firmware.
-                If submenuSelected(0) = 1 Then
-                    firmwarepunch = True
+                If submenuSelected(UPDATEFIRMWARE_ITEM) = 1 Then
+                    isFirmwareUpdate = True
                     objectType = "firmware update"
                     If termType = TerminalType.Falcon Then
                         fileFilter = "Falcon firmware (*.dld)|*.dld"
@@ -174,11 +174,11 @@ Partial Public Class MainForm
                 ' Show the file dialog window.
                 openFirmwareDialogBox.ShowDialog()
                 ' Assign the filename from the open file dialog to a string
-                zipFile = openFirmwareDialogBox.FileName
+                selectedFile = openFirmwareDialogBox.FileName
 
                 'If the user cancelled the file dialog exit the routine
-                If String.IsNullOrEmpty(zipFile) Then
-                    If firmwarepunch Then
+                If String.IsNullOrEmpty(selectedFile) Then
+                    If isFirmwareUpdate Then
                         MessageBox.Show("No firmware file selected, cancelling firmware update.")
                     Else
                         MessageBox.Show("No proximity file selected, cancelling proximity card update.")
@@ -207,7 +207,7 @@ Partial Public Class MainForm
                     startAESifNeeded()
                 End If
 
-                If SendDownload(selClock, zipFile.ToString, scriptToRun, objectType) = -1 Then
+                If SendDownload(selClock, selectedFile, scriptToRun, objectType) = -1 Then
                     MessageBox.Show("Download transmission error." & vbCrLf & errMsg)
                 Else
                     MessageBox.Show("Update transmission successful")
@@ -215,8 +215,8 @@ Partial Public Class MainForm
 
                 ' Only a proximity file path is saved to the clock record; firmware file paths are
                 ' not stored.
-                If submenuSelected(0) <> 1 Then
-                    selClock.ProximityCardFile = zipFile.ToString
+                If submenuSelected(UPDATEFIRMWARE_ITEM) <> 1 Then
+                    selClock.ProximityCardFile = selectedFile
                     If UpdateClockDBRecord(selClock) = -1 Then
                         MessageBox.Show("Clock Database Update Failed.")
                     End If
@@ -231,7 +231,7 @@ Partial Public Class MainForm
             End If
 
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
         End Try
 
     End Sub
@@ -280,7 +280,7 @@ Partial Public Class MainForm
     Private Function AutoUpdateClockFirmware(ByRef args As ClockTaskArgs) As Integer
         Dim termType As TerminalType
         Dim clockList As String = "", failedClock As String = ""
-        Dim errFound As Boolean = False, updateNeeded As Boolean = False
+        Dim errFound As Boolean = False, anyClockFailed As Boolean = False
         Dim msg As String
         Dim numFails As Integer = 0
         Dim retCode As Integer = 0
@@ -297,7 +297,7 @@ Partial Public Class MainForm
 
         Dim fwNeeded As UpdateNeededType = UpdateNeededType.DontKnow
         msg = MethodInfo.GetCurrentMethod.ToString
-        debugWTL(1, msg)
+        debugWTL(DebugLevels.Critical, msg)
         Try
             ' The flag is cleared on both the normal path and the exception path.
             UpdatingFirmware = True
@@ -311,9 +311,9 @@ Partial Public Class MainForm
                 fwNeeded = UpdateNeededType.DontKnow
 
                 If curClock.CommType = "E" Then
-                    ' The status message and engine start happen only when checkProcess(0) returns
+                    ' The status message and engine start happen only when checkProcess(AEE) returns
                     ' 0.
-                    If checkProcess(0) = 0 Then
+                    If checkProcess(AEE) = 0 Then
                         args.updateDlg.SetMessage("Starting IxnoNor." + vbCrLf + "Waiting for clocks to connect." + vbCrLf + "Please wait...", 0)
                         'Start socket engine in case not running so clock is able to connect.
                         startAEEifNeeded()
@@ -339,7 +339,7 @@ Partial Public Class MainForm
                     'Skip any clocks that we were not able to check for firmware and skip other updates
                     If (fwNeeded <> UpdateNeededType.Yes And fwNeeded <> UpdateNeededType.No) Then
                         GetLastErrorIfSet(retCode, errDesc)
-                        updateNeeded = True
+                        anyClockFailed = True
                         numFails += 1
                         errMsg += $"Error: {LastErrorMessage} {vbCrLf} "
                         If numFails = 1 Then
@@ -362,7 +362,7 @@ Partial Public Class MainForm
                     dlRetCode = CreateSetupDownload(curClock, firmwareFileName, auxFile, enrollmentUpdateType.vFilesAndFP, True)
                     If dlRetCode = 0 Then
                         sleepStart = Date.Now
-                        debugWTL(1, "Start of 240 second delay before upload of dld file")
+                        debugWTL(DebugLevels.Critical, "Start of 240 second delay before upload of dld file")
                         Console.WriteLine("Delay start")
                         ' Waits 240000 ms (240 seconds) for the clock to reboot before sending the
                         ' setup. The wait is per clock, so five clocks add about 20 minutes to the
@@ -372,7 +372,7 @@ Partial Public Class MainForm
                         ' seconds.
                         delaySeconds = (Date.Now - sleepStart).TotalSeconds
                         Console.Write("Delay End")
-                        debugWTL(1, $"Waited for: {delaySeconds} seconds.")
+                        debugWTL(DebugLevels.Critical, $"Waited for: {delaySeconds} seconds.")
 
                         args.updateDlg.SetMessage("Clock " & curClock.ClockName & " firmware checks complete." + vbCrLf + "Downloading clock setup", 2)
                         args.downloadFile = firmwareFileName
@@ -402,7 +402,7 @@ Partial Public Class MainForm
                     If dlRetCode <> 0 Then
                         GetLastErrorIfSet(retCode, errDesc)
                         errMsg += $"Error: Clock {curClock.ClockName} - {LastErrorMessage} {vbCrLf}"
-                        updateNeeded = True
+                        anyClockFailed = True
                         numFails += 1
                         If numFails = 1 Then
                             failedClock = curClock.ClockName
@@ -421,7 +421,7 @@ Partial Public Class MainForm
 
             ' On return, the AutomaticMode form will handle reporting clocks which
             ' had errors and will update them later
-            If Not updateNeeded Then
+            If Not anyClockFailed Then
                 ClearLastError()
             Else
                 args.errMsg = errMsg
@@ -450,7 +450,7 @@ Partial Public Class MainForm
         Dim updateDlg As New StatusFrm
         Dim hUpdateDlg As IntPtr
 
-        debugWTL(1, msg)
+        debugWTL(DebugLevels.Critical, msg)
         args.updateDlg = updateDlg
         updateDlg.SetTitle(String.Join(" ", "TCM", message))
         ' Reading Handle creates the dialog's window on this thread before the worker starts, so
@@ -474,7 +474,7 @@ Partial Public Class MainForm
         End If
 
         'Logging 
-        debugWTL(1, String.Concat(msg, " RunfirstTimeChecks: Clock firmware update check complete. ", message))
+        debugWTL(DebugLevels.Critical, String.Concat(msg, " RunfirstTimeChecks: Clock firmware update check complete. ", message))
 
         Return args.retCode
 
@@ -566,12 +566,12 @@ Partial Public Class MainForm
                     End If
 
                     ' turn off the checkbox for the serial engine
-                    Dim args As IXVINOR.GalveLor.IxnoNorConfig = GetIxnoNorConfiguration(1)
-                    If args Is Nothing Then
+                    Dim serialConfig As IXVINOR.GalveLor.IxnoNorConfig = GetIxnoNorConfiguration(AES)
+                    If serialConfig Is Nothing Then
                         MessageBox.Show("Error: Unable to retreive Serial engine configuration", "TCM", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Else
-                        args.EngineEnabled = False
-                        If Not SetIxnoNorConfiguration(1, args) Then
+                        serialConfig.EngineEnabled = False
+                        If Not SetIxnoNorConfiguration(AES, serialConfig) Then
                             MessageBox.Show("Error: Unable to update Serial engine settings", "TCM", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         End If
                     End If
@@ -613,7 +613,7 @@ Partial Public Class MainForm
                 If Directory.Exists(archiveRawPunchLoc) And Directory.Exists(rawPunchLoc) Then
                     Dim datfilePaths() As String = System.IO.Directory.GetFiles(rawPunchLoc, "*.dat")
                     If datfilePaths.Length > 0 Then
-                        debugWTL(1, "First time run checks found legacy clock data files.")
+                        debugWTL(DebugLevels.Critical, "First time run checks found legacy clock data files.")
                         For Each filePath As String In datfilePaths
                             Dim filename As String = Path.GetFileName(filePath)
                             Dim tod As Date = Date.Now
@@ -624,7 +624,7 @@ Partial Public Class MainForm
                             ' kept.
                             Dim newName As String = Application.StartupPath & strArchiveRawPunch & "PRIRORIO" & tod.ToString("ddMMMyyHHmmss") & "_" & filename
                             File.Move(filePath, newName)
-                            debugWTL(1, "Moving file " & filePath & " to " & newName)
+                            debugWTL(DebugLevels.Critical, "Moving file " & filePath & " to " & newName)
                         Next
                     End If
                 End If
@@ -660,8 +660,8 @@ Partial Public Class MainForm
     Private Sub CommProbMenuItemOpenTCM_Click(sender As Object, e As EventArgs) Handles CommProbMenuItemOpenTCM.Click
 
         ' make sure TCM is running
-        If checkProcess(2) = 0 Then
-            ' TCM is started only when checkProcess(2) returns 0.
+        If checkProcess(TCM) = 0 Then
+            ' TCM is started only when checkProcess(TCM) returns 0.
             Start(TCM_Executable)
         End If
 

@@ -257,10 +257,10 @@ Partial Public Class MainForm
     ''' </summary>
     Private Sub pnlBasicSetup_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles pnlBasicSetup.VisibleChanged
         If pnlBasicSetup.Visible Then
-            rdoUSFormat.Checked = selClock.DateFormat = 0
-            rdoEuropeanFormat.Checked = selClock.DateFormat <> 0
-            rdoTimeFormat12.Checked = selClock.TimeFormat = 0
-            rdoTimeFormat24.Checked = selClock.TimeFormat <> 0
+            rdoUSFormat.Checked = selClock.DateFormat = DATEFORMATUS
+            rdoEuropeanFormat.Checked = selClock.DateFormat <> DATEFORMATUS
+            rdoTimeFormat12.Checked = selClock.TimeFormat = TIMEFORMAT12
+            rdoTimeFormat24.Checked = selClock.TimeFormat <> TIMEFORMAT12
             If cboTimeZone.Items.Count = 0 And File.Exists(Application.StartupPath & strTimeZoneFile) Then
                 cboTimeZone.Items.AddRange(File.ReadAllLines(Application.StartupPath & strTimeZoneFile).Where(Function(z) z.Trim <> "").ToArray)
             End If
@@ -297,8 +297,8 @@ Partial Public Class MainForm
 
     Private Sub pnlLunchKey_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles pnlLunchKey.VisibleChanged
         If pnlLunchKey.Visible Then
-            rdoLunchKeyEnable.Checked = selClock.LunchKey <> 0
-            rdoLunchKeyDisable.Checked = selClock.LunchKey = 0
+            rdoLunchKeyEnable.Checked = selClock.LunchKey <> LUNCHKEYDISABLE
+            rdoLunchKeyDisable.Checked = selClock.LunchKey = LUNCHKEYDISABLE
         End If
     End Sub
 
@@ -469,7 +469,7 @@ Partial Public Class MainForm
                         clock.CloudResponseMessage = reader.ReadToEnd()
                     End Using
                 End If
-                debugWTL(1, "Cloud registration of clock " & clock.ClockName & ": " & clock.CloudResponseMessage)
+                debugWTL(DebugLevels.Critical, "Cloud registration of clock " & clock.ClockName & ": " & clock.CloudResponseMessage)
             End Try
         End Using
     End Sub

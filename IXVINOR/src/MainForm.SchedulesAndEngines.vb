@@ -17,8 +17,7 @@ Partial Public Class MainForm
             ' Passing the Text property ByRef makes VB write the stripped string back into the
             ' combo box after the call, so this check also removes the listed characters. That
             ' assignment raises TextChanged again, and the second pass finds nothing to strip.
-            Dim badCharCheck As Integer = replaceChars(cboCollScheduleName.Text, "\/:*?<>|\""")
-            If badCharCheck = -1 Then
+            If replaceChars(cboCollScheduleName.Text, "\/:*?<>|\""") = -1 Then
                 MessageBox.Show("Schedule name cannot contain any of the following characters: '\/:*?<>|\""'. Please correct.", "", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         End If
@@ -331,7 +330,7 @@ Partial Public Class MainForm
             schTaskNames = Nothing
 
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
         End Try
 
     End Sub
@@ -388,7 +387,7 @@ Partial Public Class MainForm
             ' appending to this one.
             schTaskNames = Nothing
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
 
         End Try
     End Sub
@@ -490,17 +489,17 @@ Partial Public Class MainForm
 #Region "Enrollment"
     Private Sub btnEnrollmentOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEnrollmentOK.Click
 
-        If rdoEnrollNoFinger.Checked Then selClock.Enrollment = 0
-        If rdoEnrollOneFinger.Checked Then selClock.Enrollment = 1
+        If rdoEnrollNoFinger.Checked Then selClock.Enrollment = NOFINGER
+        If rdoEnrollOneFinger.Checked Then selClock.Enrollment = ONEFINGER
         ' The two-finger option stores 3, not 2. Keep these three values exactly as they are,
         ' because they are saved in the clock record and drive the download.
-        If rdoEnrollTwoFinger.Checked Then selClock.Enrollment = 3
+        If rdoEnrollTwoFinger.Checked Then selClock.Enrollment = TWOFINGER
 
         ' The database is updated before the files are sent. If the download fails, the new
         ' enrollment value stays saved, and the user is asked to retry the update.
         If UpdateClockDBRecord(selClock) = -1 Then
             MessageBox.Show("Clock Enrollment Update Failed on database update.")
-            debugWTL(1, "Clock Enrollment Update Failed on database update.")
+            debugWTL(DebugLevels.Critical, "Clock Enrollment Update Failed on database update.")
 
             Exit Sub
         End If
@@ -510,14 +509,14 @@ Partial Public Class MainForm
         'Set up files to send to clock
         If SetupDownload(selClock, enrollmentUpdateType.vFilesOnly) = 0 Then
             MessageBox.Show("Enrollment Update successfully posted to clock.", selClock.ClockName)
-            debugWTL(1, "Enrollment Update successfully posted to clock.")
+            debugWTL(DebugLevels.Critical, "Enrollment Update successfully posted to clock.")
         Else
             If String.IsNullOrEmpty(LastErrorMessage) Then
                 MessageBox.Show("Enrollment Update failed, check clock and connections, then retry update.", selClock.ClockName)
-                debugWTL(1, "Enrollment Update failed, check clock and connections, then retry update.")
+                debugWTL(DebugLevels.Critical, "Enrollment Update failed, check clock and connections, then retry update.")
             Else
                 MessageBox.Show("Enrollment Update failed" + vbCrLf + LastErrorMessage, selClock.ClockName)
-                debugWTL(1, "Enrollment Update failed, check clock and connections, then retry update.")
+                debugWTL(DebugLevels.Critical, "Enrollment Update failed, check clock and connections, then retry update.")
             End If
         End If
         Me.Cursor = Cursors.Default
@@ -577,12 +576,12 @@ Partial Public Class MainForm
             Else
                 tmpVal = 0
             End If
-            If tmpVal < 0 Then
+            If tmpVal < lowRepunchInterval Then
                 MessageBox.Show("Repunch Interval may not be less than " & lowRepunchInterval.ToString & ".")
                 nudRepunchInterval.Focus()
                 Exit Sub
             End If
-            If tmpVal > 99 Then
+            If tmpVal > hiRepunchInterval Then
                 MessageBox.Show("Repunch Interval may not be greater than " & hiRepunchInterval.ToString & ".")
                 nudRepunchInterval.Focus()
                 Exit Sub
@@ -594,7 +593,7 @@ Partial Public Class MainForm
                 MessageBox.Show("Clock Database Update Failed.")
             End If
         Catch ex As Exception
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
         End Try
     End Sub
 
@@ -620,10 +619,10 @@ Partial Public Class MainForm
                 End If
                 client.Close()
                 ' This runs whether or not the Stop command returned 0.
-                removeScripts(0) ' removes IxnoNor Scipts (Etherenet = 0 vs Serial = 1)
+                removeScripts(AEE) ' removes IxnoNor Scipts (Etherenet = 0 vs Serial = 1)
             Else
                 'start if needed and then start the engine
-                Dim config = GetIxnoNorConfiguration(0)
+                Dim config = GetIxnoNorConfiguration(AEE)
                 If config Is Nothing Then
                     MessageBox.Show("Unable to retrieve the Ethernet engine configuration.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
@@ -632,7 +631,7 @@ Partial Public Class MainForm
                 ' no Start command is sent.
                 If config.EngineEnabled = False Then
                     config.EngineEnabled = True
-                    If SetIxnoNorConfiguration(0, config) = False Then
+                    If SetIxnoNorConfiguration(AEE, config) = False Then
                         MessageBox.Show("Unable to set the Ethernet engine configuration.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
                     End If
@@ -653,7 +652,7 @@ Partial Public Class MainForm
                 ' again.
                 client.Abort()
             End If
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
         End Try
     End Sub
 
@@ -677,9 +676,9 @@ Partial Public Class MainForm
                 End If
                 client.Close()
                 ' This runs whether or not the Stop command returned 0.
-                removeScripts(1) 'removes IxnoNor Scripts (Ethenet = 0 vs Serial = 1)
+                removeScripts(AES) 'removes IxnoNor Scripts (Ethenet = 0 vs Serial = 1)
             Else
-                Dim config = GetIxnoNorConfiguration(1)
+                Dim config = GetIxnoNorConfiguration(AES)
                 If config Is Nothing Then
                     MessageBox.Show("Unable to retrieve the Serial engine configuration.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
@@ -688,7 +687,7 @@ Partial Public Class MainForm
                 ' no Start command is sent.
                 If config.EngineEnabled = False Then
                     config.EngineEnabled = True
-                    If SetIxnoNorConfiguration(1, config) = False Then
+                    If SetIxnoNorConfiguration(AES, config) = False Then
                         MessageBox.Show("Unable to set the Serial engine configuration.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
                     End If
@@ -709,7 +708,7 @@ Partial Public Class MainForm
                 ' again.
                 client.Abort()
             End If
-            debugWTL(1, ex.ToString)
+            debugWTL(DebugLevels.Critical, ex.ToString)
         End Try
     End Sub
 
@@ -721,8 +720,8 @@ Partial Public Class MainForm
         flgInTC = False 'gets a list of all ports and presents Configure Ports screen with bots/fwver
         AllPanelsInvisible()
         doConfigurePorts()
-        submenuClicked(6) = 0
-        submenuSelected(6) = 0
+        submenuClicked(CONFIGAES_ITEM) = 0
+        submenuSelected(CONFIGAES_ITEM) = 0
     End Sub
 
 
@@ -731,7 +730,7 @@ Partial Public Class MainForm
         pnlConfigurePorts.Visible = False
 
         If Not flgInTC Then
-            submenuClick(6)
+            submenuClick(CONFIGAES_ITEM)
             submenuSelected(0) = 0
             doConfigureAES()
         End If
