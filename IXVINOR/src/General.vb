@@ -693,8 +693,8 @@ Partial Public Module General
     ''' other is still read.
     ''' </summary>
     Public Function InitMySettings() As Integer
-        Dim V2EngineDetected As Boolean
-        Dim V1EngineDetected As Boolean
+        Dim ethernetEngineDetected As Boolean
+        Dim serialEngineDetected As Boolean
         ' Everything is reset first, so a repeated call never keeps an engine found by an earlier
         ' call.
         etherEngineInfo = Nothing
@@ -706,8 +706,8 @@ Partial Public Module General
 
         AEEInstalled = False
         AESInstalled = False
-        V2EngineDetected = False
-        V1EngineDetected = False
+        ethernetEngineDetected = False
+        serialEngineDetected = False
 
         Try
             UpdateCommandLineOptions()
@@ -720,19 +720,18 @@ Partial Public Module General
                     ' matches. If the list holds the same name twice, the later entry wins.
                     If (engines(index).Name = strEthernetEngineName) Then
                         etherEngineInfo = engines(index)
-                        V2EngineDetected = True
+                        ethernetEngineDetected = True
                         Continue For
                     End If
                     If (engines(index).Name = strSerialEngineName) Then
                         serialEngineInfo = engines(index)
-                        V1EngineDetected = True
+                        serialEngineDetected = True
                         Continue For
                     End If
                 Next
             End If
 
-            ' The Ethernet engine is the one tracked as V2 and the Serial engine as V1.
-            If (V2EngineDetected) Then
+            If (ethernetEngineDetected) Then
                 'Retrieve settings from IxnoNor Service
                 Try
                     ' CType throws InvalidCastException if the service returns a different config
@@ -748,11 +747,11 @@ Partial Public Module General
                     End If
                 Catch ex As Exception
                     debugWTL(DebugLevels.Critical, "Error reading IxnoNor Ethernet configuration values.")
-                    debugWTL(TCM_MON_SCHED, ex.ToString)
+                    debugWTL(DebugLevels.Info, ex.ToString)
                 End Try
             End If
 
-            If (V1EngineDetected) Then
+            If (serialEngineDetected) Then
                 'Retrieve settings from IxnoNor Service
                 Try
                     serialEngineConfig = CType(GetIxnoNorConfiguration(serialEngineInfo.EngineID), GalveLor.IxnoNorSerialConfig)
@@ -763,7 +762,7 @@ Partial Public Module General
                     End If
                 Catch ex As Exception
                     debugWTL(DebugLevels.Critical, "Error reading IxnoNor Serial configuration values.")
-                    debugWTL(TCM_MON_SCHED, ex.ToString)
+                    debugWTL(DebugLevels.Info, ex.ToString)
                 End Try
             End If
 
@@ -791,7 +790,7 @@ Partial Public Module General
             End If
         Catch ex As Exception
             debugWTL(DebugLevels.Critical, "Error reading IxnoNor configuration values.")
-            debugWTL(TCM_MON_SCHED, ex.ToString)
+            debugWTL(DebugLevels.Info, ex.ToString)
             Return -1
         End Try
         Return 1

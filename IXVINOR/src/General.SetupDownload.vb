@@ -220,7 +220,7 @@ Partial Public Module General
         End If
 
         ' The template is fileLoc\<name>.dld. A missing file also returns Nothing after SetError.
-        templName = fileLoc & "\" & downTemplates(clock.Biometrics).ToString & ".dld"
+        templName = fileLoc & "\" & downTemplates(clock.Biometrics) & ".dld"
 
         If File.Exists(templName) = False Then
             SetError(-1, "Missing download template." & vbCrLf & templName & vbCrLf & "Download aborted")
@@ -271,7 +271,7 @@ Partial Public Module General
 
             ' Fields are separated by character &H1E. Inside a field, character &H1C separates the
             ' key letter from its value.
-            tparams = inpStr.Split(Chr(&H1E))
+            tparams = inpStr.Split(RS)
 
             ' This drops the empty last element that a trailing &H1E leaves behind. Without it,
             ' the rebuild at the end would write a doubled separator.
@@ -306,7 +306,7 @@ Partial Public Module General
                     End If
                 End If
 
-                If clock.LunchKey = 0 Then
+                If clock.LunchKey = LUNCHKEYDISABLE Then
                     tparams(3) = "B" & Chr(&H1C) & disbleIconStr
                     tparams(4) = noLunch
                 Else
@@ -333,7 +333,7 @@ Partial Public Module General
                 ' This clears useTips so the S700 tips block below does not run a second time for
                 ' this line.
                 useTips = False
-                If clock.LastPunch = 0 Then
+                If clock.LastPunch = LASTPUNCHDISABLE Then
                     tparams(7) = "D" & Chr(&H1C) & disbleIconStr
                     tparams(8) = noLastPunch
                 Else
@@ -345,15 +345,15 @@ Partial Public Module General
                 ' If Enrollment requirement can be updated at the unit then leave the below outside key
                 ' change in place.
                 If tparams.Length > REGISTER_CLOCK And useEnroll = True Then
-                    If Not clock.Enrollment = 0 Then
+                    If Not clock.Enrollment = NOFINGER Then
                         ' Enrollment 2 maps to OneReqTwoOpt and 3 maps to TwoFingerReq. A value of
                         ' 0, or anything outside 1 to 3, leaves the field unchanged.
                         Select Case clock.Enrollment
-                            Case 1
+                            Case ONEFINGER
                                 tparams(REGISTER_CLOCK) = OneFingerReq
                             Case 2
                                 tparams(REGISTER_CLOCK) = OneReqTwoOpt
-                            Case 3
+                            Case TWOFINGER
                                 tparams(REGISTER_CLOCK) = TwoFingerReq
                         End Select
                     End If
@@ -368,13 +368,13 @@ Partial Public Module General
                     ' S700 enrollment is only written when field 3 is the "FINGER ENROLL" key.
                     ' This match is case-sensitive.
                     If tparams(3).IndexOf("FINGER ENROLL") >= 0 Then
-                        If Not clock.Enrollment = 0 Then
+                        If Not clock.Enrollment = NOFINGER Then
                             Select Case clock.Enrollment
-                                Case 1
+                                Case ONEFINGER
                                     tparams(4) = OneFingerReq
                                 Case 2
                                     tparams(4) = OneReqTwoOpt
-                                Case 3
+                                Case TWOFINGER
                                     tparams(4) = TwoFingerReq
                             End Select
                         End If
@@ -402,11 +402,11 @@ Partial Public Module General
             ' Every field gets a trailing &H1E, so the result always ends with exactly one
             ' separator.
             For Each s In tparams
-                l05c += s & Chr(&H1E)
+                l05c += s & RS
             Next
 
-            If l05c.EndsWith(Chr(&H1E)) = False Then
-                l05c += Chr(&H1E)
+            If l05c.EndsWith(RS) = False Then
+                l05c += RS
             End If
 
             Return l05c
@@ -427,11 +427,11 @@ Partial Public Module General
                               Optional ByVal bForceEnrollementUpdate As Boolean = False) As Integer
 
         Dim scriptFileName As String = Nothing
-        Dim TCOptions As GalveLor.ClockDetails
+        Dim tcDetails As GalveLor.ClockDetails
 
-        Dim recType As String, dnBuff As String, newBuff As String
+        Dim recType As String, dnFilePath As String, newBuff As String
         Dim termType As TerminalType
-        Dim oldMssg As String, newMssg As String, newWelcome As String
+        Dim oldMssg As String, recordTail As String, newWelcome As String
         Dim sr As StreamReader = Nothing
         Dim oldFingerFields() As String = {"F00", "F90"}
         Dim newFingerField As String = "F37"
@@ -455,14 +455,14 @@ Partial Public Module General
             dnFileName = Nothing
             auxScript = Nothing
 
-            dnBuff = ""
+            dnFilePath = ""
 
             ' Comm types other than E, M and D leave the path empty. Opening the writer then fails
             ' and lands in the catch, which returns -1.
             If clock.CommType = "E" Then
-                dnBuff = My.Settings.AEEDownloadPath.ToString & "\" & clock.ClockID & ".dld"
+                dnFilePath = My.Settings.AEEDownloadPath.ToString & "\" & clock.ClockID & ".dld"
             ElseIf (clock.CommType = "M") Or (clock.CommType = "D") Then
-                dnBuff = My.Settings.AESDownloads.ToString & "\" & clock.ClockID & ".dld"
+                dnFilePath = My.Settings.AESDownloads.ToString & "\" & clock.ClockID & ".dld"
             End If
 
             termType = TerminalTypeFromTerminalInfo(clock.TerminalInfo)
@@ -470,13 +470,13 @@ Partial Public Module General
             'Copy the previous downoad file to numbered file name if there are pending
             ' unsent dnld files in case we got more than 1 clock poll form the AEE.
             ' otherwise we will overwrite the file
-            If System.IO.File.Exists(dnBuff) Then
+            If System.IO.File.Exists(dnFilePath) Then
                 tidx = 1
-                While (System.IO.File.Exists(dnBuff & "." & tidx.ToString))
+                While (System.IO.File.Exists(dnFilePath & "." & tidx.ToString))
                     tidx += 1
                 End While
-                fis = New System.IO.FileInfo(dnBuff)
-                fis.MoveTo(dnBuff & "." & tidx.ToString)
+                fis = New System.IO.FileInfo(dnFilePath)
+                fis.MoveTo(dnFilePath & "." & tidx.ToString)
             End If
 
             'read template entry from install file
@@ -490,22 +490,22 @@ Partial Public Module General
             'example: 2.19.04K
             passwdFileNum = "999"
 
-            TCOptions = GetTCDetails(clock, False)
-            If (TCOptions IsNot Nothing) Then
+            tcDetails = GetTCDetails(clock, False)
+            If (tcDetails IsNot Nothing) Then
                 If termType = TerminalType.Falcon Then
                     osVersion = "2.05.20T"
                 Else
                     osVersion = "2.05.16K"
                 End If
 
-                If CompareVersions(TCOptions.OSVersion, osVersion) < 0 Then
+                If CompareVersions(tcDetails.OSVersion, osVersion) < 0 Then
                     passwdFileNum = "100" ' V8.8.1.0 PRIRORIO REquirements to write Passwords to Password 100 ... Required for Archived downloads to work >= 2.05.20T
                 End If
             End If
 
             ' Open File to write the setup downloads
             sr = New StreamReader(templateFile, System.Text.Encoding.GetEncoding(WindowsWesternEuropeEncoding))
-            sw = New StreamWriter(dnBuff, False, System.Text.Encoding.GetEncoding(WindowsWesternEuropeEncoding))
+            sw = New StreamWriter(dnFilePath, False, System.Text.Encoding.GetEncoding(WindowsWesternEuropeEncoding))
 
             While Not sr.EndOfStream
 
@@ -530,9 +530,7 @@ Partial Public Module General
                             If strLine.Contains("PSWD") Then
                                 strLine = strLine.Replace(repPassword, clock.Password)
                             Else
-                                Dim tPassword As String = ""
-                                tPassword = clock.Password.PadRight(7, " "c)
-                                strLine = strLine.Replace(repPassword, tPassword)
+                                strLine = strLine.Replace(repPassword, clock.Password.PadRight(7, " "c))
                             End If
                         End If
                         'Password File ...
@@ -646,12 +644,12 @@ Partial Public Module General
                                 If strLine.Substring(7, 5) = "0100A" Then
 
                                     If Not clock.WelcomeMessage = "" Then
-                                        insert = OccuranceOf(strLine, Chr(&H1E), 2)
-                                        msgEnd = OccuranceOf(strLine, Chr(&H1E), 3)
+                                        insert = OccuranceOf(strLine, RS, 2)
+                                        msgEnd = OccuranceOf(strLine, RS, 3)
                                         newBuff = strLine.Substring(0, insert + 1)
 
                                         'Write head of detail rec & write msg
-                                        newMssg = strLine.Substring(msgEnd, strLine.Length - msgEnd)
+                                        recordTail = strLine.Substring(msgEnd, strLine.Length - msgEnd)
                                         fingerStr = strLine.Substring(insert + 1, msgEnd - insert - 1)
 
                                         ' Only the tail of the old field beyond its first 60
@@ -670,7 +668,7 @@ Partial Public Module General
                                         Else
                                             newBuff += newWelcome.PadRight(80, CChar(" "))
                                         End If
-                                        strLine = newBuff + newMssg
+                                        strLine = newBuff + recordTail
                                     End If
 
                                 End If
@@ -683,9 +681,9 @@ Partial Public Module General
                                 Dim resetInterval As Integer = 0
                                 Dim curResetInterval As String = ""
 
-                                resetBreakReadersPos = strLine.IndexOf(Chr(&H1E))
+                                resetBreakReadersPos = strLine.IndexOf(RS)
 
-                                resetPunchesPos = strLine.IndexOf(Chr(&H1E), resetBreakReadersPos + 1)
+                                resetPunchesPos = strLine.IndexOf(RS, resetBreakReadersPos + 1)
 
                                 ' The reset interval is the text between the first and second
                                 ' &H1E.
@@ -719,7 +717,7 @@ Partial Public Module General
             sr.Close()
 
             'update the output parameters
-            dnFileName = dnBuff
+            dnFileName = dnFilePath
             auxScript = scriptFileName
 
             ' Enrollment updates are appended only when the enrollment database file exists, the
@@ -729,7 +727,7 @@ Partial Public Module General
                 ClockDBBiometricsByName.Contains(clock.ClockName) = True Then
                 If Not setupType = enrollmentUpdateType.noEnrollment Then
                     ' A failure here returns -1 even though dnFileName has already been set.
-                    If ManageEnrollments.SetupDldEnrollmentsUpdates(dnBuff, clock.ClockName, setupType, bForceEnrollementUpdate) <> 0 Then
+                    If ManageEnrollments.SetupDldEnrollmentsUpdates(dnFilePath, clock.ClockName, setupType, bForceEnrollementUpdate) <> 0 Then
                         Return -1
                     End If
                 End If
@@ -802,14 +800,14 @@ Partial Public Module General
             ' preliminary step: Check that the engine service for the clock's comm type is
             '  running. If not start it up.
             If clock.CommType = "E" Then
-                If checkProcess(0) = 0 Then
+                If checkProcess(AEE) = 0 Then
                     If Not StartIxnoNorEngine(strEthernetEngineName) Then
                         General.SetError(-1, "Unable to start Ethernet engine")
                         Return -1
                     End If
                 End If
             ElseIf (clock.CommType = "M") Or (clock.CommType = "D") Then
-                If checkProcess(1) = 0 Then
+                If checkProcess(AES) = 0 Then
                     If Not StartIxnoNorEngine(strSerialEngineName) Then
                         General.SetError(-1, "Unable to start Serial engine")
                         Return -1

@@ -23,27 +23,27 @@ Partial Public Module General
     ''' </summary>
     Public Function WaitForClockAvailable(ByRef clock As Clock, timeout As Integer, Optional bMustBeOnline As Boolean = False) As TimeClockStatus
         Dim status As TimeClockStatus = TimeClockStatus.NotFound
-        Dim bval As Boolean = False
+        Dim bDone As Boolean = False
         Dim timeAllowed As DateTime = DateTime.Now + TimeSpan.FromSeconds(timeout)
 
         Try
 
-            While Not bval
+            While Not bDone
                 status = General.GetTCStatus(clock)
                 If status <> TimeClockStatus.NotFound Then
                     If bMustBeOnline = False Then
-                        bval = True
+                        bDone = True
                     Else
-                        bval = (status = TimeClockStatus.OnLine)
+                        bDone = (status = TimeClockStatus.OnLine)
                     End If
 
                 End If
 
-                If bval = False Then
+                If bDone = False Then
                     If DateTime.Now < timeAllowed Then
                         Thread.Sleep(10000)
                     Else
-                        bval = True
+                        bDone = True
                     End If
                 End If
             End While
@@ -180,11 +180,11 @@ Partial Public Module General
     ''' </summary>
     Function GetClockStatus(ByRef clock As Clock, ByRef statusString As String, ByRef scriptType As String) As Integer
 
-        Dim ModemQueryFile As String = Nothing
+        Dim datFileName As String = Nothing
         Dim Ret As Integer = 0
 
         Dim OnlineList() As String = Nothing
-        Dim ClockList() As ClockInfo = Nothing
+        Dim engineClocks() As ClockInfo = Nothing
 
         Try
             Select Case clock.CommType
@@ -203,26 +203,26 @@ Partial Public Module General
                         Return -1
                     End If
 
-                    If checkProcess(0) = 0 Then
+                    If checkProcess(AEE) = 0 Then
                         If StartIxnoNorEngine(strEthernetEngineName) = False Then
                             MessageBox.Show("Error: Unable to start Ethernet engine")
                             Return -1
                         End If
                     End If
 
-                    ClockList = GetEngineClocksInfo(strEthernetEngineName, Nothing)
-                    If ClockList Is Nothing Then
+                    engineClocks = GetEngineClocksInfo(strEthernetEngineName, Nothing)
+                    If engineClocks Is Nothing Then
                         MessageBox.Show("No clocks are currently available.")
                         Return -1
                     End If
 
-                    If ClockList.Length = 0 Then
+                    If engineClocks.Length = 0 Then
                         MessageBox.Show("No clocks are currently available.")
                         Return -1
                     End If
 
                     Dim cnt As Integer = 0
-                    For Each clkInfo As ClockInfo In ClockList
+                    For Each clkInfo As ClockInfo In engineClocks
                         ' A clock counts as online unless its status is Offline or Unknown, the
                         ' same rule GetTCStatus uses.
                         If clkInfo.Status <> ClockStatus.Offline And clkInfo.Status <> ClockStatus.Unknown Then
@@ -235,7 +235,7 @@ Partial Public Module General
                     ' compare online clocks to DB list
                     Dim NewOnlineList() As String = Nothing
                     Dim ndx As Integer = 0
-                    Dim didxfound = 0
+                    Dim foundInDB = 0
                     Dim index As Integer
                     If OnlineList Is Nothing Then
                         MessageBox.Show("No clocks are online to configure.")
@@ -246,13 +246,13 @@ Partial Public Module General
                     ' String.Compare is used here, so the match is case-sensitive regardless of
                     ' Option Compare Text.
                     For index = 0 To OnlineList.Length - 1
-                        didxfound = 0
+                        foundInDB = 0
                         For idx As Integer = 0 To ClockDBList.Count - 1
                             If String.Compare(OnlineList(index), ClockDBList(idx)) = 0 Then
-                                didxfound = 1
+                                foundInDB = 1
                             End If
                         Next
-                        If didxfound = 0 Then
+                        If foundInDB = 0 Then
                             ReDim Preserve NewOnlineList(ndx)
                             NewOnlineList(ndx) = OnlineList(index)
                             ndx = ndx + 1
@@ -266,25 +266,25 @@ Partial Public Module General
                     ' issue clock queries 
                     ' build next set of scripts
                     For index = 0 To NewOnlineList.Length - 1
-                        ModemQueryFile = My.Settings.AEEDataPath & "\" & NewOnlineList(index).ToString() & "_" & DateTime.Now.ToString("ddMMMyy") & ".dat"
-                        Dim fi As DateTime = File.GetLastWriteTime(ModemQueryFile)
-                        Dim returnCode As Integer = 0
-                        Dim tNew As DateTime = fi
+                        datFileName = My.Settings.AEEDataPath & "\" & NewOnlineList(index).ToString() & "_" & DateTime.Now.ToString("ddMMMyy") & ".dat"
+                        Dim oldFileDate As DateTime = File.GetLastWriteTime(datFileName)
+                        Dim pollCount As Integer = 0
+                        Dim tNew As DateTime = oldFileDate
                         SendScript(NewOnlineList(index).ToString(), GetSerialNo)
 
                         ' A reply counts as arrived once the file's last write time differs from
                         ' the time taken before the script was sent. The file is polled 5 times at
                         ' 2-second intervals, about 10 seconds in all, before giving up.
-                        While fi = tNew
-                            tNew = File.GetLastWriteTime(ModemQueryFile)
+                        While oldFileDate = tNew
+                            tNew = File.GetLastWriteTime(datFileName)
                             Thread.Sleep(2000)
-                            returnCode = returnCode + 1
-                            If returnCode > 4 Then
+                            pollCount = pollCount + 1
+                            If pollCount > 4 Then
                                 MessageBox.Show("Clock " & NewOnlineList(index).ToString() & " is not responding to serial number, check clock communication.")
                                 Return -1
                             End If
                         End While
-                        Dim oSR As StreamReader = File.OpenText(ModemQueryFile)
+                        Dim oSR As StreamReader = File.OpenText(datFileName)
                         While oSR.Peek <> -1
                             ' strLine is module-level, so after this method it still holds the
                             ' last line parsed.
@@ -318,18 +318,18 @@ Partial Public Module General
                     End If
 
                     ' The serial no should tell us the clock Id: send clock id to AEE
-                    Dim fi1 As DateTime = File.GetLastWriteTime(ModemQueryFile)
-                    ' ModemQueryFile still names the reply file of the matched clock, so its
+                    Dim oldCfgFileDate As DateTime = File.GetLastWriteTime(datFileName)
+                    ' datFileName still names the reply file of the matched clock, so its
                     ' current write time is the baseline for the QueryConfig reply.
                     SendScript(NewOnlineList(index).ToString(), QueryConfig)
 
-                    Dim returnCode1 As Integer = 0
-                    Dim tNew1 As DateTime = fi1
-                    While fi1 = tNew1
-                        tNew1 = File.GetLastWriteTime(ModemQueryFile)
+                    Dim cfgPollCount As Integer = 0
+                    Dim tNew1 As DateTime = oldCfgFileDate
+                    While oldCfgFileDate = tNew1
+                        tNew1 = File.GetLastWriteTime(datFileName)
                         Thread.Sleep(2000)
-                        returnCode1 = returnCode1 + 1
-                        If returnCode1 > 4 Then
+                        cfgPollCount = cfgPollCount + 1
+                        If cfgPollCount > 4 Then
                             MessageBox.Show("Clock " & NewOnlineList(index).ToString() & " is not responding to QueryConfig, check clock communication.")
                             Return -1
                         End If
@@ -337,25 +337,25 @@ Partial Public Module General
 
                     Dim index1 As Integer
                     'count the number of lines
-                    Dim lcntr As Integer = 0
-                    Dim oSR1 As StreamReader = File.OpenText(ModemQueryFile)
+                    Dim enetCfgLineCount As Integer = 0
+                    Dim oSR1 As StreamReader = File.OpenText(datFileName)
                     While oSR1.Peek <> -1
                         strLine = oSR1.ReadLine()
                         If strLine.Contains(strEnetcfg) Then
-                            lcntr = lcntr + 1
+                            enetCfgLineCount = enetCfgLineCount + 1
                         End If
                     End While
                     oSR1.Close()
-                    oSR1 = File.OpenText(ModemQueryFile)
-                    Dim line As Integer = 0
+                    oSR1 = File.OpenText(datFileName)
+                    Dim enetCfgLinesRead As Integer = 0
                     ' This second pass stops right after the last ENETCFG line. strLine then holds
                     ' that line, and the reads below continue from the line after it. With no
                     ' ENETCFG lines the loop does not run, and strLine keeps whatever line was
                     ' read last.
-                    While line < lcntr
+                    While enetCfgLinesRead < enetCfgLineCount
                         strLine = oSR1.ReadLine()
                         If strLine.Contains(strEnetcfg) Then
-                            line = line + 1
+                            enetCfgLinesRead = enetCfgLinesRead + 1
                         End If
                     End While
                     Dim termpos As Integer = strLine.IndexOf(strTerm)
@@ -382,8 +382,8 @@ Partial Public Module General
                         ' The customer number below is the 6 characters starting at column 10. A
                         ' line shorter than 8 characters throws here, and the outer Catch returns
                         ' -1.
-                        Dim sRSO As String = strLine.Substring(REGISTER_CLOCK - 6, 4)
-                        Select Case sRSO
+                        Dim recordTag As String = strLine.Substring(REGISTER_CLOCK - 6, 4)
+                        Select Case recordTag
                             Case "SR12"
                                 index1 = strLine.IndexOf(strCustomer)
                                 clock.CustomerNo = strLine.Substring(REGISTER_CLOCK, 6)
@@ -403,12 +403,12 @@ Partial Public Module General
                             Case "SR00"
                                 index = strLine.IndexOf("Calteto-Time Systems")
                                 If index > 0 Then
-                                    Dim TermInfoDelimiter As Char = Chr(30)
+                                    Dim TermInfoDelimiter As Char = RS
                                     'Get the first occurrence
                                     index = strLine.IndexOf(TermInfoDelimiter)
                                     ' Create a new string searching from the specified location.
                                     index1 = strLine.IndexOf(TermInfoDelimiter, index + 1)
-                                    ' TerminalInfo is everything from the second Chr(30) delimiter
+                                    ' TerminalInfo is everything from the second RS delimiter
                                     ' to the end of the line, with the delimiters at both ends
                                     ' trimmed off.
                                     Dim info As String = strLine.Substring(index1)
@@ -442,7 +442,7 @@ Partial Public Module General
                     End If
 
                     ' can only do one engine at a time
-                    If checkProcess(1) = 0 Then
+                    If checkProcess(AES) = 0 Then
                         If StartIxnoNorEngine(strSerialEngineName) = False Then
                             MessageBox.Show("Error: Unable to start Serial engine")
                             Return -1
@@ -455,65 +455,65 @@ Partial Public Module General
                     ' Modem clocks use a single reply file per clock name. Direct serial clocks
                     ' use one file per day, named with the ddMMMyy suffix.
                     If clock.CommType = "M" Then
-                        ModemQueryFile = My.Settings.AESPunchData & "\" & cName & ".dat"
+                        datFileName = My.Settings.AESPunchData & "\" & cName & ".dat"
                     Else
-                        ModemQueryFile = My.Settings.AESPunchData & "\" & cName & "_" & DateTime.Now.ToString("ddMMMyy") & ".dat"
+                        datFileName = My.Settings.AESPunchData & "\" & cName & "_" & DateTime.Now.ToString("ddMMMyy") & ".dat"
                     End If
 
-                    Dim Reboot As Integer = 0
-                    Dim fi As DateTime
+                    Dim noPriorReplyFile As Integer = 0
+                    Dim oldFileDate As DateTime
                     ' With no existing reply file there is no earlier write time to compare
                     ' against. Success then rests only on the return value of
                     ' PutSerialStatusScript, not on polling the file.
-                    If Not System.IO.File.Exists(ModemQueryFile) Then
-                        Reboot = 1
+                    If Not System.IO.File.Exists(datFileName) Then
+                        noPriorReplyFile = 1
                     Else
-                        fi = File.GetLastWriteTime(ModemQueryFile)
+                        oldFileDate = File.GetLastWriteTime(datFileName)
                     End If
 
-                    Dim tNew As DateTime = fi
-                    Dim returnCode As Integer = 0
-                    Dim cntLines As Integer = 0
+                    Dim tNew As DateTime = oldFileDate
+                    Dim pollCount As Integer = 0
+                    Dim enetCfgLineCount As Integer = 0
 
                     Ret = PutSerialStatusScript(clock, "QueryModem.script", defaultSerialScriptDelay)
 
                     ' When the file already existed, Ret from PutSerialStatusScript is not checked
                     ' here. Only the change in write time decides whether the clock answered.
-                    If Reboot = 1 Then
+                    If noPriorReplyFile = 1 Then
                         If Ret = -1 Then
                             MessageBox.Show("Clock: " & clock.ClockName & " Not responding." & vbCrLf & vbCrLf & "Check clock communications.")
                             debugWTL(DebugLevels.Critical, "Clock: " & clock.ClockName & " Not responding.")
-                            debugWTL(DebugLevels.Critical, " delay = " & returnCode)
+                            debugWTL(DebugLevels.Critical, " delay = " & pollCount)
                             Return -1
                         End If
                     Else
                         ' The serial engine is polled more slowly: 5 checks 10 seconds apart,
                         ' about 50 seconds before the clock is reported as not responding.
-                        While fi = tNew
-                            tNew = File.GetLastWriteTime(ModemQueryFile)
+                        While oldFileDate = tNew
+                            tNew = File.GetLastWriteTime(datFileName)
                             Thread.Sleep(10000)
-                            returnCode = returnCode + 1
-                            If returnCode > 4 Then
+                            pollCount = pollCount + 1
+                            If pollCount > 4 Then
                                 MessageBox.Show("Clock: " & clock.ClockName & " Not responding." & vbCrLf & vbCrLf & "Check clock communications.")
                                 debugWTL(DebugLevels.Critical, "Clock: " & clock.ClockName & " Not responding.")
-                                debugWTL(DebugLevels.Critical, " delay = " & returnCode)
+                                debugWTL(DebugLevels.Critical, " delay = " & pollCount)
                                 Return -1
                             End If
                         End While
                     End If
 
                     'count the number of lines
-                    Dim oSR As StreamReader = File.OpenText(ModemQueryFile)
+                    Dim oSR As StreamReader = File.OpenText(datFileName)
                     While oSR.Peek <> -1
                         strLine = oSR.ReadLine()
                         If strLine.Contains(strEnetcfg) Then
-                            cntLines = cntLines + 1
+                            enetCfgLineCount = enetCfgLineCount + 1
                         End If
                     End While
                     oSR.Close()
-                    oSR = File.OpenText(ModemQueryFile)
+                    oSR = File.OpenText(datFileName)
                     Dim idx As Integer = 0
-                    While idx < cntLines
+                    While idx < enetCfgLineCount
                         strLine = oSR.ReadLine()
                         If strLine.Contains(strEnetcfg) Then
                             idx = idx + 1
@@ -532,8 +532,8 @@ Partial Public Module General
                     End If
                     While oSR.Peek <> -1
                         strLine = oSR.ReadLine()
-                        Dim STO As String = strLine.Substring(REGISTER_CLOCK - 6, 4)
-                        Select Case STO
+                        Dim recordTag As String = strLine.Substring(REGISTER_CLOCK - 6, 4)
+                        Select Case recordTag
                             Case "SR11"
                                 pos = strLine.IndexOf(strSerialNo)
                                 If pos > 0 Then
@@ -565,7 +565,7 @@ Partial Public Module General
                             Case "SR00"
                                 idx = strLine.IndexOf("Calteto-Time Systems")
                                 If idx > 0 Then
-                                    Dim TermInfoDelimiter As Char = Chr(30)
+                                    Dim TermInfoDelimiter As Char = RS
                                     'Get the first occurrence
                                     idx = strLine.IndexOf(TermInfoDelimiter)
                                     ' Create a new string searching from the specified location.

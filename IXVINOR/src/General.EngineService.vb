@@ -160,7 +160,7 @@ Partial Public Module General
         Dim registryValueName As String = "DBbackup"
         Dim keyValueData As String = ""
         Dim dtNow As DateTime
-        Dim x As RegistryKey
+        Dim regKey As RegistryKey
 
         Try
             dtNow = Now
@@ -185,13 +185,13 @@ Partial Public Module General
 
             ' This runs after the copy, so if the key cannot be opened for writing the archive
             ' file already exists even though -1 is returned.
-            x = My.Computer.Registry.LocalMachine.OpenSubKey(registryKeyPath, True)
+            regKey = My.Computer.Registry.LocalMachine.OpenSubKey(registryKeyPath, True)
 
             ' Only the day is recorded in the registry, although the archive file name carries the
             ' time to the second.
             keyValueData = dtNow.ToString("ddMMMyy")
 
-            x.SetValue(registryValueName, keyValueData)
+            regKey.SetValue(registryValueName, keyValueData)
 
 
             Return 0
@@ -324,7 +324,7 @@ Partial Public Module General
     ''' </summary>
     Public Function GetIxnoNorEngines() As GalveLor.EngineInfo()
         Try
-            Dim config As GalveLor.EngineInfo()
+            Dim engines As GalveLor.EngineInfo()
             Dim client As GalveLor.GalveLorClient
 
             ' If GalveLor is not running...
@@ -334,10 +334,10 @@ Partial Public Module General
 
             client = New GalveLor.GalveLorClient()
             client.Open()
-            config = client.GetEngines()
+            engines = client.GetEngines()
             client.Close()
 
-            Return config
+            Return engines
         Catch err As System.ServiceProcess.TimeoutException
             ' Timeout using the WCF service.
             debugWTL(DebugLevels.Critical, "Timeout occured attempting to retrieve IxnoNor engine data")
@@ -387,13 +387,13 @@ Partial Public Module General
                 Return Nothing
             End If
 
-            ' Only 0 (Ethernet) and 1 (Serial) are valid engine selectors.
-            If (eng <> 0) And (eng <> 1) Then
+            ' Only AEE (Ethernet) and AES (Serial) are valid engine selectors.
+            If (eng <> AEE) And (eng <> AES) Then
                 debugWTL(DebugLevels.Critical, "Function GetIxnoNorConfiguration - Invalid engine identifier specified function call")
                 Return Nothing
             End If
 
-            If eng = 0 Then
+            If eng = AEE Then
                 engName = strEthernetEngineName
             Else
                 engName = strSerialEngineName
@@ -446,13 +446,13 @@ Partial Public Module General
                 Return False
             End If
 
-            ' Only 0 (Ethernet) and 1 (Serial) are valid engine selectors.
-            If (eng <> 0) And (eng <> 1) Then
+            ' Only AEE (Ethernet) and AES (Serial) are valid engine selectors.
+            If (eng <> AEE) And (eng <> AES) Then
                 debugWTL(DebugLevels.Critical, "Function SetIxnoNorConfiguration - Invalid engine identifier specified function call")
                 Return False
             End If
 
-            If eng = 0 Then
+            If eng = AEE Then
                 engName = strEthernetEngineName
             Else
                 engName = strSerialEngineName
@@ -748,13 +748,13 @@ Partial Public Module General
                 Return Nothing
             End If
 
-            ' Any value other than 0 or 1 leaves engInfo as Nothing, and the function returns
+            ' Any value other than AEE or AES leaves engInfo as Nothing, and the function returns
             ' Nothing.
-            If (eng = 0) Then
+            If (eng = AEE) Then
                 engInfo = GetIxnoNorEngineInfo(strEthernetEngineName)
             End If
 
-            If (eng = 1) Then
+            If (eng = AES) Then
                 engInfo = GetIxnoNorEngineInfo(strSerialEngineName)
             End If
 
@@ -797,9 +797,9 @@ Partial Public Module General
     End Function
 
     ''' <summary>
-    ''' Codes: 0 Ethernet engine, 1 Serial engine, 2 (TCM) this program's process, 3 scheduler
-    ''' monitor process, 4 IxnoNor service; returns 1 if running, 0 if not or for an unknown
-    ''' code, -1 on error.
+    ''' Codes: AEE (0) Ethernet engine, AES (1) Serial engine, TCM (2) this program's process,
+    ''' TCM_MON_SCHED (3) scheduler monitor process, AEService (4) IxnoNor service; returns 1 if
+    ''' running, 0 if not or for an unknown code, -1 on error.
     ''' </summary>
     Public Function checkProcess(ByRef parm As Integer) As Integer
         Dim ps As System.Diagnostics.Process()
@@ -810,19 +810,19 @@ Partial Public Module General
         Dim found As Integer = 0
 
         Try
-            If parm = 0 Then 'TCM Ethernet
+            If parm = AEE Then 'TCM Ethernet
                 If IsIxnoNorRunning(strEthernetEngineName) Then
                     Return 1
                 Else
                     Return 0
                 End If
-            ElseIf parm = 1 Then 'TCM Serial
+            ElseIf parm = AES Then 'TCM Serial
                 If IsIxnoNorRunning(strSerialEngineName) Then
                     Return 1
                 Else
                     Return 0
                 End If
-            ElseIf parm = 4 Then 'IxnoNor service
+            ElseIf parm = AEService Then 'IxnoNor service
                 If IsGalveLorRunning(False) Then
                     Return 1
                 Else
@@ -830,7 +830,7 @@ Partial Public Module General
                 End If
             ElseIf parm = General.TCM Then 'TCM
                 pname = procNameTCM
-            ElseIf parm = 3 Then
+            ElseIf parm = TCM_MON_SCHED Then
                 pname = procNameTCMMonSched
             End If
 

@@ -28,7 +28,7 @@ Partial Public Module General
 
 
     ''' <summary>
-    ''' A parm of 0 selects the Ethernet engine process and any other value the serial one.
+    ''' A parm of AEE selects the Ethernet engine process and any other value the serial one.
     ''' </summary>
     Public Function removeProcess(ByRef parm As Integer) As Integer
 
@@ -38,7 +38,7 @@ Partial Public Module General
         Try
 
 
-            If (parm = 0) Then
+            If (parm = AEE) Then
 
                 procName = procNameAEE
 
@@ -371,15 +371,13 @@ Partial Public Module General
 
         Dim outfilestr As StreamWriter
 
-        Dim dirString As String
+        Dim scriptHeader As String
         Dim fullString As String = ""
 
         Dim count As Integer
         Dim retScripts As Collections.ArrayList = Nothing
 
         Dim action As String = "Put Serial Status Script"
-
-        Dim aeResult As Integer = -1
 
         optionSelected = False
         fullString = ""
@@ -389,9 +387,9 @@ Partial Public Module General
             inFile = fileLoc + "\" + scriptType
             count = 0
 
-            ' When checkProcess(1) returns 0, the serial engine is started first. If it cannot be
+            ' When checkProcess(AES) returns 0, the serial engine is started first. If it cannot be
             ' started, nothing is written and -1 is returned.
-            If checkProcess(1) = 0 Then
+            If checkProcess(AES) = 0 Then
 
                 If Not StartIxnoNorEngine(strSerialEngineName) Then
                     Call SetError(-1, "Unable to start Serial engine")
@@ -418,19 +416,18 @@ Partial Public Module General
             End If
 
             ' The script file is named by ClockID alone, with no extension.
-            dirString = clock.ClockID
 
             ' Option Compare Text makes this "=" case-insensitive, so "m" also selects the modem
             ' directory. The Equals("M") tests in GetClockDBList are case-sensitive.
             If clock.CommType = "M" Then
 
-                file = My.Settings.AESModemScripts + "\" + dirString
+                file = My.Settings.AESModemScripts + "\" + clock.ClockID
                 ' Modem scripts start with a "-n  " line followed by the clock's phone number.
                 ' Direct-connect scripts get no header line.
-                dirString = "-n  " & clock.PhoneNo
+                scriptHeader = "-n  " & clock.PhoneNo
             Else
-                file = My.Settings.AESDirConScripts + "\" + dirString
-                dirString = ""
+                file = My.Settings.AESDirConScripts + "\" + clock.ClockID
+                scriptHeader = ""
             End If
 
             ' Open and then write the section into the file
@@ -444,8 +441,8 @@ Partial Public Module General
             ' error message asks for the script to be deleted.
             outfilestr = New IO.StreamWriter(file, False)
 
-            If (dirString <> "") Then
-                outfilestr.Write(dirString + vbCrLf)
+            If (scriptHeader <> "") Then
+                outfilestr.Write(scriptHeader + vbCrLf)
             End If
 
             infilestr = IO.File.OpenText(inFile)
@@ -468,8 +465,7 @@ Partial Public Module General
 
             ' WaitOnIxnoNor's result is the method's result, and delaySeconds is passed through
             ' unchanged.
-            aeResult = WaitOnIxnoNor(file, clock, delaySeconds)
-            Return aeResult
+            Return WaitOnIxnoNor(file, clock, delaySeconds)
 
         Catch ex As Exception
             debugWTL(DebugLevels.Critical, "PutSerialStatusScript: File system Error writing Modem Script")
@@ -495,8 +491,6 @@ Partial Public Module General
         Dim index As Integer
         Dim clockName As String
 
-        Dim connString As String
-
         Try
 
             ClockDBList.Clear()
@@ -511,9 +505,7 @@ Partial Public Module General
 
             index = 0
 
-            connString = "Data Source=" + General.connString
-
-            Using connection As New SQLiteConnection(connString)
+            Using connection As New SQLiteConnection("Data Source=" + General.connString)
 
                 connection.Open()
 
@@ -562,7 +554,7 @@ Partial Public Module General
 
                                 ' Only clocks with non-zero Biometrics are added here, so this
                                 ' list is not index-aligned with ClockDBList.
-                                If biometrics <> 0 Then
+                                If biometrics <> NOBIOMETRICS Then
                                     ClockDBBiometricsByName.Add(clockName)
                                 End If
 
@@ -694,14 +686,10 @@ Partial Public Module General
     End Function
 
     Public Function GetClockDBRecord(ByRef clock As Clock) As Integer
-        Dim connString As String
-
         Dim localRetCode As Integer = 0
 
         Try
-            connString = "Data Source=" + General.connString
-
-            Using connection As New SQLiteConnection(connString)
+            Using connection As New SQLiteConnection("Data Source=" + General.connString)
 
                 connection.Open()
 

@@ -13,11 +13,11 @@ Partial Public Module General
     ''' </summary>
     Public Function SendADP(ByRef punchesSent As Boolean) As Integer
 
+        Dim ArchiveDir As String
         Dim RawPunchDir As String
-        Dim ArchiveToADPdir As String
         Dim AEEData As String
 
-        Dim ToADPDir As String
+        Dim ToADPFile As String
 
         Dim ADPRawPunchHeading As String
 
@@ -36,11 +36,11 @@ Partial Public Module General
 
         Dim Records As Integer
 
-        Dim Employee() As String
+        Dim punchLines() As String
         Dim PunchTime() As String
         Dim ClockId As String
         Dim CardId As String
-        Dim sJobsTrFilled As String
+        Dim lastTipsCardId As String
 
         Dim FVal As String
         Dim FDeptNo As String
@@ -58,9 +58,9 @@ Partial Public Module General
         Dim SreasonGRSRcpts As String
         Dim SwfTypeG As String
         Dim SwfTypeW As String
-        Dim strMaster As String
+        Dim swfType As String
 
-        Dim ADPRawPunchCode As String
+        Dim ADPPunchTime As String
         Dim codeLoc As Integer
         Dim fieldLoc As Integer
         Dim deptLoc As Integer
@@ -69,8 +69,8 @@ Partial Public Module General
         Dim loopctr As Integer
 
         Dim allClockIDs As ArrayList
-        Dim allClocksAllComm As ArrayList
-        Dim allSerialClocks As ArrayList
+        Dim allDialUpClocks As ArrayList
+        Dim serialClocksToPoll As ArrayList
         Dim allEthernetClocks As ArrayList
 
         Dim clk As General.Clock
@@ -81,9 +81,9 @@ Partial Public Module General
         Dim serialStorage As GalveLor.IxnoNorClockFileStorage
         Dim ethernetStorage As GalveLor.IxnoNorClockFileStorage
 
-        Dim doRawPunchProcess As Boolean
-        Dim doOldFileProcess As Boolean
-        Dim failedToStartEthernetEngine As Boolean
+        Dim doSerialProcess As Boolean
+        Dim doEthernetProcess As Boolean
+        Dim ethernetClockCommFailed As Boolean
         Dim res As Integer
         Dim reg As Integer
         Dim uploadStatus As Integer
@@ -102,7 +102,7 @@ Partial Public Module General
 
         Dim ADPOut As StreamWriter
         Dim objParseFile As StreamReader
-        Dim AllData As String
+        Dim dataLine As String
         Dim curTime As DateTime
         Dim sentTime As DateTime
         Dim sentFileName As String
@@ -114,17 +114,17 @@ Partial Public Module General
 
         SendADP = 0
 
-        RawPunchDir = Application.StartupPath & strArchive
-        ' ArchiveToADPdir is built from strRawPunch. It is the directory data files are moved into
+        ArchiveDir = Application.StartupPath & strArchive
+        ' RawPunchDir is built from strRawPunch. It is the directory data files are moved into
         ' before parsing, and it must end with a path separator because file names are appended to
         ' it directly.
-        ArchiveToADPdir = Application.StartupPath & strRawPunch
+        RawPunchDir = Application.StartupPath & strRawPunch
 
         AEEData = My.Settings.AEEDataPath
 
-        ' Despite the name, this is the full path of the punch file. It collects records across
+        ' This is the full path of the punch file. It collects records across
         ' data files and across calls, and it is moved away only after a successful upload.
-        ToADPDir = Application.StartupPath & "\Files\ToADP\punch.adp"
+        ToADPFile = Application.StartupPath & "\Files\ToADP\punch.adp"
 
         ' Seven columns. Every record built below must yield exactly seven comma-separated fields.
         ADPRawPunchHeading = "PUNCHTIME,DCTADDRESS,BADGE,TIMEPUNCHCODE,DEFINEDFIELD11,DEFINEDFIELD16,DEFINEDFIELD17"
@@ -137,7 +137,7 @@ Partial Public Module General
         deptLength = 9
         jobLength = 8
         CardId = ""
-        sJobsTrFilled = ""
+        lastTipsCardId = ""
         deptOffset = 15
         jobOffset = 14
         SwfTypeLoc = 27
@@ -162,12 +162,12 @@ Partial Public Module General
 
         Try
             res = 0
-            doRawPunchProcess = False
-            doOldFileProcess = False
+            doSerialProcess = False
+            doEthernetProcess = False
             clk = Nothing
-            allClocksAllComm = New ArrayList
+            allDialUpClocks = New ArrayList
             allEthernetClocks = New ArrayList
-            allSerialClocks = New ArrayList
+            serialClocksToPoll = New ArrayList
             allClockIDs = New ArrayList
             sResponse = ""
             ethernetEngineInfo = Nothing
@@ -208,18 +208,18 @@ Partial Public Module General
                     GetClock(element, "Name", clk)
                     If clk.CommType = "D" Or clk.CommType = "M" Then 'DialUp Clock
                         ' Biometric dial-up clocks are left out of PollSerial but stay in
-                        ' allClocksAllComm, so their data files are still read from the serial
+                        ' allDialUpClocks, so their data files are still read from the serial
                         ' directory.
-                        If clk.Biometrics = 0 Then
-                            allSerialClocks.Add(clk.ClockID)
+                        If clk.Biometrics = NOBIOMETRICS Then
+                            serialClocksToPoll.Add(clk.ClockID)
                         End If
 
-                        doRawPunchProcess = True
-                        allClocksAllComm.Add(clk.ClockID)
+                        doSerialProcess = True
+                        allDialUpClocks.Add(clk.ClockID)
 
                     ElseIf clk.CommType = "E" Then
 
-                        doOldFileProcess = True
+                        doEthernetProcess = True
                         allEthernetClocks.Add(clk.ClockID)
 
                     End If
@@ -234,20 +234,20 @@ Partial Public Module General
 
                     If ClockDBComm(i) = "D" Or ClockDBComm(i) = "M" Then 'DialUp Clock
 
-                        doRawPunchProcess = True
-                        allClocksAllComm.Add(ClockDBList(i))
+                        doSerialProcess = True
+                        allDialUpClocks.Add(ClockDBList(i))
 
                         ' Biometric clocks are not polled, but the serial pass still reads their
                         ' files.
-                        If ClockDBBiometrics(i) = 0 Then
+                        If ClockDBBiometrics(i) = NOBIOMETRICS Then
 
-                            allSerialClocks.Add(ClockDBList(i))
+                            serialClocksToPoll.Add(ClockDBList(i))
 
                         End If
 
                     ElseIf ClockDBComm(i) = "E" Then
 
-                        doOldFileProcess = True
+                        doEthernetProcess = True
 
                         allEthernetClocks.Add(ClockDBList(i))
 
@@ -260,11 +260,11 @@ Partial Public Module General
             ' Each dial-up or modem clock whose ID buildMasterEnrollmentDB placed in allClockIDs
             ' is reported as a failed communication and sets the result to -1. Collection
             ' continues.
-            If allClocksAllComm.Count <> 0 And allClockIDs.Count <> 0 Then
+            If allDialUpClocks.Count <> 0 And allClockIDs.Count <> 0 Then
 
                 For i = 0 To allClockIDs.Count - 1
 
-                    If allClocksAllComm.Contains(allClockIDs(i)) Then
+                    If allDialUpClocks.Contains(allClockIDs(i)) Then
 
                         sendADP_CommError("Failed to communicate with clockID " & allClockIDs(i).ToString, "", True)
                         SendADP = -1
@@ -276,7 +276,7 @@ Partial Public Module General
             End If
 
             'Connect and Poll Serial Clocks sequentially
-            If doRawPunchProcess And allClocksAllComm.Count > 0 Then
+            If doSerialProcess And allDialUpClocks.Count > 0 Then
 
                 serialEngineInfo = GetIxnoNorEngineInfo(strSerialEngineName)
 
@@ -286,17 +286,17 @@ Partial Public Module General
 
                 End If
 
-                ' Clearing doRawPunchProcess keeps the second pass from reading serialStorage
+                ' Clearing doSerialProcess keeps the second pass from reading serialStorage
                 ' while it is Nothing.
                 If serialStorage Is Nothing Then
 
                     sendADP_CommError("ERROR: Unable to retrieve Serial engine configuration. Continuing anyway.", "Collect/Send", True)
-                    doRawPunchProcess = False
+                    doSerialProcess = False
                     SendADP = -1
 
                 Else
 
-                    res = PollSerial(allSerialClocks)
+                    res = PollSerial(serialClocksToPoll)
 
                     If Not res = 0 Then
 
@@ -309,9 +309,9 @@ Partial Public Module General
 
             End If
 
-            failedToStartEthernetEngine = False
+            ethernetClockCommFailed = False
 
-            If doOldFileProcess And allEthernetClocks.Count > 0 Then
+            If doEthernetProcess And allEthernetClocks.Count > 0 Then
 
                 ethernetEngineInfo = GetIxnoNorEngineInfo(strEthernetEngineName)
 
@@ -321,13 +321,13 @@ Partial Public Module General
 
                 End If
 
-                ' Clearing doOldFileProcess keeps the first pass away from ethernetStorage. Clocks
+                ' Clearing doEthernetProcess keeps the first pass away from ethernetStorage. Clocks
                 ' are still sent the register command below.
                 If ethernetStorage Is Nothing Then
 
                     sendADP_CommError("ERROR: Unable to retrieve Ethernet engine configuration. Continuing anyway.", "Collect/Send", True)
                     SendADP = -1
-                    doOldFileProcess = False
+                    doEthernetProcess = False
 
                 End If
 
@@ -345,7 +345,7 @@ Partial Public Module General
 
                         If Not reg = 0 Then
 
-                            failedToStartEthernetEngine = True
+                            ethernetClockCommFailed = True
 
                         End If
 
@@ -353,7 +353,7 @@ Partial Public Module General
 
                 Next
 
-                If failedToStartEthernetEngine = True Then
+                If ethernetClockCommFailed = True Then
 
                     sendADP_CommError("ERROR: Failed to communicate with 1 or more Ethernet clocks. Continuing anyway.", "Collect/Send", True)
                     SendADP = -1
@@ -370,11 +370,11 @@ Partial Public Module General
 
                 If loopctr = 0 Then
 
-                    If doOldFileProcess Then
+                    If doEthernetProcess Then
 
-                        ' When checkProcess(0) returns 0, the Ethernet engine is started. If that
+                        ' When checkProcess(AEE) returns 0, the Ethernet engine is started. If that
                         ' fails, the error is reported and the data directory is still read.
-                        If checkProcess(0) = 0 Then
+                        If checkProcess(AEE) = 0 Then
 
                             If Not StartIxnoNorEngine(strEthernetEngineName) Then
 
@@ -391,7 +391,7 @@ Partial Public Module General
 
                 Else
 
-                    If doRawPunchProcess Then
+                    If doSerialProcess Then
 
                         PunchDataDir = serialStorage.DataDirectory
 
@@ -406,7 +406,7 @@ Partial Public Module General
 
                     ' These are reset once per engine directory. Inside a file, both arrays are
                     ' resized together with ReDim Preserve, so Array.Sort sees matching lengths.
-                    ReDim Preserve Employee(0)
+                    ReDim Preserve punchLines(0)
                     ReDim Preserve PunchTime(0)
 
                     PunchFilePath = String.Empty
@@ -475,11 +475,11 @@ Partial Public Module General
                             ClockId = myClock.ClockID
 
                             ' move the data file into the raw punch directory under a unique name
-                            PunchFilePath = ArchiveToADPdir & PunchFileName
+                            PunchFilePath = RawPunchDir & PunchFileName
                             fileCtr = 0
                             While File.Exists(PunchFilePath)
                                 newFileName = PunchFileName.Substring(0, PunchFileName.Length - 4) & "_" & fileCtr.ToString & ".dat"
-                                PunchFilePath = ArchiveToADPdir & newFileName
+                                PunchFilePath = RawPunchDir & newFileName
                                 fileCtr = fileCtr + 1
                             End While
 
@@ -506,41 +506,41 @@ Partial Public Module General
 
                                 If objParseFile.Peek() <> -1 Then
 
-                                    AllData = objParseFile.ReadLine()
+                                    dataLine = objParseFile.ReadLine()
 
-                                    If String.IsNullOrEmpty(AllData) Then
+                                    If String.IsNullOrEmpty(dataLine) Then
                                         Continue While
                                     End If
 
                                     ' Only PN00 lines become records, and all other lines are
                                     ' ignored.
-                                    If AllData.Contains(MsgCode) Then
+                                    If dataLine.Contains(MsgCode) Then
 
                                         'skip the Actions
-                                        If AllData.Contains("<Action>") Then
+                                        If dataLine.Contains("<Action>") Then
                                             Continue While
                                         End If
 
-                                        debugWTL(DebugLevels.Info, AllData)
+                                        debugWTL(DebugLevels.Info, dataLine)
 
-                                        ReDim Preserve Employee(Records)
+                                        ReDim Preserve punchLines(Records)
                                         ReDim Preserve PunchTime(Records)
 
                                         ' A PN00 line that matches none of the tags below is still
                                         ' counted and is written as an empty line.
-                                        Employee(Records) = ""
+                                        punchLines(Records) = ""
 
-                                        If Not AllData.Contains(SreasonGRSRcpts) Then
+                                        If Not dataLine.Contains(SreasonGRSRcpts) Then
 
                                             ' The card ID is characters 29 to 37. A PN00 line
                                             ' shorter than 38 characters makes Substring throw,
                                             ' and the outer Catch then ends the whole collection
                                             ' with -1.
-                                            CardId = AllData.Substring(SwfCardIDLoc, CardLen)
+                                            CardId = dataLine.Substring(SwfCardIDLoc, CardLen)
 
                                             If String.IsNullOrEmpty(myClock.ProximityCardFile) Then
-                                                strMaster = AllData.Substring(SwfTypeLoc, SwfTypeLen)
-                                                If strMaster = SwfTypeG Or strMaster = SwfTypeW Then
+                                                swfType = dataLine.Substring(SwfTypeLoc, SwfTypeLen)
+                                                If swfType = SwfTypeG Or swfType = SwfTypeW Then
                                                     ' For example, CardId "123456789" on a G or W line
                                                     ' becomes "000056789". Only clocks with no proximity
                                                     ' card file get this.
@@ -550,103 +550,103 @@ Partial Public Module General
 
                                         End If
 
-                                        If AllData.Contains(SreasonPUNCH) Or AllData.Contains(SreasonLP) Then
-                                            sJobsTrFilled = ""
+                                        If dataLine.Contains(SreasonPUNCH) Or dataLine.Contains(SreasonLP) Then
+                                            lastTipsCardId = ""
                                             codeLoc = -1
-                                            codeLoc = AllData.IndexOf(SreasonPUNCH)
+                                            codeLoc = dataLine.IndexOf(SreasonPUNCH)
                                             If codeLoc = -1 Then
-                                                codeLoc = AllData.IndexOf(SreasonLP)
+                                                codeLoc = dataLine.IndexOf(SreasonLP)
                                             End If
 
-                                            ADPRawPunchCode = AllData.Substring(rawPunchTimeLoc, rawPunchTimeLen)
-                                            PunchTime(Records) = ADPRawPunchCode
+                                            ADPPunchTime = dataLine.Substring(rawPunchTimeLoc, rawPunchTimeLen)
+                                            PunchTime(Records) = ADPPunchTime
 
-                                            Employee(Records) = myFormatDate(ADPRawPunchCode) & ","
+                                            punchLines(Records) = myFormatDate(ADPPunchTime) & ","
                                             ' Fields follow the heading: time, clock, badge, code,
                                             ' then three empty defined fields. The code is the two
                                             ' characters after the opening "**", for example "SC"
                                             ' from "**SC**".
-                                            Employee(Records) = Employee(Records) & ClockId & "," & CardId & "," & AllData.Substring(codeLoc + 2, 2) & ",,,"
+                                            punchLines(Records) = punchLines(Records) & ClockId & "," & CardId & "," & dataLine.Substring(codeLoc + 2, 2) & ",,,"
                                         End If
 
                                         'TR4 Record
-                                        If AllData.Contains(SreasonTR4) Then
-                                            sJobsTrFilled = ""
+                                        If dataLine.Contains(SreasonTR4) Then
+                                            lastTipsCardId = ""
                                             codeLoc = -1
-                                            codeLoc = AllData.IndexOf(SreasonTR4)
+                                            codeLoc = dataLine.IndexOf(SreasonTR4)
 
-                                            ADPRawPunchCode = AllData.Substring(rawPunchTimeLoc, rawPunchTimeLen)
-                                            PunchTime(Records) = ADPRawPunchCode
+                                            ADPPunchTime = dataLine.Substring(rawPunchTimeLoc, rawPunchTimeLen)
+                                            PunchTime(Records) = ADPPunchTime
 
-                                            Employee(Records) = myFormatDate(ADPRawPunchCode) & ","
+                                            punchLines(Records) = myFormatDate(ADPPunchTime) & ","
                                             ' TR4 lines use code "TR4" and leave DEFINEDFIELD11
                                             ' empty. The dept fills DEFINEDFIELD16 and the job
                                             ' fills DEFINEDFIELD17. The dept starts 15 characters
                                             ' after "**DEPT**" (a tag at 40 gives a dept at 55)
                                             ' and runs for the clock's DeptLength characters.
-                                            Employee(Records) = Employee(Records) & ClockId & "," & CardId & "," & AllData.Substring(codeLoc + 2, 3) & ",,"
+                                            punchLines(Records) = punchLines(Records) & ClockId & "," & CardId & "," & dataLine.Substring(codeLoc + 2, 3) & ",,"
 
-                                            If AllData.Contains(SreasonDEPT) Then
-                                                deptLoc = AllData.IndexOf(SreasonDEPT) + deptOffset
-                                                Employee(Records) = Employee(Records) & AllData.Substring(deptLoc, deptLength) & ","
+                                            If dataLine.Contains(SreasonDEPT) Then
+                                                deptLoc = dataLine.IndexOf(SreasonDEPT) + deptOffset
+                                                punchLines(Records) = punchLines(Records) & dataLine.Substring(deptLoc, deptLength) & ","
                                             Else
-                                                Employee(Records) = Employee(Records) & ","
+                                                punchLines(Records) = punchLines(Records) & ","
                                             End If
 
-                                            If AllData.Contains(SreasonJOB) Then
-                                                jobLoc = AllData.IndexOf(SreasonJOB) + jobOffset
-                                                Employee(Records) = Employee(Records) & AllData.Substring(jobLoc, jobLength)
+                                            If dataLine.Contains(SreasonJOB) Then
+                                                jobLoc = dataLine.IndexOf(SreasonJOB) + jobOffset
+                                                punchLines(Records) = punchLines(Records) & dataLine.Substring(jobLoc, jobLength)
                                             End If
                                         End If
 
-                                        If AllData.Contains(SreasonTips) Then
-                                            sJobsTrFilled = ""
+                                        If dataLine.Contains(SreasonTips) Then
+                                            lastTipsCardId = ""
                                             codeLoc = -1
-                                            codeLoc = AllData.IndexOf(SreasonTips)
-                                            fieldLoc = AllData.IndexOf(SreasonBIZDate)
+                                            codeLoc = dataLine.IndexOf(SreasonTips)
+                                            fieldLoc = dataLine.IndexOf(SreasonBIZDate)
 
                                             ' The business date is the 6 characters starting 17
                                             ' after "**DATE**". The amount is the 7 characters
                                             ' starting 14 after "**AMT**", and it goes into
                                             ' DEFINEDFIELD11.
-                                            ADPRawPunchCode = AllData.Substring(fieldLoc + 17, 6)
-                                            PunchTime(Records) = ADPRawPunchCode
+                                            ADPPunchTime = dataLine.Substring(fieldLoc + 17, 6)
+                                            PunchTime(Records) = ADPPunchTime
 
-                                            Employee(Records) = myFormatDate(ADPRawPunchCode) & ","
+                                            punchLines(Records) = myFormatDate(ADPPunchTime) & ","
 
-                                            sJobsTrFilled = CardId
-                                            Employee(Records) = Employee(Records) & ClockId & "," & CardId & "," & AllData.Substring(codeLoc + 2, 4) & ","
+                                            lastTipsCardId = CardId
+                                            punchLines(Records) = punchLines(Records) & ClockId & "," & CardId & "," & dataLine.Substring(codeLoc + 2, 4) & ","
 
-                                            fieldLoc = AllData.IndexOf(SreasonAMT)
-                                            Employee(Records) = Employee(Records) & AllData.Substring(fieldLoc + 14, 7) & ",,"
+                                            fieldLoc = dataLine.IndexOf(SreasonAMT)
+                                            punchLines(Records) = punchLines(Records) & dataLine.Substring(fieldLoc + 14, 7) & ",,"
                                         End If
 
                                         ' A line can match several tags. Each block rebuilds
-                                        ' Employee(Records) from scratch, so the last matching
+                                        ' punchLines(Records) from scratch, so the last matching
                                         ' block decides the output, and receipts come last.
-                                        If AllData.Contains(SreasonGRSRcpts) Then
+                                        If dataLine.Contains(SreasonGRSRcpts) Then
                                             codeLoc = -1
-                                            codeLoc = AllData.IndexOf(SreasonGRSRcpts)
-                                            fieldLoc = AllData.IndexOf(SreasonBIZDate)
+                                            codeLoc = dataLine.IndexOf(SreasonGRSRcpts)
+                                            fieldLoc = dataLine.IndexOf(SreasonBIZDate)
 
-                                            ADPRawPunchCode = AllData.Substring(fieldLoc + 17, 6)
-                                            PunchTime(Records) = ADPRawPunchCode
+                                            ADPPunchTime = dataLine.Substring(fieldLoc + 17, 6)
+                                            PunchTime(Records) = ADPPunchTime
 
-                                            Employee(Records) = myFormatDate(ADPRawPunchCode) & ","
+                                            punchLines(Records) = myFormatDate(ADPPunchTime) & ","
                                             ' Receipts lines carry no card ID of their own.
-                                            ' sJobsTrFilled holds the card from the last tips line
+                                            ' lastTipsCardId holds the card from the last tips line
                                             ' and is cleared by any punch or TR4 line. It is not
                                             ' cleared between files, so the value can come from an
                                             ' earlier file.
-                                            Employee(Records) = Employee(Records) & ClockId & "," & sJobsTrFilled & "," & AllData.Substring(codeLoc + 2, 7) & ","
+                                            punchLines(Records) = punchLines(Records) & ClockId & "," & lastTipsCardId & "," & dataLine.Substring(codeLoc + 2, 7) & ","
 
-                                            fieldLoc = AllData.IndexOf(SreasonAMT)
+                                            fieldLoc = dataLine.IndexOf(SreasonAMT)
                                             ' The receipts amount is 9 characters, two more than
                                             ' the tips amount.
-                                            Employee(Records) = Employee(Records) & AllData.Substring(fieldLoc + 14, 9) & ",,"
+                                            punchLines(Records) = punchLines(Records) & dataLine.Substring(fieldLoc + 14, 9) & ",,"
                                         End If
 
-                                        debugWTL(DebugLevels.Info, Employee(Records))
+                                        debugWTL(DebugLevels.Info, punchLines(Records))
 
                                         Records = Records + 1
 
@@ -661,27 +661,27 @@ Partial Public Module General
 
                             ' Keys are compared as strings: the 12-character raw time for punch
                             ' and TR4 lines, and the 6-character business date for tips and
-                            ' receipts lines. Each Employee entry moves with its key, so the two
+                            ' receipts lines. Each punchLines entry moves with its key, so the two
                             ' arrays stay paired.
-                            Array.Sort(PunchTime, Employee)
+                            Array.Sort(PunchTime, punchLines)
 
                             'write Punches to 'punch.adp' file
                             If Records > 0 Then
 
-                                If File.Exists(ToADPDir) Then
-                                    ADPOut = New StreamWriter(ToADPDir, True)
+                                If File.Exists(ToADPFile) Then
+                                    ADPOut = New StreamWriter(ToADPFile, True)
                                 Else
-                                    ADPOut = New StreamWriter(ToADPDir, False)
+                                    ADPOut = New StreamWriter(ToADPFile, False)
                                     ADPOut.Write(ADPRawPunchHeading)
                                     ADPOut.WriteLine()
                                 End If
 
                                 debugWTL(DebugLevels.Info, "Parsed Records: " & Records)
                                 For i = 0 To Records - 1
-                                    ADPOut.Write(Employee(i))
+                                    ADPOut.Write(punchLines(i))
                                     ADPOut.WriteLine()
 
-                                    debugWTL(DebugLevels.Info, Employee(i))
+                                    debugWTL(DebugLevels.Info, punchLines(i))
                                 Next
 
                                 ADPOut.Close()
@@ -710,9 +710,9 @@ Partial Public Module General
             fileUp = New ADPFileUp.HttpFile
             uploadStatus = 0
 
-            If File.Exists(ToADPDir) Then
+            If File.Exists(ToADPFile) Then
 
-                uploadStatus = fileUp.UploadPunchFile(ToADPDir)
+                uploadStatus = fileUp.UploadPunchFile(ToADPFile)
                 debugWTL(DebugLevels.Critical, "FileUp Upload Status =" & uploadStatus)
 
                 ' On success the punch file is archived, so the next run starts a new one with a
@@ -725,8 +725,8 @@ Partial Public Module General
 
                     sentTime = DateTime.Now
                     sentFileName = String.Empty
-                    sentFileName = Path.GetFileName(ToADPDir)
-                    File.Move(ToADPDir, Application.StartupPath & strArchiveToPRIRORIO & "ADP" & sentTime.ToString("ddMMMyyHHmmss") & "_" & sentFileName)
+                    sentFileName = Path.GetFileName(ToADPFile)
+                    File.Move(ToADPFile, Application.StartupPath & strArchiveToPRIRORIO & "ADP" & sentTime.ToString("ddMMMyyHHmmss") & "_" & sentFileName)
                     sentTime = Nothing
 
                     ' The comm error flag is cleared after any successful upload, even when
@@ -771,7 +771,7 @@ Partial Public Module General
         Dim ArchiveDir As String
         Dim ClockId As String
         Dim CardId As String
-        Dim sJobsTrFilled As String
+        Dim lastTipsCardId As String
 
         Dim ADPRawPunchHeading As String
 
@@ -806,9 +806,9 @@ Partial Public Module General
         Dim SreasonGRSRcpts As String
         Dim SwfTypeG As String
         Dim SwfTypeW As String
-        Dim strMaster As String
+        Dim swfType As String
 
-        Dim ADPRawPunchCode As String
+        Dim ADPPunchTime As String
         Dim codeLoc As Integer
         Dim fieldLoc As Integer
         Dim deptLoc As Integer
@@ -819,8 +819,8 @@ Partial Public Module General
 
         Dim PunchFileName As String
         Dim objParseFile As StreamReader
-        Dim AllData As String
-        Dim Employee() As String
+        Dim dataLine As String
+        Dim punchLines() As String
         Dim PunchTime() As String
         Dim i As Integer
 
@@ -844,7 +844,7 @@ Partial Public Module General
         deptLength = 9
         jobLength = 8
         CardId = ""
-        sJobsTrFilled = ""
+        lastTipsCardId = ""
         deptOffset = 15
         jobOffset = 14
         SwfTypeLoc = 27
@@ -869,23 +869,23 @@ Partial Public Module General
 
         Try
 
-            Dim ClockFilesFound As New System.IO.DirectoryInfo(DirForRawPunches)
+            Dim rawPunchDirInfo As New System.IO.DirectoryInfo(DirForRawPunches)
 
             Dim ClockPunchFiles() As System.IO.FileInfo
 
-            ClockPunchFiles = ClockFilesFound.GetFiles("*.dat")
+            ClockPunchFiles = rawPunchDirInfo.GetFiles("*.dat")
 
-            ReDim Preserve Employee(0)
+            ReDim Preserve punchLines(0)
             ReDim Preserve PunchTime(0)
 
             FullPunchFileName = String.Empty
 
-            For Each dr As FileInfo In ClockPunchFiles
+            For Each punchFile As FileInfo In ClockPunchFiles
 
-                If System.IO.File.Exists(dr.FullName) Then
+                If System.IO.File.Exists(punchFile.FullName) Then
 
                     PunchFileName = String.Empty
-                    PunchFileName = IO.Path.GetFileName(dr.Name)
+                    PunchFileName = IO.Path.GetFileName(punchFile.Name)
 
                     Dim myClock As New Clock
                     myClock.ClockID = ClockIDFromFileName(PunchFileName)
@@ -896,7 +896,7 @@ Partial Public Module General
 
                         ClockId = myClock.ClockID
 
-                        FullPunchFileName = dr.FullName
+                        FullPunchFileName = punchFile.FullName
 
                         ' read each file for individual punch records
                         Records = 0
@@ -906,104 +906,104 @@ Partial Public Module General
 
                             If objParseFile.Peek() <> -1 Then
 
-                                AllData = objParseFile.ReadLine()
+                                dataLine = objParseFile.ReadLine()
 
-                                If AllData.Contains(MsgCode) Then
+                                If dataLine.Contains(MsgCode) Then
 
-                                    debugWTL(DebugLevels.Info, AllData)
+                                    debugWTL(DebugLevels.Info, dataLine)
 
-                                    ReDim Preserve Employee(Records)
+                                    ReDim Preserve punchLines(Records)
                                     ReDim Preserve PunchTime(Records)
 
-                                    Employee(Records) = ""
+                                    punchLines(Records) = ""
 
-                                    If Not AllData.Contains(SreasonGRSRcpts) Then
+                                    If Not dataLine.Contains(SreasonGRSRcpts) Then
 
-                                        CardId = AllData.Substring(SwfCardIDLoc, CardLen)
+                                        CardId = dataLine.Substring(SwfCardIDLoc, CardLen)
 
                                         If String.IsNullOrEmpty(myClock.ProximityCardFile) Then
-                                            strMaster = AllData.Substring(SwfTypeLoc, SwfTypeLen)
-                                            If strMaster = SwfTypeG Or strMaster = SwfTypeW Then
+                                            swfType = dataLine.Substring(SwfTypeLoc, SwfTypeLen)
+                                            If swfType = SwfTypeG Or swfType = SwfTypeW Then
                                                 CardId = "0000" & CardId.Substring(4, 5)
                                             End If
                                         End If
 
                                     End If
 
-                                    If AllData.Contains(SreasonPUNCH) Or AllData.Contains(SreasonLP) Then
-                                        sJobsTrFilled = ""
+                                    If dataLine.Contains(SreasonPUNCH) Or dataLine.Contains(SreasonLP) Then
+                                        lastTipsCardId = ""
                                         codeLoc = -1
-                                        codeLoc = AllData.IndexOf(SreasonPUNCH)
+                                        codeLoc = dataLine.IndexOf(SreasonPUNCH)
                                         If codeLoc = -1 Then
-                                            codeLoc = AllData.IndexOf(SreasonLP)
+                                            codeLoc = dataLine.IndexOf(SreasonLP)
                                         End If
 
-                                        ADPRawPunchCode = AllData.Substring(rawPunchTimeLoc, rawPunchTimeLen)
-                                        PunchTime(Records) = ADPRawPunchCode
+                                        ADPPunchTime = dataLine.Substring(rawPunchTimeLoc, rawPunchTimeLen)
+                                        PunchTime(Records) = ADPPunchTime
 
-                                        Employee(Records) = myFormatDate(ADPRawPunchCode) & ","
-                                        Employee(Records) = Employee(Records) & ClockId & "," & CardId & "," & AllData.Substring(codeLoc + 2, 2) & ",,,"
+                                        punchLines(Records) = myFormatDate(ADPPunchTime) & ","
+                                        punchLines(Records) = punchLines(Records) & ClockId & "," & CardId & "," & dataLine.Substring(codeLoc + 2, 2) & ",,,"
                                     End If
 
                                     'TR4 Record
-                                    If AllData.Contains(SreasonTR4) Then
-                                        sJobsTrFilled = ""
+                                    If dataLine.Contains(SreasonTR4) Then
+                                        lastTipsCardId = ""
                                         codeLoc = -1
-                                        codeLoc = AllData.IndexOf(SreasonTR4)
+                                        codeLoc = dataLine.IndexOf(SreasonTR4)
 
-                                        ADPRawPunchCode = AllData.Substring(rawPunchTimeLoc, rawPunchTimeLen)
-                                        PunchTime(Records) = ADPRawPunchCode
+                                        ADPPunchTime = dataLine.Substring(rawPunchTimeLoc, rawPunchTimeLen)
+                                        PunchTime(Records) = ADPPunchTime
 
-                                        Employee(Records) = myFormatDate(ADPRawPunchCode) & ","
-                                        Employee(Records) = Employee(Records) & ClockId & "," & CardId & "," & AllData.Substring(codeLoc + 2, 3) & ",,"
+                                        punchLines(Records) = myFormatDate(ADPPunchTime) & ","
+                                        punchLines(Records) = punchLines(Records) & ClockId & "," & CardId & "," & dataLine.Substring(codeLoc + 2, 3) & ",,"
 
-                                        If AllData.Contains(SreasonDEPT) Then
-                                            deptLoc = AllData.IndexOf(SreasonDEPT) + deptOffset
-                                            Employee(Records) = Employee(Records) & AllData.Substring(deptLoc, deptLength) & ","
+                                        If dataLine.Contains(SreasonDEPT) Then
+                                            deptLoc = dataLine.IndexOf(SreasonDEPT) + deptOffset
+                                            punchLines(Records) = punchLines(Records) & dataLine.Substring(deptLoc, deptLength) & ","
                                         Else
-                                            Employee(Records) = Employee(Records) & ","
+                                            punchLines(Records) = punchLines(Records) & ","
                                         End If
 
-                                        If AllData.Contains(SreasonJOB) Then
-                                            jobLoc = AllData.IndexOf(SreasonJOB) + jobOffset
-                                            Employee(Records) = Employee(Records) & AllData.Substring(jobLoc, jobLength)
+                                        If dataLine.Contains(SreasonJOB) Then
+                                            jobLoc = dataLine.IndexOf(SreasonJOB) + jobOffset
+                                            punchLines(Records) = punchLines(Records) & dataLine.Substring(jobLoc, jobLength)
                                         End If
                                     End If
 
-                                    If AllData.Contains(SreasonTips) Then
-                                        sJobsTrFilled = ""
+                                    If dataLine.Contains(SreasonTips) Then
+                                        lastTipsCardId = ""
                                         codeLoc = -1
-                                        codeLoc = AllData.IndexOf(SreasonTips)
-                                        fieldLoc = AllData.IndexOf(SreasonBIZDate)
+                                        codeLoc = dataLine.IndexOf(SreasonTips)
+                                        fieldLoc = dataLine.IndexOf(SreasonBIZDate)
 
-                                        ADPRawPunchCode = AllData.Substring(fieldLoc + 17, 6)
-                                        PunchTime(Records) = ADPRawPunchCode
+                                        ADPPunchTime = dataLine.Substring(fieldLoc + 17, 6)
+                                        PunchTime(Records) = ADPPunchTime
 
-                                        Employee(Records) = myFormatDate(ADPRawPunchCode) & ","
+                                        punchLines(Records) = myFormatDate(ADPPunchTime) & ","
 
-                                        sJobsTrFilled = CardId
-                                        Employee(Records) = Employee(Records) & ClockId & "," & CardId & "," & AllData.Substring(codeLoc + 2, 4) & ","
+                                        lastTipsCardId = CardId
+                                        punchLines(Records) = punchLines(Records) & ClockId & "," & CardId & "," & dataLine.Substring(codeLoc + 2, 4) & ","
 
-                                        fieldLoc = AllData.IndexOf(SreasonAMT)
-                                        Employee(Records) = Employee(Records) & AllData.Substring(fieldLoc + 14, 7) & ",,"
+                                        fieldLoc = dataLine.IndexOf(SreasonAMT)
+                                        punchLines(Records) = punchLines(Records) & dataLine.Substring(fieldLoc + 14, 7) & ",,"
                                     End If
 
-                                    If AllData.Contains(SreasonGRSRcpts) Then
+                                    If dataLine.Contains(SreasonGRSRcpts) Then
                                         codeLoc = -1
-                                        codeLoc = AllData.IndexOf(SreasonGRSRcpts)
-                                        fieldLoc = AllData.IndexOf(SreasonBIZDate)
+                                        codeLoc = dataLine.IndexOf(SreasonGRSRcpts)
+                                        fieldLoc = dataLine.IndexOf(SreasonBIZDate)
 
-                                        ADPRawPunchCode = AllData.Substring(fieldLoc + 17, 6)
-                                        PunchTime(Records) = ADPRawPunchCode
+                                        ADPPunchTime = dataLine.Substring(fieldLoc + 17, 6)
+                                        PunchTime(Records) = ADPPunchTime
 
-                                        Employee(Records) = myFormatDate(ADPRawPunchCode) & ","
-                                        Employee(Records) = Employee(Records) & ClockId & "," & sJobsTrFilled & "," & AllData.Substring(codeLoc + 2, 7) & ","
+                                        punchLines(Records) = myFormatDate(ADPPunchTime) & ","
+                                        punchLines(Records) = punchLines(Records) & ClockId & "," & lastTipsCardId & "," & dataLine.Substring(codeLoc + 2, 7) & ","
 
-                                        fieldLoc = AllData.IndexOf(SreasonAMT)
-                                        Employee(Records) = Employee(Records) & AllData.Substring(fieldLoc + 14, 9) & ",,"
+                                        fieldLoc = dataLine.IndexOf(SreasonAMT)
+                                        punchLines(Records) = punchLines(Records) & dataLine.Substring(fieldLoc + 14, 9) & ",,"
                                     End If
 
-                                    debugWTL(DebugLevels.Info, Employee(Records))
+                                    debugWTL(DebugLevels.Info, punchLines(Records))
 
                                     Records = Records + 1
 
@@ -1017,7 +1017,7 @@ Partial Public Module General
 
                         objParseFile.Close()
 
-                        Array.Sort(PunchTime, Employee)
+                        Array.Sort(PunchTime, punchLines)
 
                         'write Punches to 'punch.adp' file
                         If Records > 0 Then
@@ -1037,10 +1037,10 @@ Partial Public Module General
                             debugWTL(DebugLevels.Info, "Parsed Records: " & Records)
                             For i = 0 To Records - 1
 
-                                ADPOut.Write(Employee(i))
+                                ADPOut.Write(punchLines(i))
                                 ADPOut.WriteLine()
 
-                                debugWTL(DebugLevels.Info, Employee(i))
+                                debugWTL(DebugLevels.Info, punchLines(i))
                             Next
 
                             ADPOut.Close()

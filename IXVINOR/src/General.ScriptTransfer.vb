@@ -39,7 +39,7 @@ Partial Public Module General
         Dim counterSLD, counterSTMP As Integer
         Dim elapsedTime As Integer = 0
         Dim newFileName As String = filename & ".sld"
-        Dim b As Integer
+        Dim problemScriptCount As Integer
 
         Try
             counterSLD = 0
@@ -124,8 +124,8 @@ Partial Public Module General
             End If
 
             ' Make sure that script wasn't moved into problem directory by IxnoNor
-            b = RemoveProblemScripts(clock)
-            If b > 0 Then
+            problemScriptCount = RemoveProblemScripts(clock)
+            If problemScriptCount > 0 Then
                 SetError(-1, "Clock failed to respond in WaitOnIxnoNor")
                 debugWTL(DebugLevels.Critical, "Script found in problem directory")
                 Return -1
@@ -250,7 +250,7 @@ Partial Public Module General
         Dim dld As String = dnldArgs.downloadFile
         Dim auxScript As String = dnldArgs.auxFile
         Dim commandString As String
-        Dim elementCount As Integer
+        Dim pollCount As Integer
         Dim progName As String
         Dim tempStream As StreamWriter = Nothing
         Dim fileName As String
@@ -279,23 +279,23 @@ Partial Public Module General
                 ' E uses the Ethernet engine path, M the modem path, and every other CommType
                 ' falls to the direct-connect path.
                 If String.IsNullOrEmpty(My.Settings.AEEScriptPath) Then Throw New Exception("ERROR: Missing Configuration data for AEE. Script Path")
-                fileName = My.Settings.AEEScriptPath.ToString & "\" & clock.ClockID
+                fileName = My.Settings.AEEScriptPath & "\" & clock.ClockID
             ElseIf clock.CommType = "M" Then
                 If String.IsNullOrEmpty(My.Settings.AESModemScripts) Then Throw New Exception("ERROR: Missing Configuration data for AES. Modem Scripts")
-                fileName = My.Settings.AESModemScripts.ToString & "\" & clock.ClockID
+                fileName = My.Settings.AESModemScripts & "\" & clock.ClockID
             Else
                 If String.IsNullOrEmpty(My.Settings.AESDirConScripts) Then Throw New Exception("ERROR: Missing Configuration data for AES. Direct Scripts")
-                fileName = My.Settings.AESDirConScripts.ToString & "\" & clock.ClockID
+                fileName = My.Settings.AESDirConScripts & "\" & clock.ClockID
             End If
 
             ' Wait for current fileName to be processed by AEE before adding downloads to it
-            elementCount = 0
+            pollCount = 0
             ' Five checks two seconds apart, about ten seconds, before the pending script is
             ' deleted and this download is abandoned.
             While File.Exists(fileName & ".sld")
                 Thread.Sleep(2000)
-                elementCount += 1
-                If elementCount > 4 Then
+                pollCount += 1
+                If pollCount > 4 Then
                     File.Delete(fileName & ".sld")
                     Throw New Exception("Update exists for clock '" & clock.ClockName & "' and clock does not appear to be responding.SendDownload")
                 End If
@@ -328,7 +328,7 @@ Partial Public Module General
                     ' the download and end it with " 1". On Ethernet it is written only when an
                     ' auxiliary script is given and its name does not contain FirmwareUpdate.
                     If updateTime And auxScript.IndexOf("FirmwareUpdate") = -1 Then
-                        commandString = "-m TS01" & utcTime.ToString("yyMMddHHmmss") & Chr(30) & vbCrLf
+                        commandString = "-m TS01" & utcTime.ToString("yyMMddHHmmss") & RS & vbCrLf
                         Call tempStream.Write(commandString)
                     End If
                     readFile.Close()
@@ -425,15 +425,15 @@ Partial Public Module General
                 Return -1
             End If
 
-            fileName = My.Settings.AEEScriptPath.ToString & "\" & clockid
-            Dim elementCount As Integer
-            elementCount = 0
+            fileName = My.Settings.AEEScriptPath & "\" & clockid
+            Dim pollCount As Integer
+            pollCount = 0
             ' Unlike SendDownloadBkGnd, a pending .sld is left in place here, and -1 is returned
             ' after about ten seconds.
             While File.Exists(fileName & ".sld")
                 Thread.Sleep(2000)
-                elementCount += 1
-                If elementCount > 4 Then
+                pollCount += 1
+                If pollCount > 4 Then
                     SetError(-1, "Transmission pending to clock " & clockid & " and clock does not appear to be responding")
                     Return -1
                 End If
@@ -555,19 +555,14 @@ Partial Public Module General
     End Function
 
     Public Sub startAEEifNeeded()
-        Dim processCnt As Integer
-
-        processCnt = checkProcess(AEE)
-        ' checkProcess returns a count, and the engine is started only when it is zero.
-        If processCnt = 0 Then
+        ' checkProcess returns 1 when the engine is running, 0 when it is not and -1 on error, and
+        ' the engine is started only on 0.
+        If checkProcess(AEE) = 0 Then
             StartIxnoNorEngine(strEthernetEngineName)
         End If
     End Sub
     Public Sub startAESifNeeded()
-        Dim processCnt As Integer
-
-        processCnt = checkProcess(AES)
-        If processCnt = 0 Then
+        If checkProcess(AES) = 0 Then
             StartIxnoNorEngine(strSerialEngineName)
         End If
     End Sub
@@ -601,14 +596,14 @@ Partial Public Module General
                     Call debugWTL(DebugLevels.Critical, String.Format("{0} CLOCKWAIT_TIMEOUT", progName))
                     Return CLOCKWAIT_TIMEOUT
                 Else
-                    Return -2
+                    Return CLOCKWAIT_NODATA
                 End If
             End If
         End While
 
         elapsedTimeSpan = newFileDate.Subtract(oldFileDate)
         Call debugWTL(DebugLevels.Critical, String.Format("{0} Waited {1} seconds.", progName, elapsedTimeSpan))
-        Return 0
+        Return CLOCKWAIT_SUCCESS
 
     End Function
     Public Sub Wait(ByVal ms As Integer)
@@ -630,7 +625,7 @@ Partial Public Module General
         Dim asrCmd As String = Nothing
         Dim showMsg As Boolean = True
         Dim clockFWVersion As String
-        Dim percentLoc As Integer
+        Dim markerPos As Integer
         Dim location As Integer
 
         ' A non-blank version from GetClockVersion is returned without contacting the clock.
@@ -648,7 +643,7 @@ Partial Public Module General
                 asrCmd = versionCmd ' "SR1K"
             Else
                 showMsg = False
-                asrCmd = versionCmd + Chr(30) + targetSW
+                asrCmd = versionCmd + RS + targetSW
             End If
             returnCode = sendCommandAndWait(newclock, asrCmd, datFileName, 3, REGISTER_CLOCK, False)
             If returnCode = 0 Then
@@ -662,9 +657,9 @@ Partial Public Module General
                         ' Drops the first 22 characters and the last one. A line shorter than 23
                         ' characters throws here and ends in the catch.
                         clockFWVersion = clockFWVersion.Substring(22, clockFWVersion.Length - 1 - 22)
-                        percentLoc = clockFWVersion.IndexOf("VER ")
-                        If percentLoc >= 0 Then
-                            clockFWVersion = clockFWVersion.Substring(percentLoc + 4, clockFWVersion.Length - percentLoc - 4)
+                        markerPos = clockFWVersion.IndexOf("VER ")
+                        If markerPos >= 0 Then
+                            clockFWVersion = clockFWVersion.Substring(markerPos + 4, clockFWVersion.Length - markerPos - 4)
                         End If
                         ' With no space after the version, IndexOf returns -1 and Remove throws,
                         ' ending in the catch with Nothing.
@@ -674,9 +669,9 @@ Partial Public Module General
                     Else
                         location = clockFWVersion.IndexOf(targetSW, StringComparison.InvariantCultureIgnoreCase)
                         If location >= 0 Then
-                            percentLoc = clockFWVersion.IndexOf(":")
-                            If percentLoc >= 0 Then
-                                clockFWVersion = clockFWVersion.Substring(percentLoc + 1, clockFWVersion.Length - 1 - percentLoc)
+                            markerPos = clockFWVersion.IndexOf(":")
+                            If markerPos >= 0 Then
+                                clockFWVersion = clockFWVersion.Substring(markerPos + 1, clockFWVersion.Length - 1 - markerPos)
                                 clockFWVersion = clockFWVersion.Trim
                                 Return clockFWVersion
                             End If

@@ -5,7 +5,7 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
 
-' Members of module General that the other files call and none of them declares.
+' Logging, clock commands and firmware upgrade checks.
 Partial Public Module General
 
     ''' <summary>
@@ -120,7 +120,7 @@ Partial Public Module General
             Using sw As New StreamWriter(scriptFile, False)
                 If clock.CommType = "M" Then sw.WriteLine(strDialNumber & clock.PhoneNo)
                 If clock.CommType = "E" Then
-                    sw.WriteLine("-m " & command & Chr(30))
+                    sw.WriteLine("-m " & command & RS)
                 Else
                     sw.WriteLine("-m " & command & " 1")
                     sw.WriteLine(strWaitTimeDelay)
@@ -131,7 +131,7 @@ Partial Public Module General
 
             ' The engine has passed the command on; the reply may still be on its way.
             If Not File.Exists(datFileName) OrElse File.GetLastWriteTime(datFileName) = oldFileDate Then
-                If waitForClockResponse(oldFileDate, datFileName, 1000, retries, doEvents) <> 0 Then
+                If waitForClockResponse(oldFileDate, datFileName, 1000, retries, doEvents) <> CLOCKWAIT_SUCCESS Then
                     SetError(-1, "Clock " & clock.ClockName & " did not answer " & tag & ".")
                     Return -1
                 End If
@@ -318,7 +318,7 @@ Partial Public Module General
                 Dim pos As Integer = If(line Is Nothing, -1, line.IndexOf(strHost))
                 If pos >= 0 Then
                     hostIP = line.Substring(pos + strHost.Length)
-                    hostIP = hostIP.Split(New Char() {" "c, Chr(30), "|"c})(0).Trim
+                    hostIP = hostIP.Split(New Char() {" "c, RS, "|"c})(0).Trim
                 End If
             End If
             If hostIP Is Nothing And bShowMsg Then MessageBox.Show("Unable to " & If(bSet, "set", "read") & " the host of clock " & clock.ClockName & ".", ProgramTitle)

@@ -205,14 +205,14 @@ Partial Public Module General
             ''' overwritten.
             ''' </summary>
             Public Function WriteUpgradeInfo(ByRef xmlFile As String) As Integer
-                Dim appSettings As UpgradeData = Nothing
-                Dim appSettingsSerializer As XmlSerializer
+                Dim upgData As UpgradeData = Nothing
+                Dim upgDataSerializer As XmlSerializer
                 Dim sw As StreamWriter
                 Try
-                    appSettingsSerializer = New XmlSerializer(GetType(UpgradeData))
+                    upgDataSerializer = New XmlSerializer(GetType(UpgradeData))
 
                     sw = New StreamWriter(xmlFile)
-                    appSettingsSerializer.Serialize(sw, Me)
+                    upgDataSerializer.Serialize(sw, Me)
                     sw.Close()
                     Return 0
                 Catch ex As Exception
@@ -226,11 +226,11 @@ Partial Public Module General
             ''' Nothing as Fail.
             ''' </summary>
             Public Shared Function ReadUpgradeInfo(ByRef xmlFile As String) As UpgradeData
-                Dim appSettings As UpgradeData = Nothing
-                Dim appSettingsSerializer As XmlSerializer
+                Dim upgData As UpgradeData = Nothing
+                Dim upgDataSerializer As XmlSerializer
 
                 Try
-                    appSettingsSerializer = New XmlSerializer(GetType(UpgradeData))
+                    upgDataSerializer = New XmlSerializer(GetType(UpgradeData))
 
                     If Not File.Exists(xmlFile) Then
                         debugWTL(DebugLevels.Critical, "Upgrade file " & xmlFile & " not found.")
@@ -238,10 +238,10 @@ Partial Public Module General
                     End If
 
                     Using sr As New StreamReader(xmlFile)
-                        appSettings = DirectCast(appSettingsSerializer.Deserialize(sr), UpgradeData)
+                        upgData = DirectCast(upgDataSerializer.Deserialize(sr), UpgradeData)
                         sr.Close()
                     End Using
-                    Return appSettings
+                    Return upgData
                 Catch ex As Exception
                     debugWTL(DebugLevels.Critical, "GetUpgradeInfo Error: " & ex.Message)
                     ReadUpgradeInfo = Nothing
@@ -289,62 +289,60 @@ Partial Public Module General
     Public Function UpgradeAndSyncClock(ByRef CArgs As ClockTaskArgs) As UpdateNeededType
 
 
-        Dim CompObj As New Clock
-        Dim emailMsg As String = Nothing
+        Dim clockCopy As New Clock
+        Dim syncErrorMsg As String = Nothing
         Dim taskEventLogId As Integer = 0
         Dim bUpdateFailed As Boolean = False
         Dim installPreReqFailed As Boolean = False
         Dim specialClock As Boolean = False
         Dim bUBootUpdate As Boolean = False
-        Dim engineName As String = Nothing
+        Dim datFileName As String = Nothing
         Dim fwVer As String = Nothing
         Dim bDataSynced As Boolean = False
         Dim retNeedsPatching As UpdateNeededType
-        Dim transferData As Boolean
+        Dim dataSyncFailed As Boolean
         Dim retPreReqStatus As UpgradePreRequisite
         Dim terminal As TerminalType
 
-        Dim CLASSNAME As String = MethodBase.GetCurrentMethod().ToString()
-        debugWTL(DebugLevels.Critical, CLASSNAME)
+        Dim methodName As String = MethodBase.GetCurrentMethod().ToString()
+        debugWTL(DebugLevels.Critical, methodName)
 
         Try
             ' Clock is a Structure, so this copies it. Later writes to CArgs.clock.TerminalInfo do
-            ' not reach CompObj.
-            CompObj = CArgs.clock
+            ' not reach clockCopy.
+            clockCopy = CArgs.clock
 
             ' Set failure
-            If String.IsNullOrWhiteSpace(CompObj.TerminalInfo) Then
+            If String.IsNullOrWhiteSpace(clockCopy.TerminalInfo) Then
                 Dim msg As String
 
                 msg = "Unable to detect the clock type."
-                debugWTL(DebugLevels.Critical, CLASSNAME & " " & msg)
+                debugWTL(DebugLevels.Critical, methodName & " " & msg)
                 SetError(-1, msg)
                 Return General.UpdateNeededType.Fail
             Else
-                Dim str As String
-                terminal = General.TerminalTypeFromTerminalInfo(CompObj.TerminalInfo)
-                str = "Clock type was: " & terminal.ToString
+                terminal = General.TerminalTypeFromTerminalInfo(clockCopy.TerminalInfo)
 
-                debugWTL(DebugLevels.Critical, CLASSNAME & " " & str)
+                debugWTL(DebugLevels.Critical, methodName & " " & "Clock type was: " & terminal.ToString)
             End If
 
             bUpdateFailed = False
             installPreReqFailed = False
             retNeedsPatching = General.UpdateNeededType.DontKnow
-            fwVer = ClockFirmwareVersion(CompObj, engineName, Nothing)
+            fwVer = ClockFirmwareVersion(clockCopy, datFileName, Nothing)
             If String.IsNullOrWhiteSpace(fwVer) Then
 
                 Dim msg As String
 
                 msg = "Unable to detect the firmware version."
-                debugWTL(DebugLevels.Critical, CLASSNAME & " " & msg)
+                debugWTL(DebugLevels.Critical, methodName & " " & msg)
                 SetError(-1, msg)
                 Return General.UpdateNeededType.Fail
             End If
 
             ' Not binds looser than =, so this reads as Biometrics <> 0. fwVer is already known to
             ' be non-empty here.
-            If Not CompObj.Biometrics = 0 And Not String.IsNullOrEmpty(fwVer) Then
+            If Not clockCopy.Biometrics = NOBIOMETRICS And Not String.IsNullOrEmpty(fwVer) Then
                 If terminal = TerminalType.Falcon Then
                     ' Uses the same sign rule as the LatestVersion check below, where <= 0 means
                     ' fwVer is not older than the given version.
@@ -376,27 +374,27 @@ Partial Public Module General
                 ' DontKnow.
                 If (taskEventLogId < 0) Then
                     retNeedsPatching = General.UpdateNeededType.DataSyncFail
-                    emailMsg = LastErrorMessage
+                    syncErrorMsg = LastErrorMessage
                 End If
             End If
-            Dim emailStr As String
+            Dim savedTerminalInfo As String
 
             Dim upgData As UpgradeData = UpgradeData.ReadUpgradeInfo(UpgradeInfoFile)
             If upgData Is Nothing Then
                 Dim msg As String
 
                 msg = "Unable to load upgrade information file."
-                debugWTL(DebugLevels.Critical, CLASSNAME & " " & msg)
+                debugWTL(DebugLevels.Critical, methodName & " " & msg)
                 SetError(-1, msg)
                 Return General.UpdateNeededType.Fail
             End If
 
-            Dim terminalItem As TerminalUpgradeItem = upgData.GetClockUpgradeInfo(CompObj)
+            Dim terminalItem As TerminalUpgradeItem = upgData.GetClockUpgradeInfo(clockCopy)
             If terminalItem Is Nothing Then
                 Dim msg As String
 
-                msg = "Upgrade information not found for clock " & CompObj.ClockName & vbCrLf & "Cannot check for firmware upgrade."
-                debugWTL(DebugLevels.Critical, CLASSNAME & " " & msg)
+                msg = "Upgrade information not found for clock " & clockCopy.ClockName & vbCrLf & "Cannot check for firmware upgrade."
+                debugWTL(DebugLevels.Critical, methodName & " " & msg)
                 SetError(-1, msg)
                 Return General.UpdateNeededType.Fail
             End If
@@ -406,9 +404,9 @@ Partial Public Module General
             If terminalItem.LatestVersion Is Nothing Then
                 Dim msg As String
 
-                msg = "Upgrade information: LatestVersion not found for clock " & CompObj.ClockName & vbCrLf & "Cannot check for firmware upgrade."
+                msg = "Upgrade information: LatestVersion not found for clock " & clockCopy.ClockName & vbCrLf & "Cannot check for firmware upgrade."
 
-                debugWTL(DebugLevels.Critical, CLASSNAME & " " & msg)
+                debugWTL(DebugLevels.Critical, methodName & " " & msg)
                 SetError(-1, msg)
                 Return General.UpdateNeededType.Fail
             End If
@@ -423,7 +421,7 @@ Partial Public Module General
             Catch ex1 As Exception
                 Dim msg As String = "Version Error, LatestVersion was " & latestVer & vbCrLf &
                     "Firmware version was " & fwVer
-                debugWTL(DebugLevels.Critical, CLASSNAME & " " & msg)
+                debugWTL(DebugLevels.Critical, methodName & " " & msg)
                 'Proceed anyway
             End Try
 
@@ -432,13 +430,13 @@ Partial Public Module General
                 ' A new version needs to be installed
                 ' Check for prerequistes firmware update. If prerequisites fail then don't update.
                 Dim clockInfoObj As New Clock
-                emailStr = CompObj.TerminalInfo
+                savedTerminalInfo = clockCopy.TerminalInfo
 
                 retPreReqStatus = General.RunClockUpgradePreRequisites(clockInfoObj, CArgs)
 
                 ' On a Falcon, LowMemory alone does not stop the check. TerminalInfo on
                 ' CArgs.clock is swapped to "6170-16" for CheckForFirmwareUpdate and put back
-                ' afterwards, and the final result is still forced to Incompatible. CompObj is a
+                ' afterwards, and the final result is still forced to Incompatible. clockCopy is a
                 ' copy of the Clock structure, so it and terminal keep the original values.
                 If retPreReqStatus = General.UpgradePreRequisite.LowMemory AndAlso terminal = TerminalType.Falcon Then
                     CArgs.clock.TerminalInfo = "6170-16"
@@ -458,7 +456,7 @@ Partial Public Module General
                     bUpdateFailed = True
                     retNeedsPatching = General.UpdateNeededType.PreReqFailed
                 End If
-                CArgs.clock.TerminalInfo = emailStr 'Restore
+                CArgs.clock.TerminalInfo = savedTerminalInfo 'Restore
             Else
                 ' Only an undecided result becomes No. DataSyncFail from the biometric download is
                 ' kept.
@@ -467,7 +465,7 @@ Partial Public Module General
 
 
             If installPreReqFailed Then
-                SetError(-1, $"Clock {CompObj.ClockName} is not hardware compatible. Contact your PRIRORIO representative.")
+                SetError(-1, $"Clock {clockCopy.ClockName} is not hardware compatible. Contact your PRIRORIO representative.")
                 ' This replaces whatever CheckForFirmwareUpdate returned, because the Falcon
                 ' low-memory case was only let through to run the check.
                 retNeedsPatching = General.UpdateNeededType.Incompatible
@@ -475,9 +473,9 @@ Partial Public Module General
             ' retPreReqStatus keeps its default of Passed (0) when no newer version was found. A
             ' negative taskEventLogId takes this error path with the sync error.
             If (bUpdateFailed Or retPreReqStatus <> UpgradePreRequisite.Passed Or taskEventLogId < 0) Then
-                transferData = (taskEventLogId < 0)
-                If transferData Then
-                    SetError(-1, emailMsg)
+                dataSyncFailed = (taskEventLogId < 0)
+                If dataSyncFailed Then
+                    SetError(-1, syncErrorMsg)
                 Else
                     SetError(-1, LastErrorMessage)
                 End If
@@ -485,8 +483,8 @@ Partial Public Module General
             Return retNeedsPatching
 
         Catch ex As Exception
-            debugWTL(DebugLevels.Critical, "Error performing clock firmware update for clock " & CompObj.ClockName & ". " & ex.Message)
-            SetError(-1, "Error performing clock firmware update for clock " & CompObj.ClockName & ".")
+            debugWTL(DebugLevels.Critical, "Error performing clock firmware update for clock " & clockCopy.ClockName & ". " & ex.Message)
+            SetError(-1, "Error performing clock firmware update for clock " & clockCopy.ClockName & ".")
             Return General.UpdateNeededType.Fail
         End Try
 

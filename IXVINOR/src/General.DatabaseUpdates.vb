@@ -246,7 +246,6 @@ Partial Public Module General
     Public Function UpdateClockDBRecord(ByRef clock As Clock) As Integer
         Dim result As Integer = 0
         Dim errcode As SQLiteErrorCode = 0
-        Dim connectionString As String
         Dim m_dbConnection As SQLiteConnection
         Dim transaction As SQLiteTransaction
         Dim sql As String
@@ -256,10 +255,7 @@ Partial Public Module General
             backupDB()
             result = 0
 
-            connectionString = "Data Source=" & connString
-
-
-            m_dbConnection = New SQLiteConnection(connectionString)
+            m_dbConnection = New SQLiteConnection("Data Source=" & connString)
             Using (m_dbConnection)
                 m_dbConnection.Open()
                 'Begin transaction
