@@ -11,13 +11,13 @@ Partial Public NotInheritable Class AboutTCM
     Private Sub lnkTCMUserGuide_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkTCMUserGuide.LinkClicked
 
         Try
-            ' Any error building the path or opening the guide is caught and ignored, so the link
-            ' then does nothing.
+            ' Any error building the path or opening the guide is caught and shown to the user
+            ' in a message.
             IXVINOR.MainForm.helpDoc = General.fileLoc & "\" & IXVINOR.MainForm.helpFile
             Process.Start(IXVINOR.MainForm.helpDoc)
 
-        Catch
-
+        Catch ex As Exception
+            MessageBox.Show("Unable to open the user guide: " & ex.Message, "TCM", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
 
