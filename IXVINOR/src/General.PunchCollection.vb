@@ -750,6 +750,8 @@ Partial Public Module General
 
             debugWTL(DebugLevels.Critical, ex.ToString)
 
+            If Not objParseFile Is Nothing Then objParseFile.Close()
+
             sendADP_CommError("SendADP: Fatal File Exception.", "", True)
 
             Return -1
@@ -1067,6 +1069,8 @@ Partial Public Module General
         Catch ex As Exception
 
             debugWTL(DebugLevels.Critical, ex.ToString)
+
+            If Not objParseFile Is Nothing Then objParseFile.Close()
 
             sendADP_CommError("ProcessRawPunch: Fatal File Exception.", "", True)
 
