@@ -446,6 +446,7 @@ Partial Public Class MainForm
 
         Exit Sub
 SaveBadClockRec:
+        Cursor = Cursors.Default
         MessageBox.Show("Clock Edit Error, Please correct Clock Setup")
 
     End Sub

@@ -231,6 +231,7 @@ Partial Public Class MainForm
             End If
 
         Catch ex As Exception
+            Me.Cursor = Cursors.Default
             debugWTL(DebugLevels.Critical, ex.ToString)
         End Try
 
