@@ -673,11 +673,13 @@ Partial Public Class MainForm
         Static flashCount As Integer = 0
         Dim maxFlash As Integer = 3
 
+        Dim oldIcon As System.Drawing.Icon = NotifyIconCommProblem.Icon
         If flashCount = 0 Then
             NotifyIconCommProblem.Icon = New System.Drawing.Icon(filesDir & "\CommProblemOff.ico")
         Else
             NotifyIconCommProblem.Icon = New System.Drawing.Icon(filesDir & "\CommProblemOn.ico")
         End If
+        If oldIcon IsNot Nothing Then oldIcon.Dispose()
         flashCount += 1
         If flashCount > maxFlash Then
             flashCount = 0

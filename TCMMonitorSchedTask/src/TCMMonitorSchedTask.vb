@@ -36,11 +36,13 @@ Public Class TCMMonitorSchedTask
         Dim numOfBlinks As Integer = 3
         Dim path As String = Application.StartupPath & "\Files"
 
+        Dim oldIcon As Icon = SchedCommErrNotifyIcon.Icon
         If num = 0 Then
             SchedCommErrNotifyIcon.Icon = New Icon(path & "\CommProblemOff.ico")
         Else
             SchedCommErrNotifyIcon.Icon = New Icon(path & "\CommProblemOn.ico")
         End If
+        If oldIcon IsNot Nothing Then oldIcon.Dispose()
 
         num += 1
         If num > numOfBlinks Then num = 0
